@@ -1,0 +1,7 @@
+namespace EvnoTec.ZaldeLix.ApplicationServices
+{
+    /// <summary>
+    /// Raised after a document is destroyed.
+    /// </summary>
+    public delegate void DocumentDestroyedEventHandler(object sender, DocumentDestroyedEventArgs e);
+}

@@ -1,0 +1,7 @@
+namespace EvnoTec.ZaldeLix.ApplicationServices
+{
+    /// <summary>
+    /// Raised before a window message is translated.
+    /// </summary>
+    public delegate void PreTranslateMessageEventHandler(object sender, PreTranslateMessageEventArgs e);
+}

@@ -1,0 +1,7 @@
+namespace EvnoTec.ZaldeLix.ApplicationServices
+{
+    /// <summary>
+    /// Raised before a system variable changes.
+    /// </summary>
+    public delegate void SystemVariableChangingEventHandler(object sender, SystemVariableChangingEventArgs e);
+}

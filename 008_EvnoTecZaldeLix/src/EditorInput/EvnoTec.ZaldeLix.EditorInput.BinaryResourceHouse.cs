@@ -1,0 +1,10 @@
+using Microsoft.VisualC;
+using EvnoTec.ZaldeLix.Runtime;
+using EvnoTec.ZaldeLix.Geometry;
+using BinaryResourceHouseWrapperLib;
+
+namespace EvnoTec.ZaldeLix.EditorInput
+{
+    #region "Wrapper"
+    #endregion
+}

@@ -1,0 +1,1465 @@
+internal partial class Module1
+{
+	/// <summary>
+	/// Assigns one 16-byte array header to another. The header holds the buffer pointer at 0, the
+	/// physical length at 4 and the logical length at 8. Self-assignment is skipped because the
+	/// buffer may be freed below before it is read.
+	/// </summary>
+	internal static unsafe uo* tde(uo* self, uo* source)
+	{
+		if ((nint)self != (nint)source)
+		{
+			uint count;
+			int length;
+			int* oldBuffer;
+			int physicalLength;
+			int sourceLength = *(int*)((nint)source + 8);
+			// An empty or negative source length only clears the logical length. The buffer and
+			// capacity are kept for reuse.
+			if (sourceLength <= 0)
+			{
+				*(int*)((nint)self + 8) = 0;
+			}
+			else
+			{
+				physicalLength = *(int*)((nint)self + 4);
+				// The buffer is reallocated only when capacity is too small. It is then sized to
+				// exactly the source's logical length, not the source's capacity.
+				if (physicalLength < sourceLength)
+				{
+					oldBuffer = (int*)*(int*)self;
+					if (oldBuffer != null)
+					{
+						// The old buffer is freed before the new allocation. If that allocation
+						// fails, the old contents are already gone.
+						tdh(self, oldBuffer, (uint)physicalLength);
+						*(int*)self = 0;
+					}
+					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
+					// On allocation failure, tdg has already zeroed both lengths, so self is
+					// returned as a valid empty array.
+					if (!tdg(self))
+					{
+						return self;
+					}
+				}
+				length = *(int*)((nint)source + 8);
+				*(int*)((nint)self + 8) = length;
+				count = (uint)length;
+				int* destination;
+				uint capacity;
+				int* sourceBuffer = (int*)*(int*)source;
+				// The destination size passed to memcpy_s is the full capacity in bytes, not just
+				// the copied count. For example, capacity 8 and count 5 give 32 and 20.
+				capacity = (uint)(*(int*)((nint)self + 4));
+				destination = (int*)*(int*)self;
+				if (count > 0u)
+				{
+					memcpy_s((void*)destination, capacity << 2, (void*)sourceBuffer, count << 2);
+				}
+			}
+		}
+		return self;
+	}
+
+	/// <summary>
+	/// Allocates a buffer of physical length × 4 bytes and stores it as a 32-bit pointer at offset
+	/// 0. Returns false and zeroes both lengths if allocation fails.
+	/// </summary>
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool tdg(uo* self)
+	{
+		void* buffer;
+		uint physicalLength = (uint)(*(int*)((nint)self + 4));
+		uint byteCount;
+		// 1073741823 is the largest count whose ×4 fits in a uint. 1073741824 << 2 would wrap to
+		// 0. Saturating at uint.MaxValue makes an oversized request fail instead of returning a
+		// buffer that is too small.
+		if (physicalLength <= 1073741823u)
+		{
+			byteCount = physicalLength << 2;
+		}
+		else
+		{
+			byteCount = uint.MaxValue;
+		}
+		buffer = ydc(byteCount);
+		*(int*)self = (int)buffer;
+		if (buffer == null)
+		{
+			*(int*)((nint)self + 4) = 0;
+			*(int*)((nint)self + 8) = 0;
+			return false;
+		}
+		return true;
+	}
+
+	/// <summary>
+	/// Frees a buffer of 4-byte elements. The count is not used, because the elements need no
+	/// per-item cleanup. A null buffer is ignored.
+	/// </summary>
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool tdh(uo* self, int* pBuf, uint nCount)
+	{
+		if (pBuf != null)
+		{
+			ycx((void*)pBuf);
+		}
+		return true;
+	}
+
+	/// <summary>
+	/// Changes the capacity of an array of 16-byte elements, each itself an array header. Elements
+	/// are deep-copied with tde rather than by memcpy, so each gets its own buffer. Equal or
+	/// negative lengths leave the array untouched.
+	/// </summary>
+	internal static unsafe uq* tdi(uq* self, int newLength)
+	{
+		uint count;
+		uo* destination, source, oldBuffer;
+		int physicalLength = *(int*)((nint)self + 4);
+		if (newLength != physicalLength && newLength >= 0)
+		{
+			oldBuffer = (uo*)*(int*)self;
+			uint oldPhysicalLength = (uint)physicalLength;
+			*(int*)((nint)self + 4) = newLength;
+			*(int*)self = 0;
+			// Shrinking below the logical length truncates it, so the copy below never reads past
+			// the new capacity.
+			if (newLength < *(int*)((nint)self + 8))
+			{
+				*(int*)((nint)self + 8) = newLength;
+			}
+			// A new length of 0 allocates nothing and leaves the buffer pointer at 0. The old
+			// buffer is still released afterwards.
+			if (newLength != 0 && tdm(self))
+			{
+				count = (uint)(*(int*)((nint)self + 8));
+				source = oldBuffer;
+				destination = (uo*)*(int*)self;
+				if (count != 0u)
+				{
+					do
+					{
+						count = count - 1u;
+						tde(destination, source);
+						destination = (uo*)((nint)destination + 16);
+						source = (uo*)((nint)source + 16);
+					}
+					while (count != 0u);
+				}
+			}
+			// The old buffer is released after the copy, whether or not the new allocation
+			// succeeded.
+			tdn(self, oldBuffer, oldPhysicalLength);
+			return self;
+		}
+		return self;
+	}
+
+	/// <summary>
+	/// Copies 4-byte elements. memmove_s is used when both ranges lie in one buffer, because
+	/// memcpy_s is not defined for overlapping ranges.
+	/// </summary>
+	internal static unsafe void tdj(int* pDest, uint nBufLen, int* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	{
+		if (nCount > 0u)
+		{
+			if (bSameBuffer)
+			{
+				memmove_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+			}
+			else
+			{
+				memcpy_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+			}
+		}
+	}
+
+	/// <summary>
+	/// Copies 16-byte headers one at a time through tde, walking forward from the first element.
+	/// The destination is tracked as a fixed byte offset from the source.
+	/// </summary>
+	internal static unsafe void tdk(uo* pDest, uint nCopyLen, uo* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	{
+		if (nCount != 0u)
+		{
+			int offset = (int)((nint)pDest - (nint)pSource);
+			do
+			{
+				nCount = nCount - 1u;
+				tde((uo*)(offset + (nint)pSource), pSource);
+				pSource = (uo*)((nint)pSource + 16);
+			}
+			while (nCount != 0u);
+		}
+	}
+
+	/// <summary>
+	/// Resizes an array of 4-byte elements by allocating a new buffer, copying the kept items and
+	/// freeing the old buffer. Negative or unchanged lengths are ignored.
+	/// </summary>
+	internal static unsafe uo* tdl(uo* self, int newLength)
+	{
+		uint count;
+		int* oldBuffer;
+		int physicalLength = *(int*)((nint)self + 4);
+		if (newLength != physicalLength && newLength >= 0)
+		{
+			oldBuffer = (int*)*(int*)self;
+			int* newBuffer;
+			uint capacity;
+			uint oldPhysicalLength = (uint)physicalLength;
+			*(int*)((nint)self + 4) = newLength;
+			*(int*)self = 0;
+			if (newLength < *(int*)((nint)self + 8))
+			{
+				*(int*)((nint)self + 8) = newLength;
+			}
+			// For example, capacity 10 with 7 items resized to 4 sets the logical length to 4 and
+			// copies 16 bytes into a 16-byte buffer.
+			if (newLength != 0 && tdg(self))
+			{
+				count = (uint)(*(int*)((nint)self + 8));
+				capacity = (uint)(*(int*)((nint)self + 4));
+				newBuffer = (int*)*(int*)self;
+				if (count > 0u)
+				{
+					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
+				}
+			}
+			tdh(self, oldBuffer, oldPhysicalLength);
+			return self;
+		}
+		return self;
+	}
+
+	internal static unsafe void tdp(uo* self)
+	{
+		tcw(self, 0, 8);
+	}
+
+	/// <summary>
+	/// Registers the matching teardown routine to run at module exit.
+	/// </summary>
+	internal static unsafe void tew()
+	{
+		_atexit_m((delegate*<void>)(&tex));
+	}
+
+	/// <summary>
+	/// Derives a 3× multiple from a base value. The base must already be set when this runs: an
+	/// unset static double is 0.0, and the product would then be 0.0 too. For example, a base of
+	/// 2.0 gives 6.0.
+	/// </summary>
+	internal static void tey()
+	{
+		lky = lle * 3.0;
+	}
+
+	internal static void tez()
+	{
+		llg = llk * 3.0;
+	}
+
+	/// <summary>
+	/// The 5× and 7× versions use the same base as the 3× one next to them. For example, a base of
+	/// 2.0 gives 10.0 and 14.0.
+	/// </summary>
+	internal static void tfa()
+	{
+		llb = llk * 5.0;
+	}
+
+	internal static void tfb()
+	{
+		llh = llk * 7.0;
+	}
+
+	/// <summary>
+	/// Allocates a normal GCHandle with no target and stores it as a 32-bit value in the first
+	/// field. The handle must be freed by tfg, or it stays allocated.
+	/// </summary>
+	[System.Security.SecuritySafeCritical]
+	[System.Diagnostics.DebuggerStepThrough]
+	internal static unsafe dhx* tff(dhx* self)
+	{
+		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
+		*(int*)self = (int)intPtr.ToPointer();
+		return self;
+	}
+
+	[System.Security.SecurityCritical]
+	[System.Diagnostics.DebuggerStepThrough]
+	internal static unsafe void tfg(dhx* self)
+	{
+		// The field is zeroed after Free so later reads see 0 rather than a released handle.
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		gCHandle.Free();
+		*(int*)self = 0;
+	}
+
+	/// <summary>
+	/// Replaces the handle's target, which keeps the ResultBuffer reachable from native code until
+	/// the target changes or the handle is freed.
+	/// </summary>
+	[System.Security.SecurityCritical]
+	[System.Diagnostics.DebuggerStepThrough]
+	internal static unsafe dhx* tfh(dhx* self, EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer value)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		gCHandle.Target = value;
+		return self;
+	}
+
+	/// <summary>
+	/// Returns the current target, which is null if none has been set.
+	/// </summary>
+	[System.Security.SecuritySafeCritical]
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfi(dhx* self)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		return (EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer)gCHandle.Target;
+	}
+
+	[System.Security.SecuritySafeCritical]
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfj(dhx* self)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		return (EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer)gCHandle.Target;
+	}
+
+	internal static unsafe void tgq()
+	{
+		_atexit_m((delegate*<void>)(&tgr));
+	}
+
+	internal static void tgs()
+	{
+		lme = lmk * 3.0;
+	}
+
+	internal static void tgt()
+	{
+		lmm = lmq * 3.0;
+	}
+
+	internal static void tgu()
+	{
+		lmh = lmq * 5.0;
+	}
+
+	internal static void tgv()
+	{
+		lmn = lmq * 7.0;
+	}
+
+	/// <summary>
+	/// Initialises an array header of 32-byte elements with an empty logical length. A buffer is
+	/// allocated only when the starting capacity is positive.
+	/// </summary>
+	internal static unsafe um* tgw(um* self, int initPhysicalLength, int initGrowLength)
+	{
+		*(int*)self = 0;
+		*(int*)((nint)self + 4) = initPhysicalLength;
+		*(int*)((nint)self + 8) = 0;
+		*(int*)((nint)self + 12) = initGrowLength;
+		if (initPhysicalLength > 0)
+		{
+			tha(self);
+		}
+		return self;
+	}
+
+	internal static unsafe void tgx(um* self)
+	{
+		thb(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+	}
+
+	/// <summary>
+	/// Elements are 32 bytes wide. No bounds check is made against either length.
+	/// </summary>
+	internal static unsafe ZcDbFullSubentPath* tgy(um* self, int index)
+	{
+		return (ZcDbFullSubentPath*)(index * 32 + *(int*)self);
+	}
+
+	internal static unsafe int tgz(um* self)
+	{
+		return *(int*)((nint)self + 8);
+	}
+
+	internal static unsafe void tij()
+	{
+		_atexit_m((delegate*<void>)(&tik));
+	}
+
+	/// <summary>
+	/// These reactor callbacks have empty bodies, so the matching notifications have no effect
+	/// here.
+	/// </summary>
+	internal static unsafe void tin(ZcGsReactor* self, ZcGsView* pView)
+	{
+	}
+
+	internal static unsafe void tio(ZcGsReactor* self, ZcGsView* pView)
+	{
+	}
+
+	internal static unsafe void tip(ZcGsReactor* self, ZcGsView* pView, int viewUpdateflags)
+	{
+	}
+
+	internal static unsafe void tiq(ZcGsReactor* self, ZcGsView* pView, int viewUpdateflags)
+	{
+	}
+
+	internal static unsafe void tir(ZcGsReactor* self, ZcGsClassFactory* pClassFactory)
+	{
+	}
+
+	internal static unsafe void tis(ZcGsReactor* self)
+	{
+	}
+
+	internal static unsafe void tit(ZcGsReactor* self, ZcGsView* pView, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool value)
+	{
+	}
+
+	internal static unsafe void tiu(ZcGsReactor* self, ZcGsView* pView, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool value)
+	{
+	}
+
+	internal static void tiw()
+	{
+		lnk = lnq * 3.0;
+	}
+
+	internal static void tix()
+	{
+		lns = lnw * 3.0;
+	}
+
+	internal static void tiy()
+	{
+		lnn = lnw * 5.0;
+	}
+
+	internal static void tiz()
+	{
+		lnt = lnw * 7.0;
+	}
+
+	/// <summary>
+	/// The int at offset 12 is a bit set of pending flags. This ORs one in.
+	/// </summary>
+	internal static unsafe void tjd(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	{
+		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) | flag;
+	}
+
+	/// <summary>
+	/// Clears the given bits. Returns true only when no flags remain set.
+	/// </summary>
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool tje(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	{
+		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) & ~flag;
+		return (byte)(*(int*)((nint)self + 12) == 0 ? 1 : 0) != 0;
+	}
+
+	/// <summary>
+	/// The managed Manager handle sits 4 bytes into the reactor. A notice is forwarded only while
+	/// that handle has a live target, so it is dropped after the Manager is cleared.
+	/// </summary>
+	internal static unsafe void tjf(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	{
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		{
+			System.IntPtr intPtr = new System.IntPtr((void*)pView);
+			tjn((dlq*)manager).viewWasNew(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+		}
+	}
+
+	internal static unsafe void tjg(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	{
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		{
+			System.IntPtr intPtr = new System.IntPtr((void*)pView);
+			tjn((dlq*)manager).ViewToDestroy(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+		}
+	}
+
+	/// <summary>
+	/// Forwarding needs no view, so the event carries EventArgs.Empty.
+	/// </summary>
+	internal static unsafe void tjh(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
+	{
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		{
+			tjn((dlq*)manager).GsToUnload(System.EventArgs.Empty);
+		}
+	}
+
+	internal static unsafe void tji(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
+	{
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		{
+			tjn((dlq*)manager).ConfWasModi(System.EventArgs.Empty);
+		}
+	}
+
+	/// <summary>
+	/// Same handle pattern as tff, but for a graphics Manager.
+	/// </summary>
+	[System.Diagnostics.DebuggerStepThrough]
+	[System.Security.SecuritySafeCritical]
+	internal static unsafe dlq* tjj(dlq* self)
+	{
+		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
+		*(int*)self = (int)intPtr.ToPointer();
+		return self;
+	}
+
+	[System.Security.SecurityCritical]
+	[System.Diagnostics.DebuggerStepThrough]
+	internal static unsafe void tjk(dlq* self)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		gCHandle.Free();
+		*(int*)self = 0;
+	}
+
+	[System.Security.SecurityCritical]
+	[System.Diagnostics.DebuggerStepThrough]
+	internal static unsafe dlq* tjl(dlq* self, EvnoTec.ZaldeLix.GraphicsSystem.Manager value)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		gCHandle.Target = value;
+		return self;
+	}
+
+	[System.Security.SecuritySafeCritical]
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjm(dlq* self)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		return (EvnoTec.ZaldeLix.GraphicsSystem.Manager)gCHandle.Target;
+	}
+
+	[System.Security.SecuritySafeCritical]
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjn(dlq* self)
+	{
+		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
+		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
+		return (EvnoTec.ZaldeLix.GraphicsSystem.Manager)gCHandle.Target;
+	}
+
+	internal static unsafe void tku()
+	{
+		_atexit_m((delegate*<void>)(&tkv));
+	}
+
+	internal static void tkw()
+	{
+		lpc = lpi * 3.0;
+	}
+
+	internal static void tkx()
+	{
+		lpk = lpo * 3.0;
+	}
+
+	internal static void tky()
+	{
+		lpf = lpo * 5.0;
+	}
+
+	internal static void tkz()
+	{
+		lpl = lpo * 7.0;
+	}
+
+	internal static unsafe void tmg()
+	{
+		_atexit_m((delegate*<void>)(&tmh));
+	}
+
+	internal static void tmi()
+	{
+		lqi = lqo * 3.0;
+	}
+
+	internal static void tmj()
+	{
+		lqq = lqu * 3.0;
+	}
+
+	internal static void tmk()
+	{
+		lql = lqu * 5.0;
+	}
+
+	internal static void tml()
+	{
+		lqr = lqu * 7.0;
+	}
+
+	internal static unsafe void tns()
+	{
+		_atexit_m((delegate*<void>)(&tnt));
+	}
+
+	internal static unsafe void* tnu(uint size)
+	{
+		return yec(size);
+	}
+
+	/// <summary>
+	/// Null is ignored, so callers may pass an unallocated pointer.
+	/// </summary>
+	internal static unsafe void tnv(void* p)
+	{
+		if (p != null)
+		{
+			yed(p);
+		}
+	}
+
+	internal static unsafe void zcutDelString(char** pString)
+	{
+		zcutDelBuffer((void**)pString);
+	}
+
+	internal static void tnw()
+	{
+		lro = lru * 3.0;
+	}
+
+	internal static void tnx()
+	{
+		lrw = lsa * 3.0;
+	}
+
+	internal static void tny()
+	{
+		lrr = lsa * 5.0;
+	}
+
+	internal static void tnz()
+	{
+		lrx = lsa * 7.0;
+	}
+
+	/// <summary>
+	/// Runs cleanup, then frees the object itself only when bit 0 of the flags is set. The pointer
+	/// is returned in either case.
+	/// </summary>
+	internal static unsafe void* toa(dqj* self, uint flags)
+	{
+		toc(self);
+		if ((flags & 1u) != 0u)
+		{
+			delete((void*)self);
+		}
+		return (void*)self;
+	}
+
+	/// <summary>
+	/// Initialises an array header of 8-byte entries. A buffer is allocated only when the starting
+	/// capacity is positive.
+	/// </summary>
+	internal static unsafe dqj* tob(dqj* self, int initPhysicalLength, int initGrowLength)
+	{
+		*(int*)self = 0;
+		*(int*)((nint)self + 4) = initPhysicalLength;
+		*(int*)((nint)self + 8) = 0;
+		*(int*)((nint)self + 12) = initGrowLength;
+		if (initPhysicalLength > 0)
+		{
+			tok(self);
+		}
+		return self;
+	}
+
+	internal static unsafe void toc(dqj* self)
+	{
+		tol(self, (ZcPlDSDEntry*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+	}
+
+	internal static unsafe drh* tod(drh* self, int initPhysicalLength, int initGrowLength)
+	{
+		*(int*)self = 0;
+		*(int*)((nint)self + 4) = initPhysicalLength;
+		*(int*)((nint)self + 8) = 0;
+		*(int*)((nint)self + 12) = initGrowLength;
+		if (initPhysicalLength > 0)
+		{
+			too(self);
+		}
+		return self;
+	}
+
+	internal static unsafe void toe(drh* self)
+	{
+		top(self, (char**)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+	}
+
+	/// <summary>
+	/// String-pointer elements are 4 bytes wide. No bounds check is made.
+	/// </summary>
+	internal static unsafe char** tof(drh* self, int index)
+	{
+		return (char**)(index * 4 + *(int*)self);
+	}
+
+	internal static unsafe char** tog(drh* self, int index)
+	{
+		return (char**)(index * 4 + *(int*)self);
+	}
+
+	/// <summary>
+	/// Appends at the current logical length and returns the new last index. For example, with 3
+	/// items this returns 3.
+	/// </summary>
+	internal static unsafe int toh(drh* self, char** value)
+	{
+		tom(self, *(int*)((nint)self + 8), value);
+		return *(int*)((nint)self + 8) - 1;
+	}
+
+	internal static unsafe int toi(drh* self)
+	{
+		return *(int*)((nint)self + 8);
+	}
+
+	/// <summary>
+	/// Same resize rules as tdl, for an array of 4-byte string pointers. Only the pointers are
+	/// copied; the strings they point to are not.
+	/// </summary>
+	internal static unsafe drh* ton(drh* self, int newLength)
+	{
+		uint count;
+		char** oldBuffer;
+		int physicalLength = *(int*)((nint)self + 4);
+		if (newLength != physicalLength && newLength >= 0)
+		{
+			oldBuffer = (char**)*(int*)self;
+			char** newBuffer;
+			uint capacity;
+			uint oldPhysicalLength = (uint)physicalLength;
+			*(int*)((nint)self + 4) = newLength;
+			*(int*)self = 0;
+			if (newLength < *(int*)((nint)self + 8))
+			{
+				*(int*)((nint)self + 8) = newLength;
+			}
+			if (newLength != 0 && too(self))
+			{
+				count = (uint)(*(int*)((nint)self + 8));
+				capacity = (uint)(*(int*)((nint)self + 4));
+				newBuffer = (char**)*(int*)self;
+				if (count > 0u)
+				{
+					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
+				}
+			}
+			top(self, oldBuffer, oldPhysicalLength);
+			return self;
+		}
+		return self;
+	}
+
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool too(drh* self)
+	{
+		void* buffer;
+		uint physicalLength = (uint)(*(int*)((nint)self + 4));
+		uint byteCount;
+		if (physicalLength <= 1073741823u)
+		{
+			byteCount = physicalLength << 2;
+		}
+		else
+		{
+			byteCount = uint.MaxValue;
+		}
+		buffer = ydc(byteCount);
+		*(int*)self = (int)buffer;
+		if (buffer == null)
+		{
+			*(int*)((nint)self + 4) = 0;
+			*(int*)((nint)self + 8) = 0;
+			return false;
+		}
+		return true;
+	}
+
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool top(drh* self, char** pBuf, uint nCount)
+	{
+		if (pBuf != null)
+		{
+			ycx((void*)pBuf);
+		}
+		return true;
+	}
+
+	internal static unsafe void tor(char** pDest, uint nBufLen, char** pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	{
+		if (nCount > 0u)
+		{
+			if (bSameBuffer)
+			{
+				memmove_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+			}
+			else
+			{
+				memcpy_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+			}
+		}
+	}
+
+	internal static unsafe void tpy()
+	{
+		_atexit_m((delegate*<void>)(&tpz));
+	}
+
+	internal static void tqa()
+	{
+		lsu = lta * 3.0;
+	}
+
+	internal static void tqb()
+	{
+		ltc = ltg * 3.0;
+	}
+
+	internal static void tqc()
+	{
+		lsx = ltg * 5.0;
+	}
+
+	internal static void tqd()
+	{
+		ltd = ltg * 7.0;
+	}
+
+	internal static unsafe void trk()
+	{
+		_atexit_m((delegate*<void>)(&trl));
+	}
+
+	internal static void trm()
+	{
+		lua = lug * 3.0;
+	}
+
+	internal static void trn()
+	{
+		lui = lum * 3.0;
+	}
+
+	internal static void tro()
+	{
+		lud = lum * 5.0;
+	}
+
+	internal static void trp()
+	{
+		luj = lum * 7.0;
+	}
+
+	/// <summary>
+	/// Same assignment rules as tde, but entries are copied one at a time with ygk in 8-byte steps.
+	/// </summary>
+	internal static unsafe dqj* trq(dqj* self, dqj* source)
+	{
+		if ((nint)self != (nint)source)
+		{
+			uint count;
+			ZcPlDSDEntry* destination, sourceEntry;
+			int length;
+			ZcPlDSDEntry* oldBuffer;
+			int physicalLength;
+			int sourceLength = *(int*)((nint)source + 8);
+			if (sourceLength <= 0)
+			{
+				*(int*)((nint)self + 8) = 0;
+			}
+			else
+			{
+				physicalLength = *(int*)((nint)self + 4);
+				if (physicalLength < sourceLength)
+				{
+					oldBuffer = (ZcPlDSDEntry*)*(int*)self;
+					if (oldBuffer != null)
+					{
+						tol(self, oldBuffer, (uint)physicalLength);
+						*(int*)self = 0;
+					}
+					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
+					if (!tok(self))
+					{
+						return self;
+					}
+				}
+				length = *(int*)((nint)source + 8);
+				*(int*)((nint)self + 8) = length;
+				count = (uint)length;
+				sourceEntry = (ZcPlDSDEntry*)*(int*)source;
+				destination = (ZcPlDSDEntry*)*(int*)self;
+				if (count != 0u)
+				{
+					do
+					{
+						count = count - 1u;
+						ygk(destination, sourceEntry);
+						destination = (ZcPlDSDEntry*)((nint)destination + 8);
+						sourceEntry = (ZcPlDSDEntry*)((nint)sourceEntry + 8);
+					}
+					while (count != 0u);
+				}
+			}
+		}
+		return self;
+	}
+
+	internal static unsafe int trr(dqj* self, ZcPlDSDEntry* value)
+	{
+		trs(self, *(int*)((nint)self + 8), value);
+		return *(int*)((nint)self + 8) - 1;
+	}
+
+	/// <summary>
+	/// Removes one entry by shifting later entries left with ygk. An empty array or an out-of-range
+	/// index leaves it unchanged. For example, length 5 with index 1 moves 3 entries and leaves
+	/// length 4.
+	/// </summary>
+	internal static unsafe dqj* trt(dqj* self, int index)
+	{
+		uint count;
+		int length = *(int*)((nint)self + 8);
+		if ((byte)(length == 0 ? 1 : 0) == 0)
+		{
+			ZcPlDSDEntry* destination, source;
+			int position, isValid;
+			if (index >= 0 && index < length)
+			{
+				isValid = 1;
+			}
+			else
+			{
+				isValid = 0;
+			}
+			if ((byte)isValid != 0)
+			{
+				// Removing the last entry needs no shifting; only the length drops.
+				if (index < length - 1)
+				{
+					count = (uint)(length - index - 1);
+					position = index * 8 + *(int*)self;
+					source = (ZcPlDSDEntry*)(position + 8);
+					destination = (ZcPlDSDEntry*)position;
+					if (count != 0u)
+					{
+						do
+						{
+							count = count - 1u;
+							ygk(destination, source);
+							destination = (ZcPlDSDEntry*)((nint)destination + 8);
+							source = (ZcPlDSDEntry*)((nint)source + 8);
+						}
+						while (count != 0u);
+					}
+				}
+				*(int*)((nint)self + 8) = *(int*)((nint)self + 8) + -1;
+				return self;
+			}
+		}
+		return self;
+	}
+
+	/// <summary>
+	/// Removes the inclusive range from startIndex to endIndex. The indices are not validated. If
+	/// the range reaches the last entry, the array is simply truncated to startIndex.
+	/// </summary>
+	internal static unsafe dqj* tru(dqj* self, int startIndex, int endIndex)
+	{
+		uint count;
+		ZcPlDSDEntry* destination, source;
+		int buffer;
+		int length = *(int*)((nint)self + 8);
+		if (endIndex >= length - 1)
+		{
+			*(int*)((nint)self + 8) = startIndex;
+			return self;
+		}
+		// For example, length 10 with range 2..4 removes 3 entries and moves entries 5..9 down to
+		// 2..6, leaving length 7.
+		int removedCount = endIndex - startIndex + 1;
+		count = (uint)(length - endIndex - 1);
+		buffer = *(int*)self;
+		source = (ZcPlDSDEntry*)(endIndex * 8 + buffer + 8);
+		destination = (ZcPlDSDEntry*)(startIndex * 8 + buffer);
+		if (count != 0u)
+		{
+			do
+			{
+				count = count - 1u;
+				ygk(destination, source);
+				destination = (ZcPlDSDEntry*)((nint)destination + 8);
+				source = (ZcPlDSDEntry*)((nint)source + 8);
+			}
+			while (count != 0u);
+		}
+		*(int*)((nint)self + 8) = *(int*)((nint)self + 8) - removedCount;
+		return self;
+	}
+
+	internal static unsafe int trv(dqj* self)
+	{
+		return *(int*)((nint)self + 8);
+	}
+
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool trw(dqj* self)
+	{
+		return (byte)(*(int*)((nint)self + 8) == 0 ? 1 : 0) != 0;
+	}
+
+	internal static unsafe ZcPlDSDEntry* trx(dqj* self)
+	{
+		return (ZcPlDSDEntry*)*(int*)self;
+	}
+
+	/// <summary>
+	/// Copies 8-byte entries forward one at a time with ygk.
+	/// </summary>
+	internal static unsafe void trz(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	{
+		if (nCount != 0u)
+		{
+			int offset = (int)((nint)pDest - (nint)pSource);
+			do
+			{
+				nCount = nCount - 1u;
+				ygk((ZcPlDSDEntry*)(offset + (nint)pSource), pSource);
+				pSource = (ZcPlDSDEntry*)((nint)pSource + 8);
+			}
+			while (nCount != 0u);
+		}
+	}
+
+	/// <summary>
+	/// Same resize rules as tdi, with 8-byte entries copied by ygk.
+	/// </summary>
+	internal static unsafe dqj* tsa(dqj* self, int newLength)
+	{
+		uint count;
+		ZcPlDSDEntry* destination, source, oldBuffer;
+		int physicalLength = *(int*)((nint)self + 4);
+		if (newLength != physicalLength && newLength >= 0)
+		{
+			oldBuffer = (ZcPlDSDEntry*)*(int*)self;
+			uint oldPhysicalLength = (uint)physicalLength;
+			*(int*)((nint)self + 4) = newLength;
+			*(int*)self = 0;
+			if (newLength < *(int*)((nint)self + 8))
+			{
+				*(int*)((nint)self + 8) = newLength;
+			}
+			if (newLength != 0 && tok(self))
+			{
+				count = (uint)(*(int*)((nint)self + 8));
+				source = oldBuffer;
+				destination = (ZcPlDSDEntry*)*(int*)self;
+				if (count != 0u)
+				{
+					do
+					{
+						count = count - 1u;
+						ygk(destination, source);
+						destination = (ZcPlDSDEntry*)((nint)destination + 8);
+						source = (ZcPlDSDEntry*)((nint)source + 8);
+					}
+					while (count != 0u);
+				}
+			}
+			tol(self, oldBuffer, oldPhysicalLength);
+			return self;
+		}
+		return self;
+	}
+
+	/// <summary>
+	/// An index is valid only in the range 0 to the logical length minus 1; capacity is not
+	/// considered.
+	/// </summary>
+	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
+	internal static unsafe bool tsb(dqj* self, int index)
+	{
+		int isValid;
+		if (index >= 0 && index < *(int*)((nint)self + 8))
+		{
+			isValid = 1;
+		}
+		else
+		{
+			isValid = 0;
+		}
+		return (byte)isValid != 0;
+	}
+
+	internal static unsafe void tti()
+	{
+		_atexit_m((delegate*<void>)(&ttj));
+	}
+
+	internal static void ttk()
+	{
+		lvg = lvm * 3.0;
+	}
+
+	internal static void ttl()
+	{
+		lvo = lvs * 3.0;
+	}
+
+	internal static void ttm()
+	{
+		lvj = lvs * 5.0;
+	}
+
+	internal static void ttn()
+	{
+		lvp = lvs * 7.0;
+	}
+
+	internal static unsafe void tuu()
+	{
+		_atexit_m((delegate*<void>)(&tuv));
+	}
+
+	internal static void tuw()
+	{
+		lwm = lws * 3.0;
+	}
+
+	internal static void tux()
+	{
+		lwu = lwy * 3.0;
+	}
+
+	internal static void tuy()
+	{
+		lwp = lwy * 5.0;
+	}
+
+	internal static void tuz()
+	{
+		lwv = lwy * 7.0;
+	}
+
+	internal static unsafe void twg()
+	{
+		_atexit_m((delegate*<void>)(&twh));
+	}
+
+	internal static void twi()
+	{
+		lxs = lxy * 3.0;
+	}
+
+	internal static void twj()
+	{
+		lya = lye * 3.0;
+	}
+
+	internal static void twk()
+	{
+		lxv = lye * 5.0;
+	}
+
+	internal static void twl()
+	{
+		lyb = lye * 7.0;
+	}
+
+	/// <summary>
+	/// Copies only the field at offset 4. The rest of self is left as is.
+	/// </summary>
+	[System.Runtime.CompilerServices.SpecialName]
+	internal static unsafe ZcPlObject* twm(ZcPlObject* self, ZcPlObject* other)
+	{
+		*(int*)((nint)self + 4) = *(int*)((nint)other + 4);
+		return self;
+	}
+
+	[System.Runtime.CompilerServices.SpecialName]
+	internal static unsafe ZcRxObject* twn(ZcRxObject* self, ZcRxObject* other)
+	{
+		return self;
+	}
+
+	internal static unsafe void txu()
+	{
+		_atexit_m((delegate*<void>)(&txv));
+	}
+
+	internal static void txw()
+	{
+		lyz = lzf * 3.0;
+	}
+
+	internal static void txx()
+	{
+		lzh = lzl * 3.0;
+	}
+
+	internal static void txy()
+	{
+		lzc = lzl * 5.0;
+	}
+
+	internal static void txz()
+	{
+		lzi = lzl * 7.0;
+	}
+
+	internal static unsafe void tzi()
+	{
+		_atexit_m((delegate*<void>)(&tzj));
+	}
+
+	internal static unsafe string WcharToString(char* value)
+	{
+		return new string(value);
+	}
+
+	internal static void tzk()
+	{
+		mao = mav * 3.0;
+	}
+
+	internal static void tzl()
+	{
+		max = mbb * 3.0;
+	}
+
+	internal static void tzm()
+	{
+		mar = mbb * 5.0;
+	}
+
+	internal static void tzn()
+	{
+		may = mbb * 7.0;
+	}
+
+	internal static unsafe void uau()
+	{
+		_atexit_m((delegate*<void>)(&uav));
+	}
+
+	internal static void uaw()
+	{
+		mbv = mcb * 3.0;
+	}
+
+	internal static void uax()
+	{
+		mcd = mch * 3.0;
+	}
+
+	internal static void uay()
+	{
+		mby = mch * 5.0;
+	}
+
+	internal static void uaz()
+	{
+		mce = mch * 7.0;
+	}
+
+	[System.Runtime.CompilerServices.SpecialName]
+	internal static unsafe ZcPlPlotEngine* uba(ZcPlPlotEngine* self, ZcPlPlotEngine* other)
+	{
+		return self;
+	}
+
+	internal static unsafe void uch()
+	{
+		_atexit_m((delegate*<void>)(&uci));
+	}
+
+	internal static void ucj()
+	{
+		mdb = mdh * 3.0;
+	}
+
+	internal static void uck()
+	{
+		mdj = mdn * 3.0;
+	}
+
+	internal static void ucl()
+	{
+		mde = mdn * 5.0;
+	}
+
+	internal static void ucm()
+	{
+		mdk = mdn * 7.0;
+	}
+
+	internal static unsafe void udt()
+	{
+		_atexit_m((delegate*<void>)(&udu));
+	}
+
+	internal static void udv()
+	{
+		mej = mep * 3.0;
+	}
+
+	internal static void udw()
+	{
+		mer = mev * 3.0;
+	}
+
+	internal static void udx()
+	{
+		mem = mev * 5.0;
+	}
+
+	internal static void udy()
+	{
+		mes = mev * 7.0;
+	}
+
+	internal static unsafe void ufh()
+	{
+		_atexit_m((delegate*<void>)(&ufi));
+	}
+
+	internal static void ufj()
+	{
+		mft = mga * 3.0;
+	}
+
+	internal static void ufk()
+	{
+		mgc = mgg * 3.0;
+	}
+
+	internal static void ufl()
+	{
+		mfx = mgg * 5.0;
+	}
+
+	internal static void ufm()
+	{
+		mgd = mgg * 7.0;
+	}
+
+	internal static unsafe void ugv()
+	{
+		_atexit_m((delegate*<void>)(&ugw));
+	}
+
+	internal static void ugx()
+	{
+		mhg = mhm * 3.0;
+	}
+
+	internal static void ugy()
+	{
+		mho = mhs * 3.0;
+	}
+
+	internal static void ugz()
+	{
+		mhj = mhs * 5.0;
+	}
+
+	internal static void uha()
+	{
+		mhp = mhs * 7.0;
+	}
+
+	internal static unsafe void uih()
+	{
+		_atexit_m((delegate*<void>)(&uii));
+	}
+
+	internal static void uij()
+	{
+		mio = miu * 3.0;
+	}
+
+	internal static void uik()
+	{
+		miw = mja * 3.0;
+	}
+
+	internal static void uil()
+	{
+		mir = mja * 5.0;
+	}
+
+	internal static void uim()
+	{
+		mix = mja * 7.0;
+	}
+
+	internal static unsafe void ujv()
+	{
+		_atexit_m((delegate*<void>)(&ujw));
+	}
+
+	internal static void ujx()
+	{
+		mjy = mke * 3.0;
+	}
+
+	internal static void ujy()
+	{
+		mkg = mkk * 3.0;
+	}
+
+	internal static void ujz()
+	{
+		mkb = mkk * 5.0;
+	}
+
+	internal static void uka()
+	{
+		mkh = mkk * 7.0;
+	}
+
+	internal static unsafe void ulh()
+	{
+		_atexit_m((delegate*<void>)(&uli));
+	}
+
+	internal static void ulj()
+	{
+		mle = mlk * 3.0;
+	}
+
+	internal static void ulk()
+	{
+		mlm = mlq * 3.0;
+	}
+}

@@ -1,0 +1,1361 @@
+using System;
+using System.Diagnostics;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using System.Security;
+using std;
+using EvnoTec.ZaldeLix.Publishing;
+
+internal partial class Module1
+{
+    [SpecialName]
+    internal static unsafe fep* uyc(fep* a, fep* b)
+    {
+        *(int*)a = 0;
+        *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
+        *(int*)((nint)a + 8) = *(int*)((nint)b + 8);
+        *(int*)((nint)a + 12) = *(int*)((nint)b + 12);
+        // A source with no logical elements yields a copy with no capacity, so no buffer is
+        // allocated for an empty array.
+        if (*(int*)((nint)a + 8) <= 0)
+        {
+            *(int*)((nint)a + 4) = 0;
+        }
+        // The elements are copied only if allocation succeeded. When uyr fails it has zeroed
+        // capacity and count, so the copy becomes an empty array instead of one pointing at
+        // nothing.
+        if (*(int*)((nint)a + 4) > 0 && uyr(a))
+        {
+            uint e = (uint)(*(int*)((nint)a + 8));
+            int* h;
+            uint l;
+            int* n = (int*)*(int*)b;
+            l = (uint)(*(int*)((nint)a + 4));
+            h = (int*)*(int*)a;
+            if (e > 0u)
+            {
+                // The buffer bound is the new capacity in bytes (capacity*4) and the amount copied
+                // is count*4; count never exceeds capacity here, so memcpy_s stays within bounds.
+                memcpy_s((void*)h, l << 2, (void*)n, e << 2);
+            }
+        }
+        return a;
+    }
+
+    /// <summary>
+    /// Layout used throughout: offset 0 buffer pointer, 4 physical capacity, 8 logical count, 12
+    /// grow length. The count always starts at zero, whatever the initial capacity.
+    /// </summary>
+    internal static unsafe fep* uyc(fep* a, int initPhysicalLength, int initGrowLength)
+    {
+        *(int*)a = 0;
+        *(int*)((nint)a + 4) = initPhysicalLength;
+        *(int*)((nint)a + 8) = 0;
+        *(int*)((nint)a + 12) = initGrowLength;
+        // With zero capacity no buffer is requested and the pointer stays null.
+        if (initPhysicalLength > 0)
+        {
+            uyr(a);
+        }
+        return a;
+    }
+
+    internal static unsafe void uyd(fep* a)
+    {
+        // Frees the buffer; uys ignores a null pointer, so an array that never allocated is also
+        // released without error.
+        uys(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+    }
+
+    internal static unsafe fep* uye(fep* a, fep* b)
+    {
+        // Assigning an array to itself is a no-op. Without this check the buffer would be freed
+        // and then read as the copy source.
+        if ((nint)a != (nint)b)
+        {
+            uint e;
+            int h;
+            uint l;
+            int n;
+            int o = *(int*)((nint)b + 8);
+            if (o <= 0)
+            {
+                *(int*)((nint)a + 8) = 0;
+            }
+            else
+            {
+                n = *(int*)((nint)a + 4);
+                // The existing buffer is reused when it already holds enough; it is reallocated
+                // only when its capacity is below the source count. For example, a capacity of 4
+                // receiving 6 items is replaced by a buffer of exactly 6.
+                if (n < o)
+                {
+                    l = (uint)(*(int*)a);
+                    if (l != 0u)
+                    {
+                        uys(a, (int*)l, (uint)n);
+                        *(int*)a = 0;
+                    }
+                    *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
+                    // If allocation fails, uyr has already reset capacity and count to zero, so
+                    // the target is left empty and valid.
+                    if (!uyr(a))
+                    {
+                        return a;
+                    }
+                }
+                h = *(int*)((nint)b + 8);
+                *(int*)((nint)a + 8) = h;
+                e = (uint)h;
+                int* p;
+                uint r;
+                int* s = (int*)*(int*)b;
+                r = (uint)(*(int*)((nint)a + 4));
+                p = (int*)*(int*)a;
+                if (e > 0u)
+                {
+                    memcpy_s((void*)p, r << 2, (void*)s, e << 2);
+                }
+            }
+        }
+        return a;
+    }
+
+    internal static unsafe int* uyf(fep* a, int b)
+    {
+        // No bounds check. The caller must keep b within 0..count-1, or the returned pointer lands
+        // outside the elements.
+        return (int*)(b * 4 + *(int*)a);
+    }
+
+    internal static unsafe int uyg(fep* a, int* value)
+    {
+        uyq(a, *(int*)((nint)a + 8), value);
+        // Returns the index of the element just stored. This assumes uyq raised the count by one.
+        return *(int*)((nint)a + 8) - 1;
+    }
+
+    internal static unsafe int uyh(fep* a)
+    {
+        return *(int*)((nint)a + 8);
+    }
+
+    internal static unsafe feq* uyi(feq* a, int initPhysicalLength, int initGrowLength)
+    {
+        *(int*)a = 0;
+        *(int*)((nint)a + 4) = initPhysicalLength;
+        *(int*)((nint)a + 8) = 0;
+        *(int*)((nint)a + 12) = initGrowLength;
+        if (initPhysicalLength > 0)
+        {
+            uyv(a);
+        }
+        return a;
+    }
+
+    internal static unsafe void uyj(feq* a)
+    {
+        uyw(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+    }
+
+    internal static unsafe Zc3dDwfNavTreeNode** uyk(feq* a, int b)
+    {
+        return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
+    }
+
+    internal static unsafe Zc3dDwfNavTreeNode** yok(feq* a, int b)
+    {
+        return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
+    }
+
+    internal static unsafe int uyl(feq* a, Zc3dDwfNavTreeNode** value)
+    {
+        uyt(a, *(int*)((nint)a + 8), value);
+        return *(int*)((nint)a + 8) - 1;
+    }
+
+    internal static unsafe feq* uym(feq* a, int index)
+    {
+        int b = *(int*)((nint)a + 8);
+        // Removing from an empty array, or at an index outside 0..count-1, leaves the array
+        // unchanged and silently returns it.
+        if ((byte)(b == 0 ? 1 : 0) == 0)
+        {
+            int e;
+            uint h;
+            int l;
+            if (index >= 0 && index < b)
+            {
+                l = 1;
+            }
+            else
+            {
+                l = 0;
+            }
+            if ((byte)l != 0)
+            {
+                if (index < b - 1)
+                {
+                    // The elements after index shift down by one slot. For example, with count 5
+                    // and index 1, h is 3, so elements 2..4 move to 1..3.
+                    h = (uint)(b - index - 1);
+                    e = index * 4 + *(int*)a;
+                    Zc3dDwfNavTreeNode** n;
+                    uint o;
+                    Zc3dDwfNavTreeNode** p = (Zc3dDwfNavTreeNode**)(e+4);
+                    // The destination bound is the capacity remaining from index onward, in
+                    // elements, so memmove_s cannot write past the buffer.
+                    o = (uint)(*(int*)((nint)a + 4) - index);
+                    n = (Zc3dDwfNavTreeNode**)e;
+                    if (h > 0u)
+                    {
+                        memmove_s((void*)n, o << 2, (void*)p, h << 2);
+                    }
+                }
+                *(int*)((nint)a + 8) = *(int*)((nint)a + 8) + -1;
+                return a;
+            }
+        }
+        return a;
+    }
+
+    internal static unsafe int uyn(feq* a)
+    {
+        return *(int*)((nint)a + 8);
+    }
+
+    internal static unsafe void uyo(int* pDest, uint nBufLen, int* pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        if (nCount > 0u)
+        {
+            if (bSameBuffer)
+            {
+                // Overlapping source and destination within one buffer need memmove_s; memcpy_s
+                // gives no guarantee when the ranges overlap.
+                memmove_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+            }
+            else
+            {
+                memcpy_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+            }
+        }
+    }
+
+    internal static unsafe void uyp(Zc3dDwfNavTreeNode** pDest, uint nBufLen, Zc3dDwfNavTreeNode** pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    {
+        if (nCount > 0u)
+        {
+            if (bSameBuffer)
+            {
+                memmove_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+            }
+            else
+            {
+                // Distinct buffers use memcpy_s; the same-buffer case uses memmove_s because
+                // overlapping ranges need a copy that tolerates overlap.
+                memcpy_s((void*)pDest, nBufLen << 2, (void*)pSource, nCount << 2);
+            }
+        }
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uyr(fep* a)
+    {
+        void* b;
+        uint e = (uint)(*(int*)((nint)a + 4));
+        uint h;
+        // 1073741823 is the largest element count whose byte size, times 4, fits in a uint.
+        // Anything larger asks for uint.MaxValue bytes so the request overflows to a failing size
+        // instead of wrapping to a small one.
+        if (e <= 1073741823u)
+        {
+            h = e << 2;
+        }
+        else
+        {
+            h = uint.MaxValue;
+        }
+        b = ydc((uint)h);
+        *(int*)a = (int)b;
+        // On allocation failure the array is reset to empty, so later code never sees a capacity
+        // without a buffer.
+        if (b == null)
+        {
+            *(int*)((nint)a + 4) = 0;
+            *(int*)((nint)a + 8) = 0;
+            return false;
+        }
+        return true;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uys(fep* a, int* pBuf, uint nCount)
+    {
+        if (pBuf != null)
+        {
+            ycx((void*)pBuf);
+        }
+        return true;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uyu(feq* a)
+    {
+        return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uyv(feq* a)
+    {
+        void* b;
+        uint e = (uint)(*(int*)((nint)a + 4));
+        uint h;
+        // The same overflow clamp as uyr: a count whose size times 4 would exceed a uint requests
+        // uint.MaxValue bytes.
+        if (e <= 1073741823u)
+        {
+            h = e << 2;
+        }
+        else
+        {
+            h = uint.MaxValue;
+        }
+        b = ydc((uint)h);
+        *(int*)a = (int)b;
+        if (b == null)
+        {
+            *(int*)((nint)a + 4) = 0;
+            *(int*)((nint)a + 8) = 0;
+            return false;
+        }
+        return true;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uyw(feq* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
+    {
+        if (pBuf != null)
+        {
+            ycx((void*)pBuf);
+        }
+        return true;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool uyx(feq* a, int b)
+    {
+        int e;
+        // True only for 0 <= b < count.
+        if (b >= 0 && b < *(int*)((nint)a + 8))
+        {
+            e = 1;
+        }
+        else
+        {
+            e = 0;
+        }
+        return (byte)e != 0;
+    }
+
+    internal static unsafe fep* uyy(fep* a, int b)
+    {
+        uint e;
+        int* h;
+        int l = *(int*)((nint)a + 4);
+        // A negative size, or one equal to the current capacity, changes nothing.
+        if (b != l && b >= 0)
+        {
+            h = (int*)*(int*)a;
+            int* n;
+            uint o;
+            uint p = (uint)l;
+            *(int*)((nint)a + 4) = b;
+            *(int*)a = 0;
+            // Shrinking below the count truncates the logical length, so the copy below never
+            // reads past the new capacity.
+            if (b < *(int*)((nint)a + 8))
+            {
+                *(int*)((nint)a + 8) = b;
+            }
+            // With a new size of zero, or if allocation fails, no elements are copied. The old
+            // buffer is still freed below in either case, so any data in it is lost.
+            if (b != 0 && uyr(a))
+            {
+                e = (uint)(*(int*)((nint)a + 8));
+                o = (uint)(*(int*)((nint)a + 4));
+                n = (int*)*(int*)a;
+                if (e > 0u)
+                {
+                    memcpy_s((void*)n, o << 2, (void*)h, e << 2);
+                }
+            }
+            // The old buffer is released only after its contents have been copied into the new
+            // one.
+            uys(a, h, p);
+            return a;
+        }
+        return a;
+    }
+
+    internal static unsafe feq* uyz(feq* a, int b)
+    {
+        uint e;
+        Zc3dDwfNavTreeNode** h;
+        int l = *(int*)((nint)a + 4);
+        if (b != l && b >= 0)
+        {
+            h = (Zc3dDwfNavTreeNode**)*(int*)a;
+            Zc3dDwfNavTreeNode** n;
+            uint o;
+            uint p = (uint)l;
+            *(int*)((nint)a + 4) = b;
+            *(int*)a = 0;
+            if (b < *(int*)((nint)a + 8))
+            {
+                *(int*)((nint)a + 8) = b;
+            }
+            // Same as uyy: the elements are copied only into a successfully allocated non-empty
+            // buffer, and the old buffer is freed afterwards regardless.
+            if (b != 0 && uyv(a))
+            {
+                e = (uint)(*(int*)((nint)a + 8));
+                o = (uint)(*(int*)((nint)a + 4));
+                n = (Zc3dDwfNavTreeNode**)*(int*)a;
+                if (e > 0u)
+                {
+                    memcpy_s((void*)n, o << 2, (void*)h, e << 2);
+                }
+            }
+            uyw(a, h, p);
+            return a;
+        }
+        return a;
+    }
+
+    internal static unsafe void vag()
+    {
+        // Registers vah to run at process or domain exit.
+        _atexit_m((delegate*<void>)(&vah));
+    }
+
+    internal static void vai()
+    {
+        mut = muz * 3.0;
+    }
+
+    internal static void vaj()
+    {
+        mvb = mvf * 3.0;
+    }
+
+    internal static void vak()
+    {
+        muw = mvf * 5.0;
+    }
+
+    internal static void vam()
+    {
+        mvc = mvf * 7.0;
+    }
+
+    [SpecialName]
+    internal static unsafe feq* uyi(feq* a, feq* b)
+    {
+        *(int*)a = 0;
+        *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
+        *(int*)((nint)a + 8) = *(int*)((nint)b + 8);
+        *(int*)((nint)a + 12) = *(int*)((nint)b + 12);
+        if (*(int*)((nint)a + 8) <= 0)
+        {
+            *(int*)((nint)a + 4) = 0;
+        }
+        if (*(int*)((nint)a + 4) > 0 && uyv(a))
+        {
+            uint e = (uint)(*(int*)((nint)a + 8));
+            Zc3dDwfNavTreeNode** h;
+            uint l;
+            Zc3dDwfNavTreeNode** n = (Zc3dDwfNavTreeNode**)*(int*)b;
+            l = (uint)(*(int*)((nint)a + 4));
+            h = (Zc3dDwfNavTreeNode**)*(int*)a;
+            if (e > 0u)
+            {
+                memcpy_s((void*)h, l << 2, (void*)n, e << 2);
+            }
+        }
+        return a;
+    }
+
+    internal static unsafe void vbu()
+    {
+        _atexit_m((delegate*<void>)(&vbv));
+    }
+
+    internal static void vbw()
+    {
+        mvz = mwf * 3.0;
+    }
+
+    internal static void vbx()
+    {
+        mwh = mwl * 3.0;
+    }
+
+    internal static void vby()
+    {
+        mwc = mwl * 5.0;
+    }
+
+    internal static void vbz()
+    {
+        mwi = mwl * 7.0;
+    }
+
+    internal static unsafe void vdg()
+    {
+        _atexit_m((delegate*<void>)(&vdh));
+    }
+
+    internal static void vdi()
+    {
+        mxf = mxl * 3.0;
+    }
+
+    internal static void vdj()
+    {
+        mxn = mxr * 3.0;
+    }
+
+    internal static void vdk()
+    {
+        mxi = mxr * 5.0;
+    }
+
+    internal static void vdl()
+    {
+        mxo = mxr * 7.0;
+    }
+
+    internal static unsafe void vet()
+    {
+        _atexit_m((delegate*<void>)(&veu));
+    }
+
+    internal static void vev()
+    {
+        myl = myr * 3.0;
+    }
+
+    internal static void vew()
+    {
+        myt = myx * 3.0;
+    }
+
+    internal static void vex()
+    {
+        myo = myx * 5.0;
+    }
+
+    internal static void vey()
+    {
+        myu = myx * 7.0;
+    }
+
+    internal static unsafe void vgf()
+    {
+        _atexit_m((delegate*<void>)(&vgg));
+    }
+
+    internal static void vgh()
+    {
+        mzr = mzx * 3.0;
+    }
+
+    internal static void vgi()
+    {
+        mzz = nad * 3.0;
+    }
+
+    internal static void vgj()
+    {
+        mzu = nad * 5.0;
+    }
+
+    internal static void vgk()
+    {
+        naa = nad * 7.0;
+    }
+
+    internal static unsafe void vhr()
+    {
+        _atexit_m((delegate*<void>)(&vhs));
+    }
+
+    internal static void vht()
+    {
+        nax = nbd * 3.0;
+    }
+
+    internal static void vhu()
+    {
+        nbf = nbj * 3.0;
+    }
+
+    internal static void vhv()
+    {
+        nba = nbj * 5.0;
+    }
+
+    internal static void vhw()
+    {
+        nbg = nbj * 7.0;
+    }
+
+    internal static unsafe void vjd()
+    {
+        _atexit_m((delegate*<void>)(&vje));
+    }
+
+    internal static void vjf()
+    {
+        ncd = ncj * 3.0;
+    }
+
+    internal static void vjg()
+    {
+        ncl = ncp * 3.0;
+    }
+
+    internal static void vjh()
+    {
+        ncg = ncp * 5.0;
+    }
+
+    internal static void vji()
+    {
+        ncm = ncp * 7.0;
+    }
+
+    internal static unsafe void vkp()
+    {
+        _atexit_m((delegate*<void>)(&vkq));
+    }
+
+    /// <summary>
+    /// The stored length excludes the terminator. An empty or null string leaves the object
+    /// untouched, so no buffer is allocated.
+    /// </summary>
+    internal static unsafe void plr(ZcDMMWideString* a, char* pwsz)
+    {
+        if (pwsz != null)
+        {
+            uint b;
+            char* e = pwsz;
+            if (*(short*)pwsz != 0)
+            {
+                do
+                {
+                    e = (char*)((nint)e + 2);
+                }
+                while (*(short*)e != 0);
+            }
+            b = (uint)(int)((nint)e - (nint)pwsz >> 1);
+            if (b > 0u)
+            {
+                *(int*)((nint)a + 8) = (int)b;
+                void* h;
+                uint l = b + 1u;
+                uint n;
+                // b+1 includes the terminator. For example, "abc" gives b=3 and allocates 8 bytes;
+                // the clamp prevents a wrapped, undersized allocation.
+                if (l <= 2147483647u)
+                {
+                    n = l << 1;
+                }
+                else
+                {
+                    n = uint.MaxValue;
+                }
+                h = ydc((uint)n);
+                *(int*)((nint)a + 4) = (int)h;
+                // Copies (b*2)+2 bytes, which includes the terminating zero character.
+                memmove(h, pwsz, (b << 1) + 2);
+            }
+        }
+    }
+
+    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a)
+    {
+        *(int*)a = 0;
+        *(int*)((nint)a + 4) = 0;
+        return a;
+    }
+
+    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a, int number, char* name)
+    {
+        *(int*)a = number;
+        // A null name stores a null pointer, not an empty string, so callers of vkt must handle
+        // null.
+        if (0 != (nint)name)
+        {
+            char* b = name;
+            if (*(short*)name != 0)
+            {
+                do
+                {
+                    b = (char*)((nint)b + 2);
+                }
+                while (*(short*)b != 0);
+            }
+            // e counts characters including the terminator, which is the length wcscpy_s needs.
+            // For example, "ab" gives e=3 and 6 bytes.
+            uint e = (uint)(int)(((nint)b - (nint)name >> 1) + 1);
+            uint l;
+            if (e <= 2147483647u)
+            {
+                l = e << 1;
+            }
+            else
+            {
+                l = uint.MaxValue;
+            }
+            void* h = ydc((uint)l);
+            *(int*)((nint)a + 4) = (int)h;
+            wcscpy_s((char*)h, e, name);
+        }
+        else
+        {
+            *(int*)((nint)a + 4) = 0;
+        }
+        return a;
+    }
+
+    internal static unsafe void vkr(ZcDMMNode* a)
+    {
+        // Frees the name only when one was allocated. The pointer is not cleared, so the node must
+        // not be freed twice.
+        uint b = (uint)(*(int*)((nint)a + 4));
+        if (0u != b)
+        {
+            ycx((void*)b);
+        }
+    }
+
+    internal static unsafe int vks(ZcDMMNode* a)
+    {
+        return *(int*)a;
+    }
+
+    internal static unsafe char* vkt(ZcDMMNode* a)
+    {
+        return (char*)*(int*)((nint)a + 4);
+    }
+
+    internal static unsafe void vkv(ZcDMMEPlotProperties* a, ZcDMMEPlotProperty* property)
+    {
+        // Null properties are ignored and never appended.
+        if (0 != (nint)property)
+        {
+            pso((ke*)a, *(int*)((nint)a + 8), property);
+        }
+    }
+
+    internal static void vkw()
+    {
+        ndj = ndp * 3.0;
+    }
+
+    internal static void vkx()
+    {
+        ndr = ndv * 3.0;
+    }
+
+    internal static void vky()
+    {
+        ndm = ndv * 5.0;
+    }
+
+    internal static void vkz()
+    {
+        nds = ndv * 7.0;
+    }
+
+    internal static unsafe gj* vla(gj* a, gj* b)
+    {
+        // Self-assignment guard, the same as uye, so the source buffer is not freed before it is
+        // read.
+        if ((nint)a != (nint)b)
+        {
+            uint e;
+            int h;
+            uint l;
+            int n;
+            int o = *(int*)((nint)b + 8);
+            if (o <= 0)
+            {
+                *(int*)((nint)a + 8) = 0;
+            }
+            else
+            {
+                n = *(int*)((nint)a + 4);
+                if (n < o)
+                {
+                    l = (uint)(*(int*)a);
+                    if (l != 0u)
+                    {
+                        psm(a, (ZcDbObjectId*)l, (uint)n);
+                        *(int*)a = 0;
+                    }
+                    *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
+                    if (!psl(a))
+                    {
+                        return a;
+                    }
+                }
+                h = *(int*)((nint)b + 8);
+                *(int*)((nint)a + 8) = h;
+                e = (uint)h;
+                ZcDbObjectId* p;
+                uint r;
+                ZcDbObjectId* s = (ZcDbObjectId*)*(int*)b;
+                r = (uint)(*(int*)((nint)a + 4));
+                p = (ZcDbObjectId*)*(int*)a;
+                if (e > 0u)
+                {
+                    memcpy_s((void*)p, r << 2, (void*)s, e << 2);
+                }
+            }
+        }
+        return a;
+    }
+
+    internal static unsafe void vmh()
+    {
+        _atexit_m((delegate*<void>)(&vmi));
+    }
+
+    internal static unsafe void vmm(ZcPublishReactor* a, ZcPublishBeforeJobInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmn(ZcPublishReactor* a, ZcPublishBeginJobInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmo(ZcPublishReactor* a, ZcPublishSheetInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmp(ZcPublishReactor* a, ZcPublishAggregationInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmq(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmr(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vms(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmt(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmx(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmy(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vmz(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vna(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vne(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vnf(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vng(ZcPublishUIReactor* a, char* lpszRegRoot, [MarshalAs(UnmanagedType.U1)] bool bIsReadRegistry)
+    {
+    }
+
+    internal static unsafe void vnh(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
+    {
+    }
+
+    internal static unsafe void vni(ZcPublishUIReactor* a, char* lpszRegRoot, [MarshalAs(UnmanagedType.U1)] bool bIsReadRegistry)
+    {
+    }
+
+    internal static void vnj()
+    {
+        ner = nez * 3.0;
+    }
+
+    internal static void vnk()
+    {
+        nfb = nff * 3.0;
+    }
+
+    internal static void vnl()
+    {
+        nev = nff * 5.0;
+    }
+
+    internal static void vnm()
+    {
+        nfc = nff * 7.0;
+    }
+
+    internal static unsafe void vnq(MgDwfMetadataManagerReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool vnr(MgDwfMetadataManagerReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
+        // Clears the given flag bits and returns true once no flags remain set.
+        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+    }
+
+    internal static unsafe void vnz(MgPublishReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool voa(MgPublishReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
+        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+    }
+
+    internal static unsafe void vom(MgPublishUIReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool von(MgPublishUIReactor* a, int flag)
+    {
+        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
+        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+    }
+
+    [SecuritySafeCritical]
+    [DebuggerStepThrough]
+    internal static unsafe fvk* vop(fvk* a)
+    {
+        // Allocates a normal GCHandle with no target. voq must free it, or the handle leaks.
+        IntPtr b = (IntPtr)GCHandle.Alloc(null);
+        *(int*)a = (int)b.ToPointer();
+        return (fvk*)a;
+    }
+
+    [DebuggerStepThrough]
+    [SecurityCritical]
+    internal static unsafe void voq(fvk* a)
+    {
+        IntPtr b = new IntPtr(*(int*)a);
+        GCHandle e = (GCHandle)b;
+        // The stored handle is zeroed after Free so that its stale value is not reused.
+        e.Free();
+        *(int*)a = 0;
+    }
+
+    [DebuggerStepThrough]
+    [SecurityCritical]
+    internal static unsafe fvk* vor(fvk* a, Publisher t)
+    {
+        IntPtr b = new IntPtr(*(int*)a);
+        GCHandle e = (GCHandle)b;
+        // Replaces the object the handle keeps alive; the handle itself stays the same.
+        e.Target = t;
+        return (fvk*)a;
+    }
+
+    [SecuritySafeCritical]
+    internal static unsafe Publisher vos(fvk* a)
+    {
+        IntPtr b = new IntPtr(*(int*)a);
+        GCHandle e = (GCHandle)b;
+        return (Publisher)e.Target;
+    }
+
+    internal static unsafe void vpz()
+    {
+        _atexit_m((delegate*<void>)(&vqa));
+    }
+
+    internal static void vqb()
+    {
+        nhg = nhm * 3.0;
+    }
+
+    internal static void vqc()
+    {
+        nho = nhs * 3.0;
+    }
+
+    internal static void vqd()
+    {
+        nhj = nhs * 5.0;
+    }
+
+    internal static void vqe()
+    {
+        nhp = nhs * 7.0;
+    }
+
+    internal static unsafe void vrl()
+    {
+        _atexit_m((delegate*<void>)(&vrm));
+    }
+
+    internal static void vrn()
+    {
+        nim = nis * 3.0;
+    }
+
+    internal static void vro()
+    {
+        niu = niy * 3.0;
+    }
+
+    internal static void vrp()
+    {
+        nip = niy * 5.0;
+    }
+
+    internal static void vrq()
+    {
+        niv = niy * 7.0;
+    }
+
+    internal static unsafe void vsx()
+    {
+        _atexit_m((delegate*<void>)(&vsy));
+    }
+
+    internal static void vta()
+    {
+        nju = nka * 3.0;
+    }
+
+    internal static void vtb()
+    {
+        nkc = nkg * 3.0;
+    }
+
+    internal static void vtc()
+    {
+        njx = nkg * 5.0;
+    }
+
+    internal static void vtd()
+    {
+        nkd = nkg * 7.0;
+    }
+
+    internal static unsafe uint vtj(gbd* a)
+    {
+        return (uint)(*(int*)((nint)a + 8));
+    }
+
+    internal static unsafe gbh* vtl(gbd* a, gbh* b)
+    {
+        *(int*)b = *(int*)((nint)a + 4);
+        return (gbh*)b;
+    }
+
+    internal static unsafe gbh* vtm(gbd* a, gbh* b, int* _Keyval)
+    {
+        *(int*)b = (int)vty(a, _Keyval);
+        return (gbh*)b;
+    }
+
+    internal static unsafe void vto(gbi* a)
+    {
+        delete((void*)*(int*)((nint)a + 4));
+    }
+
+    internal static unsafe int* vtp(gbj._Node* _Pnode)
+    {
+        return (int*)((nint)_Pnode + 12);
+    }
+
+    internal static unsafe gbe* vtq(gbe* a)
+    {
+        return a;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool vtr(gae* a, int* _Left, int* _Right)
+    {
+        return (byte)(*_Left < *_Right ? 1 : 0) != 0;
+    }
+
+    internal static unsafe gbk* vts(gbh* a)
+    {
+        return (gbk*)(*(int*)a + 12);
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool vtt(gad* a, gad* _Right)
+    {
+        return (byte)(*(int*)a == *(int*)_Right ? 1 : 0) != 0;
+    }
+
+    internal static unsafe gbj._Node* vtu(gbl* a)
+    {
+        return (gbj._Node*)*(int*)a;
+    }
+
+    internal static unsafe gbk* vua(gbj._Node* _Pnode)
+    {
+        return (gbk*)((nint)_Pnode + 12);
+    }
+
+    [SpecialName]
+    internal static unsafe gbe* vtq(gbe* a, gbe* b)
+    {
+        return a;
+    }
+
+    internal static unsafe void vub(gbm* a, gbj._Node* _Ptr, uint __unnamed001)
+    {
+        delete(_Ptr);
+    }
+
+    internal static unsafe gbh* vuc(gbh* a, gbj._Node* _Pnode, gbi* _Plist)
+    {
+        *(int*)a = (int)_Pnode;
+        return a;
+    }
+
+    internal static unsafe gbk* vud(gad* a)
+    {
+        return (gbk*)(*(int*)a + 12);
+    }
+
+    internal static unsafe gbj._Node** vug(gbd* a)
+    {
+        return (gbj._Node**)*(int*)((nint)a + 4);
+    }
+
+    internal static unsafe gbj._Node** vuh(gbd* a)
+    {
+        return (gbj._Node**)(*(int*)((nint)a + 4) + 4);
+    }
+
+    internal static unsafe sbyte* vui(gbj._Node* _Pnode)
+    {
+        return (sbyte*)((nint)_Pnode + 20);
+    }
+
+    internal static unsafe sbyte* vuj(gbj._Node* _Pnode)
+    {
+        return (sbyte*)((nint)_Pnode + 21);
+    }
+
+    internal static unsafe gbj._Node** vuk(gbj._Node* _Pnode)
+    {
+        return (gbj._Node**)_Pnode;
+    }
+
+    internal static unsafe gbj._Node** vul(gbj._Node* _Pnode)
+    {
+        return (gbj._Node**)((nint)_Pnode + 4);
+    }
+
+    internal static unsafe gbj._Node** vum(gbj._Node* _Pnode)
+    {
+        return (gbj._Node**)((nint)_Pnode + 8);
+    }
+
+    internal static unsafe gbj* vun(gbj* a, gae* _Parg, gbe* _Al)
+    {
+        gae b = *_Parg;
+        return a;
+    }
+
+    internal static unsafe gbj._Node* vuo(gbm* a, uint _Count)
+    {
+        return vvh(_Count, 0);
+    }
+
+    internal static unsafe gad* vup(gad* a, gbj._Node* _Pnode, gbi* _Plist)
+    {
+        *(int*)a = (int)_Pnode;
+        return a;
+    }
+
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool vur(gad* a, gad* _Right)
+    {
+        // Logical inequality of the two stored node pointers.
+        return (byte)((byte)(*(int*)a == *(int*)_Right ? 1 : 0) == 0 ? 1 : 0) != 0;
+    }
+
+    internal static unsafe void vus(gbd* a, gbj._Node* _Rootnode)
+    {
+        gbj._Node* b = _Rootnode;
+        // The byte at offset 21 marks a sentinel node. The loop stops there, so the sentinel
+        // itself is never deleted.
+        if (*(sbyte*)((nint)_Rootnode + 21) == 0)
+        {
+            do
+            {
+                // The right subtree at offset 8 is freed recursively and the left chain at offset
+                // 0 is walked in the loop, so recursion depth follows only one side of each node.
+                vus(a, (gbj._Node*)*(int*)((nint)b + 8));
+                b = (gbj._Node*)*(int*)b;
+                // The node is deleted only after both child pointers have been read from it;
+                // reading them after the delete would touch freed memory.
+                delete(_Rootnode);
+                _Rootnode = b;
+            }
+            while (*(sbyte*)((nint)b + 21) == 0);
+        }
+    }
+
+    internal static unsafe gbj._Node** vuu(gbd* a)
+    {
+        return (gbj._Node**)(*(int*)((nint)a + 4) + 8);
+    }
+
+    internal static unsafe gbo* vuy(gbo* a, gae _Parg)
+    {
+        return a;
+    }
+
+    internal static unsafe gad* vuq(gad* a)
+    {
+        vva((gbl*)a);
+        return a;
+    }
+
+    internal static unsafe gbl* vuz(gbl* a, gbj._Node* _Pnode, gbi* _Plist)
+    {
+        *(int*)a = (int)_Pnode;
+        return a;
+    }
+
+    internal static unsafe gbh* vvb(gbd* a, gbh* b, gad _Where, gbk* _Val)
+    {
+        vvi(a, b, _Where, vvt((gbi*)a, _Val));
+        return b;
+    }
+
+    internal static unsafe int* vvc(gbk* _Val)
+    {
+        return (int*)_Val;
+    }
+
+    internal static unsafe gbk* vve(gbk* _Val)
+    {
+        return _Val;
+    }
+
+    internal static unsafe void vvf(gbe* _Alval, gbk* _Pdest)
+    {
+    }
+
+    internal static unsafe gbm* vvg(gbm* a, gbe* b)
+    {
+        return a;
+    }
+
+    internal static unsafe void vvj(gbe* a, gbk* _Ptr)
+    {
+    }
+
+    internal static unsafe gad* vup(gad* a)
+    {
+        *(int*)a = 0;
+        return a;
+    }
+
+    internal static unsafe gad* vvl(gad* a)
+    {
+        vvo((gbl*)a);
+        return a;
+    }
+
+    internal static unsafe uint vvm(gbd* a)
+    {
+        // Fixed maximum element count for the map.
+        return 536870911u;
+    }
+
+    internal static unsafe gbh* vvn(gbh* a)
+    {
+        vvo((gbl*)a);
+        return a;
+    }
+
+    internal static unsafe gbl* vuz(gbl* a)
+    {
+        *(int*)a = 0;
+        return a;
+    }
+
+    internal static unsafe uint vvq(gbe* a)
+    {
+        return 536870911u;
+    }
+
+    internal static unsafe gbk* vvs(gbk* _Arg)
+    {
+        return _Arg;
+    }
+
+    internal static unsafe void vvu(gbk* _Ptr)
+    {
+    }
+
+    internal static unsafe gbh* vvw(gbh* _Arg)
+    {
+        return _Arg;
+    }
+
+    internal static unsafe void vvy(gbe* _Alval, gbk* _Pdest, gbk* _Src)
+    {
+        gbk* a = _Pdest;
+        bool b = false;
+        // If copying into _Pdest throws, the finally block releases the destination so a partly
+        // built element is not left in place.
+        try
+        {
+            if (_Pdest != null)
+            {
+                *(int*)_Pdest = *(int*)_Src;
+                *(int*)((nint)_Pdest + 4) = *(int*)((nint)_Src + 4);
+            }
+            b = true;
+        }
+        finally
+        {
+            if (!b)
+            {
+                delete(a, _Pdest);
+            }
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace EvnoTec.ZaldeLix.PlottingServices
+{
+    /// <summary>
+    /// Raised when a plot begins.
+    /// </summary>
+    public delegate void BeginPlotEventHandler(object sender, BeginPlotEventArgs e);
+}

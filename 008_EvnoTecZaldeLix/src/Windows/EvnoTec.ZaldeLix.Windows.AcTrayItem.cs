@@ -1,0 +1,11 @@
+using Microsoft.VisualC;
+using EvnoTec.ZaldeLix.Runtime;
+using EvnoTec.ZaldeLix.Geometry;
+
+namespace EvnoTec.ZaldeLix.Windows
+{
+    #region Wrapper
+
+
+    #endregion
+}
