@@ -11,11 +11,6 @@ internal unsafe partial class Module1
     private const short ResultTypeShort = 5003;
     private const short ResultTypeLong = 5010;
 
-    [DllImport("", EntryPoint = "", SetLastError = true, CallingConvention = CallingConvention.Cdecl)]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [SuppressUnmanagedCodeSecurity]
-    internal static extern void zcutDelBuffer(void** p0);
-
     /// <summary>
     /// Each initializer sets a constant to 3, 5 or 7 times its base field. The base must be set
     /// before the initializer runs, or the result is zero.

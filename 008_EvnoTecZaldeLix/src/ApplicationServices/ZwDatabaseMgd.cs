@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using EvnoTec.ZaldeLix.Runtime;
+using EvnoTec.ZaldeLix.Internal;
 
 namespace EvnoTec.ZaldeLix.ApplicationServices {
 public partial class DocumentLock : IDisposable

@@ -1,7 +1,6 @@
 using Microsoft.VisualC;
 using EvnoTec.ZaldeLix.Runtime;
 using EvnoTec.ZaldeLix.Geometry;
-using BinaryResourceHouseWrapperLib;
 
 namespace EvnoTec.ZaldeLix.EditorInput
 {

@@ -1,7 +1,6 @@
 using Microsoft.VisualC;
 using EvnoTec.ZaldeLix.Runtime;
 using EvnoTec.ZaldeLix.Geometry;
-using SelectionSetStructWrapperLib;
 
 namespace EvnoTec.ZaldeLix.EditorInput
 {

@@ -1321,6 +1321,8 @@ namespace EvnoTec.ZaldeLix.EditorInput
 				return (int)this.mObjectIds.LongLength;
 			}
 		}
+
+		public override SelectedObject this[int index] => null;
 	}
 }
 

@@ -3,7 +3,6 @@ using System.Runtime.InteropServices;
 using System.Text;
 using Zcad;
 using EvnoTec.ZaldeLix.DatabaseServices;
-using ZH = VeldaRenResource.ResourceHandler;
 using EvnoTec.ZaldeLix.Runtime;
 using System.ComponentModel;
 using EvnoTec.ZaldeLix.ApplicationServices;

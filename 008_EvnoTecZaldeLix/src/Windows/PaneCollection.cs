@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using ZcApStatusBarWrapperLib;
 using System.Collections;
 using EvnoTec.ZaldeLix.Runtime;
 
@@ -86,6 +85,10 @@ namespace EvnoTec.ZaldeLix.Windows
 
         object IList.this[int index]
         {
+            get
+            {
+                return this[index];
+            }
 			// A non-Pane value throws InvalidCastException from the cast; the null test after it
 			// only runs for null, which is already rejected.
 			set

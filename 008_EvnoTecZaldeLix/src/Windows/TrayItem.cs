@@ -1,7 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
 using EvnoTec.ZaldeLix.Runtime;
-using ZcTrayItemWrapperLib;
 
 namespace EvnoTec.ZaldeLix.Windows
 {

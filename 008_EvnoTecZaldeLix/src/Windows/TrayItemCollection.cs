@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using System.Runtime.InteropServices;
-using ZcApStatusBarWrapperLib;
 using EvnoTec.ZaldeLix.Runtime;
 
 namespace EvnoTec.ZaldeLix.Windows
@@ -79,6 +78,10 @@ namespace EvnoTec.ZaldeLix.Windows
 
         object IList.this[int index]
         {
+            get
+            {
+                return this[index];
+            }
             // Cast failure throws before the null test, which only guards null, already rejected
             // above.
             set

@@ -4,13 +4,10 @@ using System.Runtime.InteropServices;
 using System.Windows;
 using System.Windows.Forms;
 using System.Windows.Interop;
-using MFCMIFC80;
 using EvnoTec.ZaldeLix.ApplicationServices;
 using EvnoTec.ZaldeLix.Geometry;
 using EvnoTec.ZaldeLix.Runtime;
 using EvnoTec.ZaldeLix.Windows;
-using EvnoTec.ZaldeLix.Windows.Data;
-using EvnoTec.ZaldeLix.Windows.Interop;
 namespace EvnoTec.ZaldeLix.Windows
 {
 	/// <summary>

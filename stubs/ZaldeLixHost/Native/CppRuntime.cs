@@ -1,0 +1,62 @@
+// Stand-in for the C++ runtime (std) and ATL template types that the API's native helpers name
+// (not rebuilt here): opaque blocks whose layout the helpers address by byte offsets.
+#pragma warning disable CS0169
+using System;
+
+namespace std
+{
+    public unsafe struct DocumentConstIterator { private fixed byte data[32]; }
+    public unsafe struct DocumentEntry { private fixed byte data[32]; }
+    public unsafe struct DocumentIterator { private fixed byte data[32]; }
+    public unsafe struct DocumentIteratorRange { private fixed byte data[32]; }
+    public unsafe struct DocumentMap { private fixed byte data[32]; }
+    public unsafe struct DocumentNodeAllocator { private fixed byte data[32]; }
+    public unsafe struct DocumentNodeHolder { private fixed byte data[32]; }
+    public unsafe struct DocumentPair { private fixed byte data[32]; }
+    public unsafe struct DocumentPairAllocator { private fixed byte data[32]; }
+    public unsafe struct DocumentPtrLess { private fixed byte data[32]; }
+    public unsafe struct DocumentTree { private fixed byte data[32]; }
+    public unsafe struct DocumentTreeVal { private fixed byte data[32]; }
+    public unsafe struct XmlAttributeAllocator { private fixed byte data[32]; }
+    public unsafe struct _Container_base0 { private fixed byte data[32]; }
+    public unsafe struct _Nonscalar_ptr_iterator_tag { private fixed byte data[32]; }
+    public unsafe struct cnq { private fixed byte data[32]; }
+    public unsafe struct cop { private fixed byte data[32]; }
+    public unsafe struct cor { private fixed byte data[32]; }
+    public unsafe struct cos { private fixed byte data[32]; }
+    public unsafe struct cot { private fixed byte data[32]; }
+    public unsafe struct cou { private fixed byte data[32]; }
+    public unsafe struct cov { private fixed byte data[32]; }
+    public unsafe struct cow { private fixed byte data[32]; }
+    public unsafe struct coz { private fixed byte data[32]; }
+    public unsafe struct cpa { private fixed byte data[32]; }
+    public unsafe struct cpc { private fixed byte data[32]; }
+    public unsafe struct cpd { private fixed byte data[32]; }
+    public unsafe struct cpe { private fixed byte data[32]; }
+    public unsafe struct exw { private fixed byte data[32]; }
+    public unsafe struct eyu { private fixed byte data[32]; }
+    public unsafe struct eyv { private fixed byte data[32]; }
+    public unsafe struct eyw { private fixed byte data[32]; }
+    public unsafe struct eyy { private fixed byte data[32]; }
+    public unsafe struct zi { private fixed byte data[32]; }
+    public unsafe struct cpb { private fixed byte data[32]; public struct _Node { private fixed byte data[32]; } }
+    public unsafe struct DocumentTreeNodes { private fixed byte data[32]; public struct _Node { private fixed byte data[32]; } }
+}
+
+namespace ATL
+{
+    public unsafe struct CComVariant { private fixed byte data[16]; }
+    public unsafe struct ComPtrA { private fixed byte data[16]; }
+    public unsafe struct ComPtrB { private fixed byte data[16]; }
+    public unsafe struct ComPtrC { private fixed byte data[16]; }
+    public unsafe struct ComPtrD { private fixed byte data[16]; }
+    public unsafe struct ComPtrE { private fixed byte data[16]; }
+    public unsafe struct ComPtrF { private fixed byte data[16]; }
+    public unsafe struct DispatchPtr { private fixed byte data[16]; }
+    public unsafe struct UnknownPtr { private fixed byte data[16]; }
+    public unsafe struct ZcadDocumentNoAddRef { private fixed byte data[16]; }
+    public unsafe struct ZcadDocumentPtr { private fixed byte data[16]; }
+    public unsafe struct ZcadDocumentsNoAddRef { private fixed byte data[16]; }
+    public unsafe struct ZcadDocumentsPtr { private fixed byte data[16]; }
+    public unsafe struct cw { private fixed byte data[16]; }
+}
