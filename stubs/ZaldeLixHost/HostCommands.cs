@@ -12,6 +12,8 @@ namespace ZaldeLix.Host
 
         static partial void AddRenderCommands(Dictionary<string, Action<string[]>> table);
         static partial void AddClassicUiCommands(Dictionary<string, Action<string[]>> table);
+        static partial void AddPlotCommands(Dictionary<string, Action<string[]>> table);
+        static partial void AddWindowsCommands(Dictionary<string, Action<string[]>> table);
 
         private static Dictionary<string, Action<string[]>> Build()
         {
@@ -19,6 +21,8 @@ namespace ZaldeLix.Host
             AddCadCommands(table);
             AddRenderCommands(table);
             AddClassicUiCommands(table);
+            AddPlotCommands(table);
+            AddWindowsCommands(table);
             return table;
         }
     }

@@ -579,7 +579,7 @@ public sealed unsafe partial class Document : DisposableWrapper
         }
         // When the earlier allocation returned null, mDocEditorReactor is still null at this
         // point, and addFlag receives that null.
-        Module1.MgDocEditorReactorImp_addFlag( mDocEditorReactor, flag );
+        Module1.EditorReactorAddFlag( mDocEditorReactor, flag );
     }
 
     System.Collections.Hashtable mUserResources;

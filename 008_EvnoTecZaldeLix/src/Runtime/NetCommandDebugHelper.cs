@@ -17,8 +17,8 @@ namespace EvnoTec.ZaldeLix.Runtime
         }
         public static void Execute(string cmdName)
         {
-            // The lookup uses the name exactly as passed, so callers must pass it upper-case to
-            // match the stored keys; unknown names are ignored.
+            // The name is looked up upper-case, as it is stored; unknown names are ignored.
+            cmdName = cmdName.ToUpper();
             if (mCommandMapper.ContainsKey(cmdName) )
             {
                 if (mCommandMapper[cmdName] is CommandInvokeHandler)

@@ -13,6 +13,9 @@ namespace ZaldeLix.Host
         public static TextReader In { get; private set; } = TextReader.Null;
         public static TextWriter Out { get; private set; } = TextWriter.Null;
 
+        /// <summary>Set when a prompt was cancelled since the running command started.</summary>
+        public static bool Cancelled { get; set; }
+
         public static void Attach(TextReader input, TextWriter output)
         {
             In = input ?? TextReader.Null;
@@ -36,6 +39,7 @@ namespace ZaldeLix.Host
             string line = In.ReadLine();
             if (line == null || line.Trim() == CancelToken)
             {
+                Cancelled = true;
                 Write(Environment.NewLine + CancelToken + Environment.NewLine);
                 return null;
             }

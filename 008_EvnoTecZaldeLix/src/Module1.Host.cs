@@ -1,0 +1,97 @@
+using System;
+using System.Runtime.InteropServices;
+using Host = ZaldeLix.Host.Native;
+
+/// <summary>
+/// The CAD program's native functions that the API calls, each declared once and handed on to the
+/// program that hosts the API.
+/// </summary>
+internal partial class Module1
+{
+    // ---- memory ----
+
+    internal static unsafe void* @new(ulong size) => Host.Allocate(size);
+    internal static unsafe void delete(void* p) => Host.Free(p);
+    internal static unsafe void delete(void* p, void* place) => Host.Free(p);
+    internal static unsafe void* yec(ulong size) => Host.Allocate(size);
+    internal static unsafe void riz(void* p) => Host.Free(p);
+
+    /// <summary>Runs the destructor of an object whose construction failed, then goes on unwinding.</summary>
+    internal static unsafe void ___CxxCallUnwindDelDtor(delegate*<void*, void> dtor, void* p) => dtor(p);
+
+    // ---- application, windows, documents, reactors, commands, system variables, registry ----
+
+    internal static unsafe HWND__* zdsw_zcadMainWnd() => Host.zdsw_zcadMainWnd();
+    internal static unsafe void* zcedGetZcadFrame() => Host.zcedGetZcadFrame();
+    internal static unsafe CView* zcedGetZcadDwgView() => Host.zcedGetZcadDwgView();
+    internal static unsafe CWnd* yep(CWnd* wnd) => Host.SetFocus(wnd);
+    internal static void zcedUpdateDisplay() => Host.zcedUpdateDisplay();
+    internal static unsafe HICON__* ZcUiGetApplicationIcon(int kind, bool large) => Host.ZcUiGetApplicationIcon(kind, large);
+    internal static unsafe IDispatch* ZaldelixGetIDispatch(int addRef) => Host.ZaldelixGetIDispatch(addRef);
+    internal static unsafe int IsWindowEnabled(HWND__* h) => Host.IsWindowEnabled(h);
+    internal static unsafe HWND__* GetLastActivePopup(HWND__* h) => Host.GetLastActivePopup(h);
+    internal static unsafe HWND__* GetActiveWindow() => Host.GetActiveWindow();
+    internal static unsafe IntPtr SetWindowLongW(HWND__* h, int index, IntPtr value) => Host.SetWindowLongW(h, index, value);
+    internal static unsafe IntPtr SendMessageA(HWND__* h, uint msg, uint wParam, int lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
+    internal static unsafe IntPtr SendMessageW(HWND__* h, uint msg, uint wParam, HICON__* lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
+
+    internal static unsafe void zcapDocumentPushDbmod(ZcApDocument* doc) => Host.zcapDocumentPushDbmod(doc);
+    internal static unsafe void zcapDocumentPopDbmod(ZcApDocument* doc) => Host.zcapDocumentPopDbmod(doc);
+    internal static unsafe ZcApDocument* zcapCurDocument() => Host.zcapCurDocument();
+    internal static int zcapDocumentCount() => Host.zcapDocumentCount();
+    internal static unsafe ZcApDocument* zcapDocumentAt(int index) => Host.zcapDocumentAt(index);
+    internal static unsafe char* zcapDocumentFileName(ZcApDocument* doc) => Host.zcapDocumentFileName(doc);
+    internal static unsafe ZcDbDatabase* zcapDocumentDatabase(ZcApDocument* doc) => Host.zcapDocumentDatabase(doc);
+    internal static unsafe ZcAp.DocLockMode zcapDocumentLockMode(ZcApDocument* doc) => Host.zcapDocumentLockMode(doc);
+    internal static unsafe bool zcapDocumentLock(ZcApDocument* doc, ZcAp.DocLockMode mode, char* command) => Host.zcapDocumentLock(doc, mode, command);
+    internal static unsafe void zcapDocumentUnlock(ZcApDocument* doc) => Host.zcapDocumentUnlock(doc);
+    internal static unsafe void zcapDocumentActivate(ZcApDocument* doc) => Host.zcapDocumentActivate(doc);
+    internal static unsafe bool zcapDocumentClose(ZcApDocument* doc, bool discard, char* fileName) => Host.zcapDocumentClose(doc, discard, fileName);
+    internal static unsafe ZcApDocument* zcapDocumentOpen(char* fileName) => Host.zcapDocumentOpen(fileName);
+    internal static unsafe ZcApDocumentIterator* zcapDocumentIteratorCreate() => Host.zcapDocumentIteratorCreate();
+    internal static unsafe bool zcapDocumentIteratorDone(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorDone(it);
+    internal static unsafe void zcapDocumentIteratorStep(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorStep(it);
+    internal static unsafe ZcApDocument* zcapDocumentIteratorDocument(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorDocument(it);
+    internal static unsafe void zcapDocumentIteratorDelete(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorDelete(it);
+    internal static unsafe void RxObjectConstruct(ZcRxObject* obj) => Host.RxObjectConstruct(obj);
+
+    internal static unsafe void zcedEditorAddReactor(void* reactor) => Host.zcedEditorAddReactor(reactor);
+    internal static unsafe void zcedEditorRemoveReactor(void* reactor) => Host.zcedEditorRemoveReactor(reactor);
+    internal static unsafe void zcapDocumentAddReactor(ZcApDocument* doc, void* reactor) => Host.zcapDocumentAddReactor(doc, reactor);
+    internal static unsafe void zcapDocumentRemoveReactor(ZcApDocument* doc, void* reactor) => Host.zcapDocumentRemoveReactor(doc, reactor);
+    internal static unsafe void zcapDocManagerAddReactor(void* reactor) => Host.zcapDocManagerAddReactor(reactor);
+    internal static unsafe void zcapDocManagerRemoveReactor(void* reactor) => Host.zcapDocManagerRemoveReactor(reactor);
+    internal static unsafe void EditorReactorVeto(ZcEditorReactor* reactor) => Host.zcReactorVeto(reactor);
+    internal static unsafe void DocManagerReactorVeto(ZcApDocManagerReactor* reactor) => Host.zcReactorVeto(reactor);
+
+    internal static unsafe void zcedRegCmdsAddCommand(char* group, char* globalName, char* localName, int flags, void* function) => Host.zcedRegCmdsAddCommand(group, globalName, localName, flags, function);
+    internal static unsafe void zcedRegCmdsRemoveGroup(char* group) => Host.zcedRegCmdsRemoveGroup(group);
+    internal static unsafe void zcedDefun(char* name, short funcNumber) => Host.zcedDefun(name, funcNumber);
+    internal static unsafe void zcedUndef(char* name, short funcNumber) => Host.zcedUndef(name, funcNumber);
+    internal static unsafe void zcedRegFunc(void* function, short funcNumber) => Host.zcedRegFunc(function, funcNumber);
+    internal static unsafe resbuf* zcedGetArgs() => Host.zcedGetArgs();
+    internal static unsafe void zcedRetVal(resbuf* value) => Host.zcedRetVal(value);
+    internal static void zcedRetNil() => Host.zcedRetNil();
+    internal static void zcedRetT() => Host.zcedRetT();
+    internal static void zcedRetVoid() => Host.zcedRetVoid();
+    internal static unsafe void zcutPrintf(char* text) => Host.zcutPrintf(text);
+    internal static unsafe int zcedGetVar(char* name, resbuf* result) => Host.zcedGetVar(name, result);
+    internal static unsafe int zcedSetVar(char* name, resbuf* value) => Host.zcedSetVar(name, value);
+
+    internal static unsafe int RegCreateKeyExW(HKEY__* parent, char* subKey, bool readOnly, HKEY__** result) => Host.RegCreateKeyExW(parent, subKey, readOnly, result);
+    internal static unsafe int RegOpenKeyExW(HKEY__* parent, char* subKey, bool readOnly, HKEY__** result) => Host.RegOpenKeyExW(parent, subKey, readOnly, result);
+    internal static unsafe int RegQueryValueExW(HKEY__* key, char* name, int* type, byte* data, int* size) => Host.RegQueryValueExW(key, name, type, data, size);
+    internal static unsafe int RegSetValueExW(HKEY__* key, char* name, int type, byte* data, int size) => Host.RegSetValueExW(key, name, type, data, size);
+    internal static unsafe int RegDeleteValueW(HKEY__* key, char* name) => Host.RegDeleteValueW(key, name);
+    internal static unsafe int RegDeleteTreeW(HKEY__* key, char* subKey) => Host.RegDeleteTreeW(key, subKey);
+    internal static unsafe int RegCloseKey(HKEY__* key) => Host.RegCloseKey(key);
+
+    // ---- editor input: prompts, selection, jigs ----
+
+
+    // ---- plotting, publishing, graphics system ----
+
+
+    // ---- windows: palettes, status bar, dialogs, window wrappers ----
+
+}
