@@ -3,24 +3,56 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using EvnoTec.ZaldeLix.DatabaseServices;
+using ApiLoader = EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
 
 namespace ZaldeLix.Host
 {
     public static class Program
     {
+        private static bool s_started;
+
+        /// <summary>
+        /// zaldelix [--load plugin.dll]... [drawing]: starts the API, loads the plug-ins, opens the
+        /// drawing (or a new one) and runs the typed commands until QUIT or the end of input.
+        /// </summary>
         [STAThread]
         public static int Main(string[] args)
         {
-            return Run(args, Console.In, Console.Out);
+            int code = Run(args, Console.In, Console.Out);
+            ApiLoader.Terminate();
+            return code;
         }
 
         /// <summary>
-        /// Runs one session: the options, then every typed line until QUIT or the end of input.
-        /// Tests start the program in-process through this entry.
+        /// Runs one session. The API is started once per process, as the CAD starts it once; a
+        /// session ends with its drawings closed. Tests start the program in-process through here.
         /// </summary>
         public static int Run(string[] args, TextReader input, TextWriter output)
         {
             CommandLine.Attach(input, output);
+            if (!s_started)
+            {
+                ApiLoader.Initialize();
+                s_started = true;
+            }
+            string drawing = null;
+            for (int i = 0; i < args.Length; i++)
+            {
+                if (args[i] == "--load" && i + 1 < args.Length)
+                    Load(args[++i]);
+                else
+                    drawing = args[i];
+            }
+            try
+            {
+                DocManager.Open(drawing);
+            }
+            catch (EvnoTec.ZaldeLix.Runtime.Exception e)
+            {
+                CommandLine.Write("Cannot open " + drawing + ": " + e.Message + Environment.NewLine);
+                DocManager.Open(null);
+            }
             string line;
             while ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) != null)
             {
@@ -29,35 +61,155 @@ namespace ZaldeLix.Host
                 if (!Execute(line))
                     break;
             }
+            DocManager.CloseAll();
             return 0;
+        }
+
+        private static void Load(string path)
+        {
+            try
+            {
+                ApiLoader.Load(Path.GetFullPath(path));
+            }
+            catch (Exception e) when (e is IOException || e is BadImageFormatException || e is ArgumentException)
+            {
+                CommandLine.Write("Cannot load " + path + ": " + e.Message + Environment.NewLine);
+            }
         }
 
         /// <summary>Runs one typed line; returns false when the session ends.</summary>
         internal static bool Execute(string line)
         {
+            if (line.StartsWith("(", StringComparison.Ordinal))
+            {
+                EvaluateLisp(line);
+                return true;
+            }
             string[] words = line.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
             string name = words[0];
             if (string.Equals(name, "QUIT", StringComparison.OrdinalIgnoreCase))
                 return false;
+            string[] rest = new string[words.Length - 1];
+            Array.Copy(words, 1, rest, 0, rest.Length);
             Action<string[]> hostCommand;
-            if (HostCommands.Table.TryGetValue(name, out hostCommand))
-            {
-                string[] rest = new string[words.Length - 1];
-                Array.Copy(words, 1, rest, 0, rest.Length);
+            RegisteredCommand command = CommandTable.Find(name);
+            if (command != null)
+                CommandTable.Run(command);
+            else if (HostCommands.Table.TryGetValue(name, out hostCommand))
                 hostCommand(rest);
-            }
             else
             {
+                CommandTable.Unknown(name);
                 CommandLine.Write("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help." + Environment.NewLine);
             }
             return true;
+        }
+
+        /// <summary>Calls a registered LISP function, "(name arg ...)", and prints its value.</summary>
+        private static void EvaluateLisp(string line)
+        {
+            string body = line.Trim();
+            body = body.Substring(1, body.EndsWith(")", StringComparison.Ordinal) ? body.Length - 2 : body.Length - 1).Trim();
+            int space = body.IndexOfAny(new[] { ' ', '\t', '(', '"', '\'' });
+            string name = space < 0 ? body : body.Substring(0, space);
+            if (!CommandTable.IsLispFunction(name))
+            {
+                CommandLine.Write("; error: no function definition: " + name.ToUpperInvariant() + Environment.NewLine);
+                return;
+            }
+            TypedValue[] args = CommandTable.ParseArguments(space < 0 ? "" : body.Substring(space));
+            TypedValue[] result = CommandTable.CallLisp(line.Trim(), name, args);
+            CommandLine.Write(CommandTable.Format(result) + Environment.NewLine);
         }
     }
 
     internal static partial class HostCommands
     {
+        /// <summary>The commands a CAD has itself: drawings, the current space, system variables, NETLOAD.</summary>
         private static void AddCadCommands(Dictionary<string, Action<string[]>> table)
         {
+            table["NETLOAD"] = args =>
+            {
+                string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Assembly file name: ");
+                if (!string.IsNullOrEmpty(path))
+                    Load(path);
+            };
+            table["NEW"] = args => DocManager.Open(null);
+            table["OPEN"] = args =>
+            {
+                string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Drawing file name: ");
+                if (string.IsNullOrEmpty(path))
+                    return;
+                try
+                {
+                    DocManager.Open(path);
+                }
+                catch (EvnoTec.ZaldeLix.Runtime.Exception e)
+                {
+                    CommandLine.Write("Cannot open " + path + ": " + e.Message + Environment.NewLine);
+                }
+            };
+            table["CLOSE"] = args =>
+            {
+                if (DocManager.Current != null && !DocManager.Close(DocManager.Current, null))
+                    CommandLine.Write("The drawing was not closed." + Environment.NewLine);
+            };
+            table["SAVEAS"] = args =>
+            {
+                string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("File name: ");
+                if (!string.IsNullOrEmpty(path) && DocManager.Current != null)
+                    DocManager.Current.Database.SaveAs(path, DwgVersion.Current);
+            };
+            table["DOCUMENTS"] = args =>
+            {
+                foreach (HostDocument d in DocManager.Documents)
+                    CommandLine.Write((d == DocManager.Current ? "* " : "  ") + d.Name + Environment.NewLine);
+            };
+            table["SWITCH"] = args =>
+            {
+                string name = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Drawing name: ");
+                foreach (HostDocument d in DocManager.Documents)
+                    if (string.Equals(Path.GetFileName(d.Name), name, StringComparison.OrdinalIgnoreCase) || d.Name == name)
+                    {
+                        DocManager.Activate(d);
+                        return;
+                    }
+                CommandLine.Write("No open drawing \"" + name + "\"." + Environment.NewLine);
+            };
+            table["LIST"] = args =>
+            {
+                if (DocManager.Current == null)
+                    return;
+                foreach (Entity e in DocManager.Current.Database.CurrentSpaceEntities())
+                {
+                    IFileEntity fe = e as IFileEntity;
+                    CommandLine.Write((fe != null ? fe.FileType + " " + string.Join(" ", fe.FileData()) : e.GetType().Name)
+                        + "  layer " + e.Layer + Environment.NewLine);
+                }
+            };
+            table["SETVAR"] = args =>
+            {
+                string name = args.Length > 0 ? args[0] : CommandLine.Prompt("Enter variable name: ");
+                if (string.IsNullOrEmpty(name))
+                    return;
+                if (!SysVars.Exists(name))
+                {
+                    CommandLine.Write("Unknown variable name." + Environment.NewLine);
+                    return;
+                }
+                string value = args.Length > 1 ? string.Join(" ", args, 1, args.Length - 1)
+                    : CommandLine.Prompt("Enter new value for " + name.ToUpperInvariant() + " <" + SysVars.Get(name) + ">: ");
+                if (string.IsNullOrEmpty(value))
+                    return;
+                if (!SysVars.SetText(name, value))
+                    CommandLine.Write("Cannot set " + name.ToUpperInvariant() + " to that value." + Environment.NewLine);
+            };
+            table["GETVAR"] = args =>
+            {
+                string name = args.Length > 0 ? args[0] : CommandLine.Prompt("Enter variable name: ");
+                if (!string.IsNullOrEmpty(name))
+                    CommandLine.Write(name.ToUpperInvariant() + " = " + (SysVars.Get(name) ?? "(unknown)") + Environment.NewLine);
+            };
         }
     }
 }
