@@ -179,4 +179,109 @@ internal partial class Module1
         if (ApplicationFlag(reactor, 0x10))
             Application.FireQuitAborted(EventArgs.Empty);
     }
+
+    // ---- the std::map of documents (node: left 0, parent 4, right 8, value 12, is-nil byte 21;
+    // the tree keeps its head node at 4) and the ZcArray of object ids (buffer 0, physical
+    // length 4, logical length 8, grow length 12), in the layouts of their sibling helpers ----
+
+    private static unsafe byte* NodeLeft(byte* node) => *(byte**)node;
+    private static unsafe byte* NodeParent(byte* node) => *(byte**)(node + 4);
+    private static unsafe byte* NodeRight(byte* node) => *(byte**)(node + 8);
+    private static unsafe bool NodeIsNil(byte* node) => node[21] != 0;
+
+    /// <summary>The first node whose key is not less than the key; the head when there is none.</summary>
+    internal static unsafe std.DocumentTreeNodes._Node* DocumentTreeLowerBoundNode(std.DocumentTree* tree, ZcApDocument** _Keyval)
+    {
+        byte* head = *(byte**)((byte*)tree + 4);
+        byte* where = head;
+        for (byte* node = NodeParent(head); !NodeIsNil(node);)
+        {
+            if (*(ZcApDocument**)(node + 12) < *_Keyval)
+                node = NodeRight(node);
+            else
+            {
+                where = node;
+                node = NodeLeft(node);
+            }
+        }
+        return (std.DocumentTreeNodes._Node*)where;
+    }
+
+    /// <summary>The range of nodes whose key equals the key: its first node at 0, the node after it at 4.</summary>
+    internal static unsafe void DocumentTreeEqualRangeCore(std.DocumentTree* tree, std.DocumentIteratorRange* result, ZcApDocument** _Keyval)
+    {
+        byte* head = *(byte**)((byte*)tree + 4);
+        byte* upper = head;
+        for (byte* node = NodeParent(head); !NodeIsNil(node);)
+        {
+            if (*_Keyval < *(ZcApDocument**)(node + 12))
+            {
+                upper = node;
+                node = NodeLeft(node);
+            }
+            else
+                node = NodeRight(node);
+        }
+        *(void**)result = DocumentTreeLowerBoundNode(tree, _Keyval);
+        *(void**)((byte*)result + 4) = upper;
+    }
+
+    /// <summary>Frees every node with its pair's GC handle, then the head.</summary>
+    internal static unsafe void DestroyDocumentTree(std.DocumentTree* tree)
+    {
+        byte* head = *(byte**)((byte*)tree + 4);
+        if (head == null)
+            return;
+        DestroyDocumentNodes(NodeParent(head));
+        delete(head);
+        *(void**)((byte*)tree + 4) = null;
+    }
+
+    private static unsafe void DestroyDocumentNodes(byte* node)
+    {
+        while (node != null && !NodeIsNil(node))
+        {
+            DestroyDocumentNodes(NodeRight(node));
+            byte* left = NodeLeft(node);
+            DestroyDocumentPair((std.DocumentPair*)(node + 12));
+            delete(node);
+            node = left;
+        }
+    }
+
+    /// <summary>Inserts an object id at an index, growing the buffer by the grow length when it is full.</summary>
+    internal static unsafe void InsertObjectIdAt(ObjectIdArray* array, int index, ZcDbObjectId* value)
+    {
+        byte* a = (byte*)array;
+        int length = *(int*)(a + 8), physical = *(int*)(a + 4);
+        if (length >= physical)
+        {
+            int grow = Math.Max(*(int*)(a + 12), 1);
+            int newPhysical = length + grow;
+            int* buffer = (int*)@new((ulong)newPhysical * 4);
+            int* old = (int*)*(int*)a;
+            if (old != null)
+            {
+                memmove(buffer, old, (uint)length * 4);
+                delete(old);
+            }
+            *(int*)a = (int)buffer;
+            *(int*)(a + 4) = newPhysical;
+        }
+        int* items = (int*)*(int*)a;
+        if (index < length)
+            memmove(items + index + 1, items + index, (uint)(length - index) * 4);
+        items[index] = *(int*)value;
+        *(int*)(a + 8) = length + 1;
+    }
+
+    /// <summary>The DMM attribute is the host's: copying it copies its handle, destroying it releases nothing here.</summary>
+    internal static unsafe void XmlAttributeCopyConstruct(ZcDMMXMLAttribute* _Pdest, ZcDMMXMLAttribute* _Src)
+    {
+        *_Pdest = *_Src;
+    }
+
+    internal static unsafe void XmlAttributeDestruct(ZcDMMXMLAttribute* _Ptr)
+    {
+    }
 }

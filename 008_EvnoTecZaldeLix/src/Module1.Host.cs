@@ -16,6 +16,12 @@ internal partial class Module1
     internal static unsafe void* yec(ulong size) => Host.Allocate(size);
     internal static unsafe void riz(void* p) => Host.Free(p);
 
+    internal static unsafe void memmove(void* destination, void* source, uint count) => Host.MemMove(destination, source, count);
+    internal static unsafe void _atexit_m(delegate*<void> function) => Host.AtExit(function);
+    internal static unsafe int VariantClear(tagVARIANT* variant) => Host.VariantClear(variant);
+    internal static unsafe char* SysAllocString(char* text) => Host.SysAllocString(text);
+    internal static void ThrowHResult(int hr) => Host.ThrowHResult(hr);
+
     /// <summary>Runs the destructor of an object whose construction failed, then goes on unwinding.</summary>
     internal static unsafe void ___CxxCallUnwindDelDtor(delegate*<void*, void> dtor, void* p) => dtor(p);
 
@@ -34,6 +40,7 @@ internal partial class Module1
     internal static unsafe IntPtr SetWindowLongW(HWND__* h, int index, IntPtr value) => Host.SetWindowLongW(h, index, value);
     internal static unsafe IntPtr SendMessageA(HWND__* h, uint msg, uint wParam, int lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
     internal static unsafe IntPtr SendMessageW(HWND__* h, uint msg, uint wParam, HICON__* lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
+    internal static void ZcUiShowFloatingWindows(bool show) => Host.ZcUiShowFloatingWindows(show);
 
     internal static unsafe void zcapDocumentPushDbmod(ZcApDocument* doc) => Host.zcapDocumentPushDbmod(doc);
     internal static unsafe void zcapDocumentPopDbmod(ZcApDocument* doc) => Host.zcapDocumentPopDbmod(doc);

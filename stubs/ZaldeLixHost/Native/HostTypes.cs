@@ -27,6 +27,8 @@ public unsafe struct HKEY__ { private int unused; }
 public unsafe struct HDC__ { private int unused; }
 public unsafe struct IDispatch { private IntPtr vtbl; }
 public unsafe struct IUnknown { private IntPtr vtbl; }
+/// <summary>An OLE variant: its type at 0 and its value at 8.</summary>
+public unsafe struct tagVARIANT { public short vt; private fixed byte reserved[6]; public IntPtr value; private IntPtr extra; }
 public unsafe struct IZcadDocument { private IntPtr vtbl; }
 public unsafe struct IZcadDocuments { private IntPtr vtbl; }
 public unsafe struct CWnd { private IntPtr vtbl; public HWND__* m_hWnd; }

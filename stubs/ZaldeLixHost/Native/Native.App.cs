@@ -37,6 +37,31 @@ namespace ZaldeLix.Host
                 Marshal.FreeHGlobal((IntPtr)p);
         }
 
+        public static void MemMove(void* destination, void* source, ulong count) =>
+            Buffer.MemoryCopy(source, destination, count, count);
+
+        /// <summary>Runs a function when the process ends, as the C runtime's atexit does.</summary>
+        public static void AtExit(delegate*<void> function)
+        {
+            IntPtr f = (IntPtr)function;
+            AppDomain.CurrentDomain.ProcessExit += (s, e) => ((delegate*<void>)f)();
+        }
+
+        // ---- OLE automation ----
+
+        public static int VariantClear(tagVARIANT* variant)
+        {
+            if (variant->vt == 8 && variant->value != IntPtr.Zero)
+                Marshal.FreeBSTR(variant->value);
+            variant->vt = 0;
+            variant->value = IntPtr.Zero;
+            return 0;
+        }
+
+        public static char* SysAllocString(char* text) => text == null ? null : (char*)Marshal.StringToBSTR(new string(text));
+
+        public static void ThrowHResult(int hr) => Marshal.ThrowExceptionForHR(hr);
+
         // ---- the main window and the drawing view ----
 
         private static Form s_mainForm;
@@ -88,6 +113,30 @@ namespace ZaldeLix.Host
         }
 
         public static void zcedUpdateDisplay() { s_dwgView?.Invalidate(); }
+
+        /// <summary>The program's floating windows (palette frames and the like), hidden while a dialog is up.</summary>
+        public static readonly List<Form> FloatingWindows = new List<Form>();
+        private static readonly List<Form> s_hidden = new List<Form>();
+
+        public static void ZcUiShowFloatingWindows(bool show)
+        {
+            if (!show)
+            {
+                foreach (Form f in FloatingWindows)
+                    if (f.Visible)
+                    {
+                        s_hidden.Add(f);
+                        f.Hide();
+                    }
+            }
+            else
+            {
+                foreach (Form f in s_hidden)
+                    if (!f.IsDisposed)
+                        f.Show();
+                s_hidden.Clear();
+            }
+        }
 
         public static HICON__* ZcUiGetApplicationIcon(int kind, bool large) => (HICON__*)SystemIcons.Application.Handle;
 
