@@ -41,6 +41,8 @@ internal partial class Module1
     internal static unsafe IntPtr SendMessageA(HWND__* h, uint msg, uint wParam, int lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
     internal static unsafe IntPtr SendMessageW(HWND__* h, uint msg, uint wParam, HICON__* lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
     internal static void ZcUiShowFloatingWindows(bool show) => Host.ZcUiShowFloatingWindows(show);
+    internal static unsafe void ZcUiRegisterTabExtension(int dialog, delegate*<CZdUiTabExtensionManager*, void> addTabs) => Host.ZcUiRegisterTabExtension(dialog, addTabs);
+    internal static unsafe void ZcUiTabExtensionManagerAddTab(CZdUiTabExtensionManager* manager, char* name, HWND__* control, void* onOK, void* onCancel, void* onHelp) => Host.ZcUiTabExtensionManagerAddTab(manager, name, control, onOK, onCancel, onHelp);
 
     internal static unsafe void zcapDocumentPushDbmod(ZcApDocument* doc) => Host.zcapDocumentPushDbmod(doc);
     internal static unsafe void zcapDocumentPopDbmod(ZcApDocument* doc) => Host.zcapDocumentPopDbmod(doc);
@@ -82,6 +84,7 @@ internal partial class Module1
     internal static void zcedRetT() => Host.zcedRetT();
     internal static void zcedRetVoid() => Host.zcedRetVoid();
     internal static unsafe void zcutPrintf(char* text) => Host.zcutPrintf(text);
+    internal static unsafe void zcedRegisterIdle(delegate*<void> onIdle) => Host.zcedRegisterIdle(onIdle);
     internal static unsafe int zcedGetVar(char* name, resbuf* result) => Host.zcedGetVar(name, result);
     internal static unsafe int zcedSetVar(char* name, resbuf* value) => Host.zcedSetVar(name, value);
 

@@ -8,7 +8,7 @@ using ApiLoader = EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
 
 namespace ZaldeLix.Host
 {
-    public static class Program
+    public static unsafe class Program
     {
         private static bool s_started;
 
@@ -54,11 +54,12 @@ namespace ZaldeLix.Host
                 DocManager.Open(null);
             }
             string line;
-            while ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) != null)
+            while (true)
             {
-                if (line.Length == 0)
-                    continue;
-                if (!Execute(line))
+                Native.Idle();
+                if ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) == null)
+                    break;
+                if (line.Length > 0 && !Execute(line))
                     break;
             }
             DocManager.CloseAll();
@@ -88,7 +89,7 @@ namespace ZaldeLix.Host
             string[] words = line.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
             string name = words[0];
             if (string.Equals(name, "QUIT", StringComparison.OrdinalIgnoreCase))
-                return false;
+                return !Quit();
             string[] rest = new string[words.Length - 1];
             Array.Copy(words, 1, rest, 0, rest.Length);
             Action<string[]> hostCommand;
@@ -102,6 +103,26 @@ namespace ZaldeLix.Host
                 CommandTable.Unknown(name);
                 CommandLine.Write("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help." + Environment.NewLine);
             }
+            return true;
+        }
+
+        /// <summary>
+        /// Quits: the reactors hear that the quit begins, each drawing is closed (a vetoed close
+        /// aborts the quit), then that the quit will go on. Returns false when the quit was aborted.
+        /// </summary>
+        private static unsafe bool Quit()
+        {
+            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginQuit; if (f != null) f(r.ToPointer()); });
+            foreach (HostDocument d in new List<HostDocument>(DocManager.Documents))
+            {
+                if (!DocManager.Close(d, null))
+                {
+                    Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitAborted; if (f != null) f(r.ToPointer()); });
+                    CommandLine.Write("Quit cancelled." + Environment.NewLine);
+                    return false;
+                }
+            }
+            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitWillStart; if (f != null) f(r.ToPointer()); });
             return true;
         }
 
@@ -204,6 +225,9 @@ namespace ZaldeLix.Host
                 if (!SysVars.SetText(name, value))
                     CommandLine.Write("Cannot set " + name.ToUpperInvariant() + " to that value." + Environment.NewLine);
             };
+            table["OPTIONS"] = args => Native.ShowTabbedDialog(0, "Options", "Files");
+            table["CUI"] = args => Native.ShowTabbedDialog(1, "Customize User Interface", "Customize");
+            table["DSETTINGS"] = args => Native.ShowTabbedDialog(2, "Drafting Settings", "Snap and Grid");
             table["GETVAR"] = args =>
             {
                 string name = args.Length > 0 ? args[0] : CommandLine.Prompt("Enter variable name: ");

@@ -48,10 +48,29 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
       }
 
       /// <summary>
-      /// Empty body, so the tabs that handlers put in the table have no effect through this call.
+      /// Hands each tab that handlers put in the table to the dialog's tab manager, with its
+      /// control and its OK, Cancel and Help actions. The tabs are kept until the next dialog,
+      /// so their actions stay callable while this one is open.
       /// </summary>
       internal static unsafe void addTabs(CZdUiTabExtensionManager* pTabMgr, Hashtable tabs)
       {
+         mTabExtensions = tabs;
+         foreach (DictionaryEntry entry in tabs)
+         {
+            TabbedDialogExtension extension = (TabbedDialogExtension)entry.Value;
+            fixed (char* name = (string)entry.Key)
+            {
+               Module1.ZcUiTabExtensionManagerAddTab(pTabMgr, name, (HWND__*)extension.Control.Handle,
+                  ActionPointer(extension.OnOk), ActionPointer(extension.OnCancel), ActionPointer(extension.OnHelp));
+            }
+         }
+      }
+
+      private static Hashtable mTabExtensions;
+
+      private static unsafe void* ActionPointer(TabbedDialogAction action)
+      {
+         return action == null ? null : Marshal.GetFunctionPointerForDelegate(action).ToPointer();
       }
 
       internal static unsafe void addTabs(CZdUiTabExtensionManager* pTabMgr)
@@ -86,9 +105,6 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
       private static EvnoTec.ZaldeLix.Publishing.Publisher mPublisher;
       private static UserConfigurationManager mUserConfigManager;
       private static ArrayList mObjCtxMenus;
-      private static TabbedDialogEventHandler mEDisplayingCustomizeDialog;
-      private static TabbedDialogEventHandler mEDisplayingOptionDialog;
-      private static TabbedDialogEventHandler mEDisplayingDraftingSettingsDialog;
 
       /// <summary>
       /// Each Fire method raises with a null sender and does nothing when no handler is attached.
@@ -103,26 +119,17 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
 
       internal static void FireDisplayingCustomizeDialog(TabbedDialogEventArgs e)
       {
-         if (null != mEDisplayingCustomizeDialog)
-         {
-            mEDisplayingCustomizeDialog(null, e);
-         }
+         raise_DisplayingCustomizeDialog(null, e);
       }
 
       internal static void FireDisplayingDraftingSettingsDialog(TabbedDialogEventArgs e)
       {
-         if (null != mEDisplayingDraftingSettingsDialog)
-         {
-            mEDisplayingDraftingSettingsDialog(null, e);
-         }
+         raise_DisplayingDraftingSettingsDialog(null, e);
       }
 
       internal static void FireDisplayingOptionDialog(TabbedDialogEventArgs e)
       {
-         if (null != mEDisplayingOptionDialog)
-         {
-            mEDisplayingOptionDialog(null, e);
-         }
+         raise_DisplayingOptionDialog(null, e);
       }
 
       internal static void FireQuitAborted(EventArgs e)
@@ -722,6 +729,13 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
       static unsafe Application()
       {
          mApplicationReactor = null;
+         Module1.zcedRegisterIdle(&OnIdle);
+      }
+
+      /// <summary>The host calls this when it waits for the user's next command.</summary>
+      private static void OnIdle()
+      {
+         raise_Idle(null, EventArgs.Empty);
       }
       // Event handlers - Accessors
       public static event System.EventHandler BeginQuit
@@ -977,8 +991,12 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
       }
       static PreTranslateMessageEventHandler mEPreTranslateMessage;
 
-      internal static void registerExtendedTabs()
+      /// <summary>Tells the host which functions add the extension tabs of its three tabbed dialogs.</summary>
+      internal static unsafe void registerExtendedTabs()
       {
+         Module1.ZcUiRegisterTabExtension(0, &addOptionsDlgTab);
+         Module1.ZcUiRegisterTabExtension(1, &addCuiDlgTab);
+         Module1.ZcUiRegisterTabExtension(2, &addDrawingSettingsDlgTab);
       }
    }
 }

@@ -45,6 +45,7 @@ namespace EvnoTec.ZaldeLix.ApplicationServices {
             // loaded must be passed to ProcessAssembly directly.
             AppDomain.CurrentDomain.AssemblyLoad +=
                 new AssemblyLoadEventHandler(OnAssemblyLoad);
+            Application.registerExtendedTabs();
         }
         //
         // Summary:

@@ -311,6 +311,17 @@ namespace ZaldeLix.Host
 
         // ---- command line ----
 
+        private static IntPtr s_onIdle;
+
+        /// <summary>A function the program calls each time it waits for the next command.</summary>
+        public static void zcedRegisterIdle(delegate*<void> onIdle) { s_onIdle = (IntPtr)onIdle; }
+
+        public static void Idle()
+        {
+            if (s_onIdle != IntPtr.Zero)
+                ((delegate*<void>)s_onIdle)();
+        }
+
         public static void zcutPrintf(char* text) { CommandLine.Write(new string(text)); }
 
         // ---- system variables ----
