@@ -1263,7 +1263,7 @@ internal unsafe partial class Module1
 
     internal static void IntArrayRelease(uo* array)
     {
-        tdh(array, *(int*)array, (uint)(*(int*)((byte*)array + 4)));
+        tdh(array, (int*)*(int*)array, (uint)(*(int*)((byte*)array + 4)));
     }
 
     /// <summary>

@@ -21,6 +21,7 @@ internal partial class Module1
     internal static unsafe int VariantClear(tagVARIANT* variant) => Host.VariantClear(variant);
     internal static unsafe char* SysAllocString(char* text) => Host.SysAllocString(text);
     internal static void ThrowHResult(int hr) => Host.ThrowHResult(hr);
+    internal static unsafe void zcutDelBuffer(void** p) => Host.zcutDelBuffer(p);
 
     /// <summary>Runs the destructor of an object whose construction failed, then goes on unwinding.</summary>
     internal static unsafe void ___CxxCallUnwindDelDtor(delegate*<void*, void> dtor, void* p) => dtor(p);

@@ -42,6 +42,7 @@ public unsafe struct ZcApDocManagerReactor { private IntPtr vtbl; }
 public unsafe struct ZcEditorReactor { private IntPtr vtbl; }
 public unsafe struct ZcTransactionManager { private IntPtr state; }
 public unsafe struct ZcDbDatabase { private IntPtr state; }
+public unsafe struct ZcDbObject { private IntPtr state; }
 public unsafe struct ZcDbEntity { private IntPtr state; }
 public unsafe struct ZcDbObjectId { public int m_id; }
 public unsafe struct ZcDbSubentId { private int type; private int index; }

@@ -37,6 +37,13 @@ namespace ZaldeLix.Host
                 Marshal.FreeHGlobal((IntPtr)p);
         }
 
+        /// <summary>Frees a buffer the program handed out and clears the pointer to it.</summary>
+        public static void zcutDelBuffer(void** p)
+        {
+            Free(*p);
+            *p = null;
+        }
+
         public static void MemMove(void* destination, void* source, ulong count) =>
             Buffer.MemoryCopy(source, destination, count, count);
 
