@@ -139,6 +139,7 @@ namespace WpfUI
           m_IsInstallNLMEnable = value;
           OnPropertyChanged("IsInstallNLMEnable");
           OnPropertyChanged("IsInstallEnabled");
+          OnPropertyChanged("IsAgreeEnabled");
         }
       }
     }
@@ -160,6 +161,7 @@ namespace WpfUI
           m_bIsInstallZALDELIXEnable = value;
           OnPropertyChanged("IsInstallZALDELIXEnable");
           OnPropertyChanged("IsInstallEnabled");
+          OnPropertyChanged("IsAgreeEnabled");
         }
       }
     }

@@ -196,9 +196,9 @@ namespace WpfUI
                 m_imgIconCompleteWarning = new BitmapImage(new Uri(strImagePath + @"Icon_warning.png"));
                 
                 m_imgLogo = new BitmapImage(new Uri(strImagePath + @"Logo.png"));
-                m_imgUIActive = new BitmapImage(new Uri(strImagePath + @"ZWCADUI_Active.png"));
-                m_imgUIClassic = new BitmapImage(new Uri(strImagePath + @"ZWCADUI_Classic.png"));
-                m_imgUIRibbon = new BitmapImage(new Uri(strImagePath + @"ZWCADUI_Ribbon.png"));
+                m_imgUIActive = new BitmapImage(new Uri(strImagePath + @"ZALDELIXUI_Active.png"));
+                m_imgUIClassic = new BitmapImage(new Uri(strImagePath + @"ZALDELIXUI_Classic.png"));
+                m_imgUIRibbon = new BitmapImage(new Uri(strImagePath + @"ZALDELIXUI_Ribbon.png"));
                 // These colours come from one-pixel swatch images rather than literals, so
                 // changing the theme only needs the image files replaced.
                 m_ColorRibbonClassicBorder = this.GetColorFromImg(strImagePath + @"BD_RibbonClassic.png");
