@@ -10,113 +10,112 @@ using ZcadClassicCUI;
 
 internal partial class Module1
 {
-    [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe void ContainerOrphanAll(std._Container_base0* p0);
+    internal static unsafe void ContainerOrphanAll(std._Container_base0* p0)
+    {
+        // A _Container_base0 tracks no iterators, so none is orphaned.
+    }
 
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe void* @new(uint p0);
+    internal static unsafe void* @new(uint p0) => AllocZeroed(p0);
 
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe void delete(void* p0);
-
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe void NativeRelease(void* p0);
-
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void* malloc(uint p0);
+    internal static unsafe void delete(void* p0) => Marshal.FreeHGlobal((IntPtr)p0);
 
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe void free(void* p0);
-
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe void* NativeAllocate(uint p0);
-
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void* memmove(void* p0, void* p1, uint p2);
+    internal static unsafe void NativeRelease(void* p0) => Marshal.FreeHGlobal((IntPtr)p0);
 
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe void ThrowLengthError(sbyte* p0);
+    internal static unsafe void* malloc(uint p0) => AllocZeroed(p0);
 
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe void ThrowOutOfRange(sbyte* p0);
+    internal static unsafe void free(void* p0) => Marshal.FreeHGlobal((IntPtr)p0);
 
-    [DllImport("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe std.exception* ExceptionConstruct(std.exception* p0, std.exception* p1);
+    internal static unsafe void* NativeAllocate(uint p0) => AllocZeroed(p0);
 
-    [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe std.exception* ExceptionConstruct(std.exception* p0, sbyte** p1);
+    internal static unsafe void* memmove(void* p0, void* p1, uint p2)
+    {
+        Buffer.MemoryCopy(p1, p0, p2, p2);
+        return p0;
+    }
 
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.ThisCall, EntryPoint = "", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
-    internal static extern unsafe void ExceptionDestruct(std.exception* p0);
+    internal static unsafe void ThrowLengthError(sbyte* p0) => throw new InvalidOperationException(new string(p0));
 
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe int _wcsicmp(char* p0, char* p1);
+    internal static unsafe void ThrowOutOfRange(sbyte* p0) => throw new ArgumentOutOfRangeException(null, new string(p0));
 
-    [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
-    internal static extern unsafe char* wcsncat(char* p0, char* p1, uint p2);
+    internal static unsafe std.exception* ExceptionConstruct(std.exception* p0, std.exception* p1)
+    {
+        *p0 = *p1;
+        return p0;
+    }
 
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
-    [MethodImpl(MethodImplOptions.Unmanaged)]
-    internal static extern unsafe int _wcsnicmp(char* p0, char* p1, uint p2);
+    internal static unsafe std.exception* ExceptionConstruct(std.exception* p0, sbyte** p1)
+    {
+        p0->What = *p1;
+        return p0;
+    }
 
-    [DllImport("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true)]
+    [SuppressUnmanagedCodeSecurity]
+    internal static unsafe void ExceptionDestruct(std.exception* p0)
+    {
+        p0->What = null;
+    }
+
+    [SuppressUnmanagedCodeSecurity]
+    internal static unsafe int _wcsicmp(char* p0, char* p1) => string.Compare(new string(p0), new string(p1), StringComparison.OrdinalIgnoreCase);
+
+    [SuppressUnmanagedCodeSecurity]
+    internal static unsafe char* wcsncat(char* p0, char* p1, uint p2)
+    {
+        char* end = p0;
+        while (*end != 0)
+        {
+            end++;
+        }
+        for (uint index = 0u; index < p2 && p1[index] != 0; index++)
+        {
+            *end++ = p1[index];
+        }
+        *end = '\0';
+        return p0;
+    }
+
+    [SuppressUnmanagedCodeSecurity]
+    internal static unsafe int _wcsnicmp(char* p0, char* p1, uint p2) => string.Compare(new string(p0), 0, new string(p1), 0, (int)p2, StringComparison.OrdinalIgnoreCase);
+
+    [DllImport("gdi32.dll", CallingConvention = CallingConvention.StdCall, EntryPoint = "GetDeviceCaps", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     internal static extern unsafe int GetDeviceCaps(HDC__* p0, int p1);
 
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
+    [DllImport("zaldelix.exe", CallingConvention = CallingConvention.Cdecl, EntryPoint = "zcusReleaseUiStyleManager", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
     internal static extern void zcusReleaseUiStyleManager();
 
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
+    [DllImport("zaldelix.exe", CallingConvention = CallingConvention.Cdecl, EntryPoint = "GetProgramPath", SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
     internal static extern unsafe uint GetProgramPath(char* p0, uint p1);
 
-    [DllImport("", CallingConvention = CallingConvention.StdCall, EntryPoint = "", SetLastError = true)]
+    [DllImport("user32.dll", CallingConvention = CallingConvention.StdCall, EntryPoint = "GetDC", SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     [SuppressUnmanagedCodeSecurity]
     internal static extern unsafe HDC__* GetDC(HWND__* p0);
 
     [SuppressUnmanagedCodeSecurity]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
+    [DllImport("zaldelix.exe", CallingConvention = CallingConvention.Cdecl, EntryPoint = "GetCurrentLanguageShortName", SetLastError = true)]
     [MethodImpl(MethodImplOptions.Unmanaged)]
     internal static extern unsafe char* GetCurrentLanguageShortName();
 
     [MethodImpl(MethodImplOptions.Unmanaged)]
-    [DllImport("", CallingConvention = CallingConvention.Cdecl, EntryPoint = "", SetLastError = true)]
+    [DllImport("zaldelix.exe", CallingConvention = CallingConvention.Cdecl, EntryPoint = "zcusGetUiStyleManager", SetLastError = true)]
     [SuppressUnmanagedCodeSecurity]
     internal static extern unsafe IZwUiStyleManager* zcusGetUiStyleManager();
 
@@ -720,19 +719,19 @@ internal partial class Module1
 	}
 
     /// <summary>
-    /// Vector layout is first, last and end pointers at offsets 0, 4 and 8. Storage is freed only
+    /// Vector layout is first, last and end pointers in slots 0, 4 and 8. Storage is freed only
     /// when first is set, and afterwards all three are zeroed so the vector is empty.
     /// </summary>
     internal unsafe static void StringVectorTidy(std.m* p)
     {
-		if (*(int*)p != 0)
+		if (*(nint*)p != 0)
 		{
 			ContainerOrphanAll((std._Container_base0*)p);
 			delete(*(void**)p);
 		}
-		*(int*)p = 0;
-		*(int*)((nint)p + 4) = 0;
-		*(int*)((nint)p + 8) = 0;
+		*(nint*)p = 0;
+		*(nint*)((nint)p + 4 * PtrScale) = 0;
+		*(nint*)((nint)p + 8 * PtrScale) = 0;
 	}
 
     /// <summary>
@@ -741,28 +740,28 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void StringVectorPushBack(std.m* p, char** _Val)
     {
-		char** last = *(char***)((nint)p + 4);
+		char** last = *(char***)((nint)p + 4 * PtrScale);
 		bool isInside = !(_Val >= last) && !(*(char***)p > _Val);
 		if (isInside)
 		{
 			int index = (int)(_Val - *(char***)p);
-			if (last == *(char***)((nint)p + 8))
+			if (last == *(char***)((nint)p + 8 * PtrScale))
 			{
 				ik(p, 1u);
 			}
 			// Reads the source through the index after any growth, so it is taken from the new
 			// storage.
-			StringAllocatorConstructInside((std.n*)((nint)p + 12), *(char***)((nint)p + 4), *(char***)p + index);
-			*(char***)((nint)p + 4) = *(char***)((nint)p + 4) + 1;
+			StringAllocatorConstructInside((std.n*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), *(char***)p + index);
+			*(char***)((nint)p + 4 * PtrScale) = *(char***)((nint)p + 4 * PtrScale) + 1;
 		}
 		else
 		{
-			if (last == *(char***)((nint)p + 8))
+			if (last == *(char***)((nint)p + 8 * PtrScale))
 			{
 				ik(p, 1u);
 			}
-			StringAllocatorConstruct((std.n*)((nint)p + 12), *(char***)((nint)p + 4), _Val);
-			*(char***)((nint)p + 4) = *(char***)((nint)p + 4) + 1;
+			StringAllocatorConstruct((std.n*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), _Val);
+			*(char***)((nint)p + 4 * PtrScale) = *(char***)((nint)p + 4 * PtrScale) + 1;
 		}
 	}
 
@@ -834,32 +833,32 @@ internal partial class Module1
 
     internal unsafe static eProgramItem MenuItem_GetProgramItem(ZcadClassicMenuItemInterOp* p)
     {
-		return (eProgramItem)(*(int*)((nint)p + 16));
+		return (eProgramItem)(*(int*)((nint)p + 16 * PtrScale));
 	}
 
     internal unsafe static void MenuItem_SetProgramItem(ZcadClassicMenuItemInterOp* p, eProgramItem programItem)
     {
-		*(int*)((nint)p + 16) = (int)programItem;
+		*(int*)((nint)p + 16 * PtrScale) = (int)programItem;
 	}
 
     internal unsafe static char* MenuItem_GetGroupName(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 116);
+		return *(char**)((nint)p + 116 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetGroupName(ZcadClassicMenuItemInterOp* p, char* pGroupName)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 116), pGroupName);
+		MenuItem_AssignString(p, (char**)((nint)p + 116 * PtrScale), pGroupName);
 	}
 
     internal unsafe static char* MenuItem_GetFileName(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 124);
+		return *(char**)((nint)p + 124 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetFileName(ZcadClassicMenuItemInterOp* p, char* pFileName)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 124), pFileName);
+		MenuItem_AssignString(p, (char**)((nint)p + 124 * PtrScale), pFileName);
 	}
 
     /// <summary>
@@ -872,61 +871,61 @@ internal partial class Module1
 
     internal unsafe static void MenuItem_SetTearOffName(ZcadClassicMenuItemInterOp* p, char* pTearOffName)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 128), pTearOffName);
+		MenuItem_AssignString(p, (char**)((nint)p + 128 * PtrScale), pTearOffName);
 	}
 
     internal unsafe static char* MenuItem_GetCommand(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 76);
+		return *(char**)((nint)p + 76 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetCommand(ZcadClassicMenuItemInterOp* p, char* pCommand)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 76), pCommand);
+		MenuItem_AssignString(p, (char**)((nint)p + 76 * PtrScale), pCommand);
 	}
 
     /// <summary>
-    /// The child vector's begin and end pointers are at offsets 24 and 28. The byte distance
-    /// &gt;&gt; 2 counts 4-byte pointers, so 12 bytes gives 3 children.
+    /// The child vector's begin and end pointers are in slots 24 and 28. The byte distance over the
+    /// pointer size gives the count: 3 pointers' worth of bytes gives 3 children.
     /// </summary>
     internal unsafe static int MenuItem_GetChildCount(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 24 + 4) - *(int*)((nint)p + 24) >> 2;
+		return (int)((*(nint*)((nint)p + (24 + 4) * PtrScale) - *(nint*)((nint)p + 24 * PtrScale)) / IntPtr.Size);
 	}
 
     internal unsafe static char* MenuItem_GetDclForCheck(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 132);
+		return *(char**)((nint)p + 132 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetDclForCheck(ZcadClassicMenuItemInterOp* p, char* pDclForCheck)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 132), pDclForCheck);
+		MenuItem_AssignString(p, (char**)((nint)p + 132 * PtrScale), pDclForCheck);
 	}
 
     internal unsafe static char* MenuItem_GetDclForEnable(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 136);
+		return *(char**)((nint)p + 136 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetDclForEnable(ZcadClassicMenuItemInterOp* p, char* pDclForEnable)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 136), pDclForEnable);
+		MenuItem_AssignString(p, (char**)((nint)p + 136 * PtrScale), pDclForEnable);
 	}
 
     internal unsafe static char* MenuItem_GetDisplayName(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 68);
+		return *(char**)((nint)p + 68 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetDisplayName(ZcadClassicMenuItemInterOp* p, char* pDisplayName)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 68), pDisplayName);
+		MenuItem_AssignString(p, (char**)((nint)p + 68 * PtrScale), pDisplayName);
 	}
 
     internal unsafe static char* MenuItem_GetAliasName(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 48);
+		return *(char**)((nint)p + 48 * PtrScale);
 	}
 
     /// <summary>
@@ -935,7 +934,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void MenuItem_SetAliasName(ZcadClassicMenuItemInterOp* p, char* pAliasName)
     {
-		ZcadClassicMenuItemInterOp* ptr = (ZcadClassicMenuItemInterOp*)((nint)p + 48);
+		ZcadClassicMenuItemInterOp* ptr = (ZcadClassicMenuItemInterOp*)((nint)p + 48 * PtrScale);
 		char* current = *(char**)ptr;
 		if (current != null)
 		{
@@ -947,249 +946,249 @@ internal partial class Module1
 
     internal unsafe static int MenuItem_GetAliasListCount(ZcadClassicMenuItemInterOp* p)
     {
-		// Alias vector begin and end are at offsets 52 and 56. Byte distance >> 2 gives the
-		// element count.
-		return *(int*)((nint)p + 52 + 4) - *(int*)((nint)p + 52) >> 2;
+		// Alias vector begin and end are in slots 52 and 56. Byte distance over the pointer size
+		// gives the element count.
+		return (int)((*(nint*)((nint)p + (52 + 4) * PtrScale) - *(nint*)((nint)p + 52 * PtrScale)) / IntPtr.Size);
 	}
 
     internal unsafe static char* MenuItem_GetIdSmall(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 88);
+		return *(char**)((nint)p + 88 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIdSmall(ZcadClassicMenuItemInterOp* p, char* pIdSmall)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 88), pIdSmall);
+		MenuItem_AssignString(p, (char**)((nint)p + 88 * PtrScale), pIdSmall);
 	}
 
     internal unsafe static char* MenuItem_GetIdLarge(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 84);
+		return *(char**)((nint)p + 84 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIdLarge(ZcadClassicMenuItemInterOp* p, char* pIdLarge)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 84), pIdLarge);
+		MenuItem_AssignString(p, (char**)((nint)p + 84 * PtrScale), pIdLarge);
 	}
 
     internal unsafe static char* MenuItem_GetProgramName(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 120);
+		return *(char**)((nint)p + 120 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetProgramName(ZcadClassicMenuItemInterOp* p, char* pProgramName)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 120), pProgramName);
+		MenuItem_AssignString(p, (char**)((nint)p + 120 * PtrScale), pProgramName);
 	}
 
     internal unsafe static eClassicUiOrient MenuItem_GetOrient(ZcadClassicMenuItemInterOp* p)
     {
-		return (eClassicUiOrient)(*(int*)((nint)p + 160));
+		return (eClassicUiOrient)(*(int*)((nint)p + 160 * PtrScale));
 	}
 
     internal unsafe static void MenuItem_SetOrient(ZcadClassicMenuItemInterOp* p, eClassicUiOrient orient)
     {
-		*(int*)((nint)p + 160) = (int)orient;
+		*(int*)((nint)p + 160 * PtrScale) = (int)orient;
 	}
 
     internal unsafe static int MenuItem_GetTop(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 96);
+		return *(int*)((nint)p + 96 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetTop(ZcadClassicMenuItemInterOp* p, int nTop)
     {
-		*(int*)((nint)p + 96) = nTop;
+		*(int*)((nint)p + 96 * PtrScale) = nTop;
 	}
 
     internal unsafe static int MenuItem_GetLeft(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 100);
+		return *(int*)((nint)p + 100 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetLeft(ZcadClassicMenuItemInterOp* p, int nLeft)
     {
-		*(int*)((nint)p + 100) = nLeft;
+		*(int*)((nint)p + 100 * PtrScale) = nLeft;
 	}
 
     internal unsafe static int MenuItem_GetRow(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 104);
+		return *(int*)((nint)p + 104 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetRow(ZcadClassicMenuItemInterOp* p, int nRow)
     {
-		*(int*)((nint)p + 104) = nRow;
+		*(int*)((nint)p + 104 * PtrScale) = nRow;
 	}
 
     internal unsafe static int MenuItem_GetItemLeft(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 108);
+		return *(int*)((nint)p + 108 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetItemLeft(ZcadClassicMenuItemInterOp* p, int nItemLeft)
     {
-		*(int*)((nint)p + 108) = nItemLeft;
+		*(int*)((nint)p + 108 * PtrScale) = nItemLeft;
 	}
 
     internal unsafe static int MenuItem_GetItemTop(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 112);
+		return *(int*)((nint)p + 112 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetItemTop(ZcadClassicMenuItemInterOp* p, int nItemTop)
     {
-		*(int*)((nint)p + 112) = nItemTop;
+		*(int*)((nint)p + 112 * PtrScale) = nItemTop;
 	}
 
     internal unsafe static eClassicUiControl MenuItem_GetControlType(ZcadClassicMenuItemInterOp* p)
     {
-		return (eClassicUiControl)(*(int*)((nint)p + 164));
+		return (eClassicUiControl)(*(int*)((nint)p + 164 * PtrScale));
 	}
 
     internal unsafe static void MenuItem_SetControlType(ZcadClassicMenuItemInterOp* p, eClassicUiControl controlType)
     {
-		*(int*)((nint)p + 164) = (int)controlType;
+		*(int*)((nint)p + 164 * PtrScale) = (int)controlType;
 	}
 
     internal unsafe static char* MenuItem_GetIcon(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 140);
+		return *(char**)((nint)p + 140 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIcon(ZcadClassicMenuItemInterOp* p, char* pIcon)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 140), pIcon);
+		MenuItem_AssignString(p, (char**)((nint)p + 140 * PtrScale), pIcon);
 	}
 
     internal unsafe static char* MenuItem_GetMacro(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 144);
+		return *(char**)((nint)p + 144 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetMacro(ZcadClassicMenuItemInterOp* p, char* pMacro)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 144), pMacro);
+		MenuItem_AssignString(p, (char**)((nint)p + 144 * PtrScale), pMacro);
 	}
 
     internal unsafe static IZcadClassicMenuItem* MenuItem_GetParentItem(ZcadClassicMenuItemInterOp* p)
     {
-		return *(IZcadClassicMenuItem**)((nint)p + 20);
+		return *(IZcadClassicMenuItem**)((nint)p + 20 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetParentItem(ZcadClassicMenuItemInterOp* p, IZcadClassicMenuItem* pParentItem)
     {
-		*(IZcadClassicMenuItem**)((nint)p + 20) = pParentItem;
+		*(IZcadClassicMenuItem**)((nint)p + 20 * PtrScale) = pParentItem;
 	}
 
     internal unsafe static eClassicUiType MenuItem_GetType(ZcadClassicMenuItemInterOp* p)
     {
-		return (eClassicUiType)(*(int*)((nint)p + 168));
+		return (eClassicUiType)(*(int*)((nint)p + 168 * PtrScale));
 	}
 
     internal unsafe static void MenuItem_SetType(ZcadClassicMenuItemInterOp* p, eClassicUiType iType)
     {
-		*(int*)((nint)p + 168) = (int)iType;
+		*(int*)((nint)p + 168 * PtrScale) = (int)iType;
 	}
 
     internal unsafe static eClassicUiContext MenuItem_GetMenuContext(ZcadClassicMenuItemInterOp* p)
     {
-		return (eClassicUiContext)(*(int*)((nint)p + 172));
+		return (eClassicUiContext)(*(int*)((nint)p + 172 * PtrScale));
 	}
 
     internal unsafe static void MenuItem_SetMenuContext(ZcadClassicMenuItemInterOp* p, eClassicUiContext iMenuContext)
     {
-		*(int*)((nint)p + 172) = (int)iMenuContext;
+		*(int*)((nint)p + 172 * PtrScale) = (int)iMenuContext;
 	}
 
     internal unsafe static int MenuItem_GetIsContextMenu(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 148);
+		return *(int*)((nint)p + 148 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIsContextMenu(ZcadClassicMenuItemInterOp* p, int bIsContextMenu)
     {
-		*(int*)((nint)p + 148) = bIsContextMenu;
+		*(int*)((nint)p + 148 * PtrScale) = bIsContextMenu;
 	}
 
     internal unsafe static int MenuItem_GetIsVisible(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 40);
+		return *(int*)((nint)p + 40 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIsVisible(ZcadClassicMenuItemInterOp* p, int bIsVisible)
     {
-		*(int*)((nint)p + 40) = bIsVisible;
+		*(int*)((nint)p + 40 * PtrScale) = bIsVisible;
 	}
 
     internal unsafe static char* MenuItem_GetHelpText(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 80);
+		return *(char**)((nint)p + 80 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetHelpText(ZcadClassicMenuItemInterOp* p, char* pHelpText)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 80), pHelpText);
+		MenuItem_AssignString(p, (char**)((nint)p + 80 * PtrScale), pHelpText);
 	}
 
     internal unsafe static char* MenuItem_GetAccelerator(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 156);
+		return *(char**)((nint)p + 156 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetAccelerator(ZcadClassicMenuItemInterOp* p, char* pAccelerator)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 156), pAccelerator);
+		MenuItem_AssignString(p, (char**)((nint)p + 156 * PtrScale), pAccelerator);
 	}
 
     internal unsafe static int MenuItem_GetIsAvailableWhenNoDoc(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 152);
+		return *(int*)((nint)p + 152 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetIsAvailableWhenNoDoc(ZcadClassicMenuItemInterOp* p, int bIsAvailableWhenNoDo)
     {
-		*(int*)((nint)p + 152) = bIsAvailableWhenNoDo;
+		*(int*)((nint)p + 152 * PtrScale) = bIsAvailableWhenNoDo;
 	}
 
     internal unsafe static char* MenuItem_GetPuid(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 4);
+		return *(char**)((nint)p + 4 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetPuid(ZcadClassicMenuItemInterOp* p, char* pPuid)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 4), pPuid);
+		MenuItem_AssignString(p, (char**)((nint)p + 4 * PtrScale), pPuid);
 	}
 
     internal unsafe static char* MenuItem_GetUid(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 8);
+		return *(char**)((nint)p + 8 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetUid(ZcadClassicMenuItemInterOp* p, char* pUid)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 8), pUid);
+		MenuItem_AssignString(p, (char**)((nint)p + 8 * PtrScale), pUid);
 	}
 
     internal unsafe static char* MenuItem_GetMacroId(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 12);
+		return *(char**)((nint)p + 12 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetMacroId(ZcadClassicMenuItemInterOp* p, char* pMacroId)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 12), pMacroId);
+		MenuItem_AssignString(p, (char**)((nint)p + 12 * PtrScale), pMacroId);
 	}
 
     internal unsafe static char* MenuItem_GetDescription(ZcadClassicMenuItemInterOp* p)
     {
-		return *(char**)((nint)p + 72);
+		return *(char**)((nint)p + 72 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetDescription(ZcadClassicMenuItemInterOp* p, char* pDescription)
     {
-		MenuItem_AssignString(p, (char**)((nint)p + 72), pDescription);
+		MenuItem_AssignString(p, (char**)((nint)p + 72 * PtrScale), pDescription);
 	}
 
     /// <summary>
@@ -1258,12 +1257,12 @@ internal partial class Module1
 
     internal unsafe static int MenuItem_GetItemCreateFromExternal(ZcadClassicMenuItemInterOp* p)
     {
-		return *(int*)((nint)p + 176);
+		return *(int*)((nint)p + 176 * PtrScale);
 	}
 
     internal unsafe static void MenuItem_SetItemCreateFromExternal(ZcadClassicMenuItemInterOp* p, int bItemCreateFromExternal)
     {
-		*(int*)((nint)p + 176) = bItemCreateFromExternal;
+		*(int*)((nint)p + 176 * PtrScale) = bItemCreateFromExternal;
 	}
 
     /// <summary>
@@ -1271,14 +1270,14 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void ItemVectorTidy(std.af* p)
     {
-		if (*(int*)p != 0)
+		if (*(nint*)p != 0)
 		{
 			ContainerOrphanAll((std._Container_base0*)p);
 			delete(*(void**)p);
 		}
-		*(int*)p = 0;
-		*(int*)((nint)p + 4) = 0;
-		*(int*)((nint)p + 8) = 0;
+		*(nint*)p = 0;
+		*(nint*)((nint)p + 4 * PtrScale) = 0;
+		*(nint*)((nint)p + 8 * PtrScale) = 0;
 	}
 
     /// <summary>
@@ -1287,26 +1286,26 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void ItemVectorPushBack(std.af* p, IZcadClassicMenuItem** _Val)
     {
-		IZcadClassicMenuItem** last = *(IZcadClassicMenuItem***)((nint)p + 4);
+		IZcadClassicMenuItem** last = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale);
 		bool isInside = !(_Val >= last) && !(*(IZcadClassicMenuItem***)p > _Val);
 		if (isInside)
 		{
 			int index = (int)(_Val - *(IZcadClassicMenuItem***)p);
-			if (last == *(IZcadClassicMenuItem***)((nint)p + 8))
+			if (last == *(IZcadClassicMenuItem***)((nint)p + 8 * PtrScale))
 			{
 				mc(p, 1u);
 			}
-			ItemAllocatorConstructInside((std.ag*)((nint)p + 12), *(IZcadClassicMenuItem***)((nint)p + 4), *(IZcadClassicMenuItem***)p + index);
-			*(IZcadClassicMenuItem***)((nint)p + 4) = *(IZcadClassicMenuItem***)((nint)p + 4) + 1;
+			ItemAllocatorConstructInside((std.ag*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), *(IZcadClassicMenuItem***)p + index);
+			*(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) + 1;
 		}
 		else
 		{
-			if (last == *(IZcadClassicMenuItem***)((nint)p + 8))
+			if (last == *(IZcadClassicMenuItem***)((nint)p + 8 * PtrScale))
 			{
 				mc(p, 1u);
 			}
-			ItemAllocatorConstruct((std.ag*)((nint)p + 12), *(IZcadClassicMenuItem***)((nint)p + 4), _Val);
-			*(IZcadClassicMenuItem***)((nint)p + 4) = *(IZcadClassicMenuItem***)((nint)p + 4) + 1;
+			ItemAllocatorConstruct((std.ag*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), _Val);
+			*(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) + 1;
 		}
 	}
 
@@ -1599,7 +1598,7 @@ internal partial class Module1
     {
 		if (!(0 == (nint)pDatabase))
 		{
-			if (*(void**)((nint)p + 8) != pDatabase)
+			if (*(void**)((nint)p + 8 * PtrScale) != pDatabase)
 			{
 				gc((ZcadCuixInterOpDatabase*)pDatabase);
 				delete((void*)pDatabase);
