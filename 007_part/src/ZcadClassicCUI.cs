@@ -91,20 +91,21 @@ namespace ZcadClassicCUI
 
     /// <summary>
     /// The module's menu item, in native memory. Its fields sit at the 4-byte slots of the x86
-    /// layout (0 the interface, 4 Puid ... 176 ItemCreateFromExternal, 180 bytes); a slot is
-    /// pointer-wide, so every offset is scaled by Module1.PtrScale.
+    /// layout (4 Puid ... 176 ItemCreateFromExternal, 180 bytes); a slot is pointer-wide, so every
+    /// offset is scaled by Module1.PtrScale. Slot 0 belongs to the interface, whose members dispatch
+    /// statically here, so it stays empty; the same holds for the two structs below.
     /// </summary>
     internal struct ZcadClassicMenuItemInterOp
     {
     }
 
-    /// <summary>The module's database object: 0 the interface, +4 a GCHandle (int) to a ZcUd.Database.</summary>
+    /// <summary>The module's database object: +4 a GCHandle (int) to a ZcUd.Database; 8 bytes.</summary>
     internal struct ZcadCuixInterOpDatabase
     {
     }
 
     /// <summary>
-    /// The module's manager, 24 bytes: 0 the interface, +4 a GCHandle (int) to a ZwCui.Manager,
+    /// The module's manager, 24 bytes: +4 a GCHandle (int) to a ZwCui.Manager,
     /// +8 (pointer-wide slot) the main database, +12 an int that Reset clears.
     /// </summary>
     internal struct ZcadCuiManager

@@ -12,6 +12,9 @@ namespace ZaldeLix.Host
     {
         static partial void AddClassicUiCommands(Dictionary<string, Action<string[]>> table)
         {
+            // The CAD loads the CUIX module at its start; the module's load hook says whether it may be used.
+            if (!Module1.zcrxDelegatedLoadEntry())
+                return;
             table["CUILOAD"] = LoadClassicUi;
             table["CUISAVE"] = SaveClassicUi;
         }
