@@ -19,14 +19,13 @@ namespace ZaldeLix.Host
         [STAThread]
         public static int Main(string[] args)
         {
-            int code = Run(args, Console.In, Console.Out);
-            ApiLoader.Terminate();
-            return code;
+            return Run(args, Console.In, Console.Out);
         }
 
         /// <summary>
         /// Runs one session. The API is started once per process, as the CAD starts it once; a
-        /// session ends with its drawings closed. Tests start the program in-process through here.
+        /// session ends with its drawings closed and its plug-ins' commands unloaded. Tests start
+        /// the program in-process through here.
         /// </summary>
         public static int Run(string[] args, TextReader input, TextWriter output)
         {
@@ -63,6 +62,8 @@ namespace ZaldeLix.Host
                     break;
             }
             DocManager.CloseAll();
+            // The program's end unloads the plug-ins' commands.
+            ApiLoader.Terminate();
             return 0;
         }
 

@@ -15,8 +15,14 @@ namespace ZwManaged.Tests
         {
             List<string> all = new List<string> { "--load", typeof(HostSession).Assembly.Location };
             all.AddRange(args);
+            return RunBare(all.ToArray(), lines);
+        }
+
+        /// <summary>Starts the program with exactly the given arguments.</summary>
+        public static string RunBare(string[] args, params string[] lines)
+        {
             StringWriter output = new StringWriter();
-            Program.Run(all.ToArray(), new StringReader(string.Join("\n", lines) + "\n"), output);
+            Program.Run(args, new StringReader(string.Join("\n", lines) + "\n"), output);
             return output.ToString();
         }
     }

@@ -112,11 +112,14 @@ namespace ZaldeLix.Host
         /// Closes a drawing, saving it first when a file name is given. A reactor may veto the
         /// close while it is told that the close begins; then the document stays open.
         /// </summary>
-        public static bool Close(HostDocument doc, string saveAs)
+        public static bool Close(HostDocument doc, string saveAs) => Close(doc, saveAs, false);
+
+        private static bool Close(HostDocument doc, string saveAs, bool force)
         {
             ZcDbDatabase* db = (ZcDbDatabase*)doc.Database.UnmanagedObject;
             Reactors.Vetoed = false;
-            Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginClose; if (f != null) f(r.ToPointer(), db); });
+            if (!force)
+                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginClose; if (f != null) f(r.ToPointer(), db); });
             if (Reactors.Vetoed)
             {
                 Reactors.Vetoed = false;
@@ -183,16 +186,11 @@ namespace ZaldeLix.Host
             Reactors.Vetoed = false;
         }
 
-        /// <summary>Closes every drawing without saving (the end of a session).</summary>
+        /// <summary>Closes every drawing without saving and without asking (the end of a session).</summary>
         public static void CloseAll()
         {
             foreach (HostDocument doc in s_documents.ToArray())
-            {
-                Reactors.Vetoed = false;
-                Close(doc, null);
-            }
-            s_documents.Clear();
-            Current = null;
+                Close(doc, null, true);
         }
 
         internal static void CallString(delegate*<void*, char*, void> f, IntPtr reactor, string text)
