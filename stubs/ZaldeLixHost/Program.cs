@@ -98,7 +98,7 @@ namespace ZaldeLix.Host
             if (command != null)
                 CommandTable.Run(command);
             else if (HostCommands.Table.TryGetValue(name, out hostCommand))
-                hostCommand(rest);
+                CommandTable.RunBuiltIn(name, () => hostCommand(rest));
             else
             {
                 CommandTable.Unknown(name);
@@ -160,16 +160,8 @@ namespace ZaldeLix.Host
             table["OPEN"] = args =>
             {
                 string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Drawing file name: ");
-                if (string.IsNullOrEmpty(path))
-                    return;
-                try
-                {
+                if (!string.IsNullOrEmpty(path))
                     DocManager.Open(path);
-                }
-                catch (EvnoTec.ZaldeLix.Runtime.Exception e)
-                {
-                    CommandLine.Write("Cannot open " + path + ": " + e.Message + Environment.NewLine);
-                }
             };
             table["CLOSE"] = args =>
             {

@@ -71,6 +71,7 @@ namespace ZwManaged.Tests
             Document doc = dm.MdiActiveDocument;
             doc.CommandWillStart += (s, e) => Log += "start " + e.GlobalCommandName + ";";
             doc.CommandEnded += (s, e) => Log += "end " + e.GlobalCommandName + ";";
+            doc.CommandFailed += (s, e) => Log += "failed " + e.GlobalCommandName + ";";
             doc.UnknownCommand += (s, e) => Log += "unknown " + e.GlobalCommandName + ";";
             doc.LispWillStart += (s, e) => Log += "lisp " + e.FirstLine + ";";
             doc.LispEnded += (s, e) => Log += "lisp ended;";
@@ -259,8 +260,9 @@ namespace ZwManaged.Tests
         public void DocumentEventsFollowCommandsAndCloseCanBeVetoed()
         {
             AppCommands.Log = "";
-            string output = HostSession.Run("AP_WATCH", "AP_HELLO", "NOPE", "(ap-add 1)", "AP_KEEP", "CLOSE", "AP_DB");
+            string output = HostSession.Run("AP_WATCH", "AP_HELLO", "NOPE", "(ap-add 1)", "OPEN /no/such.dwg", "AP_KEEP", "CLOSE", "AP_DB");
             Assert.Contains("start AP_HELLO;end AP_HELLO;unknown NOPE;lisp (ap-add 1);lisp ended;", AppCommands.Log);
+            Assert.Contains("start OPEN;failed OPEN;", AppCommands.Log);
             Assert.Contains("begin close;close aborted;", AppCommands.Log);
             Assert.Contains("The drawing was not closed.", output);
             Assert.Contains("database True, transaction AppTransaction, True", output);

@@ -108,6 +108,35 @@ namespace ZaldeLix.Host
                 Reactors.EachEditor(now, (r, v) => DocManager.CallString(((ZcEditorReactorVtbl*)v)->commandEnded, r, name));
         }
 
+        /// <summary>
+        /// Runs one of the program's own commands with the same notifications; a command that
+        /// throws is reported as failed and on the command line.
+        /// </summary>
+        public static void RunBuiltIn(string name, Action body)
+        {
+            HostDocument doc = DocManager.Current;
+            name = name.ToUpperInvariant();
+            Reactors.EachEditor(doc, (r, v) => DocManager.CallString(((ZcEditorReactorVtbl*)v)->commandWillStart, r, name));
+            CommandLine.Cancelled = false;
+            string outcome = "ended";
+            try
+            {
+                body();
+                if (CommandLine.Cancelled)
+                    outcome = "cancelled";
+            }
+            catch (Exception e) when (!(e is OutOfMemoryException))
+            {
+                outcome = "failed";
+                CommandLine.Write(name + " failed: " + e.Message + Environment.NewLine);
+            }
+            HostDocument now = DocManager.Documents.Contains(doc) ? doc : DocManager.Current;
+            Reactors.EachEditor(now, (r, v) => DocManager.CallString(
+                outcome == "failed" ? ((ZcEditorReactorVtbl*)v)->commandFailed
+                : outcome == "cancelled" ? ((ZcEditorReactorVtbl*)v)->commandCancelled
+                : ((ZcEditorReactorVtbl*)v)->commandEnded, r, name));
+        }
+
         /// <summary>Tells the editor reactors that a typed name is no command.</summary>
         public static void Unknown(string name)
         {
