@@ -1,0 +1,179 @@
+// The C++/CLI module's own runtime pieces that Module1 and 001's std shells call: the module start-up
+// state, its holder and exception types, and the declarations of its native helpers (their code is
+// native and is not rebuilt; no job reaches them).
+using System;
+using System.Runtime.CompilerServices;
+using System.Runtime.InteropServices;
+using System.Security;
+using d;
+
+namespace d
+{
+    /// <summary>Holds a GC handle in its first pointer-sized slot.</summary>
+    internal struct dl
+    {
+        public IntPtr m_Handle;
+    }
+}
+
+internal struct LanguageSupport
+{
+    public dl m_Holder;
+}
+
+internal enum __enative_startup_state
+{
+    __uninitialized,
+    __initializing,
+    __initialized
+}
+
+internal static class Progress
+{
+    internal enum State
+    {
+        NotStarted,
+        Started,
+        Completed
+    }
+}
+
+internal unsafe struct _GUID
+{
+    public uint Data1;
+    public ushort Data2;
+    public ushort Data3;
+    public fixed byte Data4[8];
+}
+
+internal struct _EXCEPTION_POINTERS
+{
+    public IntPtr ExceptionRecord;
+    public IntPtr ContextRecord;
+}
+
+internal class ThisModule
+{
+}
+
+internal class ModuleLoadException : Exception
+{
+    public ModuleLoadException(string message) : base(message) { }
+    public ModuleLoadException(string message, Exception innerException) : base(message, innerException) { }
+}
+
+internal class ModuleLoadExceptionHandlerException : ModuleLoadException
+{
+    public ModuleLoadExceptionHandlerException(string message, Exception innerException, Exception nestedException)
+        : base(message, innerException)
+    {
+        NestedException = nestedException;
+    }
+
+    public Exception NestedException { get; private set; }
+}
+
+/// <summary>Runs the module's unload handlers when the domain unloads or the process exits.</summary>
+internal class ModuleUninitializer
+{
+    internal static readonly ModuleUninitializer _ModuleUninitializer = new ModuleUninitializer();
+
+    internal void AddHandler(EventHandler handler)
+    {
+        AppDomain.CurrentDomain.DomainUnload += handler;
+        AppDomain.CurrentDomain.ProcessExit += handler;
+    }
+}
+
+internal partial class Module1
+{
+    [FixedAddressValueType]
+    internal static uint __native_dllmain_reason = uint.MaxValue;
+
+    [FixedAddressValueType]
+    internal static uint __native_vcclrit_reason = uint.MaxValue;
+
+    internal static __enative_startup_state __native_startup_state;
+    internal static bool wo;
+    internal static bool wp;
+    internal static bool wq;
+    internal static bool wu;
+    internal static int wr;
+    internal static uint wy;
+    internal unsafe static delegate*<void>* wz;
+    internal unsafe static delegate*<void>* xa;
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static extern bool aaa();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static extern bool aab();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void aae();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void aas(LanguageSupport* support);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void aav();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void abi(object value);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern object abj();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void abk();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void _app_exit_callback();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal static extern void _exit_callback();
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void zg(int triangulator, int* indices);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void aaq(AcDMMWideString* target, AcDMMWideString* source);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void aar(AcDMMWideString* target);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void akd(std.ChunkHandle* target, std.ChunkHandle* source);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void akk(std.NodeRef* target, std.NodeRef* source);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void akp(std.ValueRef* target, std.ValueRef* source);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void avm(std.SlotRef* target, std.SlotRef* source);
+
+    [SuppressUnmanagedCodeSecurity]
+    [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
+    internal unsafe static extern void aqx(std.KeyRef* target, std.KeyRef* source);
+}
