@@ -69,6 +69,7 @@ namespace LanmeZo
 
         private void newMaterial_ButtonClick(object sender, EventArgs e)
         {
+            newMaterial.ShowDropDown();
         }
 
         private void materialList_MouseDown(object sender, MouseEventArgs e)

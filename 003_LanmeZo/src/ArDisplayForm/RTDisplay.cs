@@ -5,7 +5,7 @@ namespace ArDisplayForm
 	/// <summary>
 	/// This class creats the top-level Control "RTDisplay"
 	/// </summary>
-	public class RTDisplay : System.Windows.Forms.UserControl
+	public partial class RTDisplay : System.Windows.Forms.UserControl
 	{
 		/// <summary>
 		/// Dispose never frees this pointer; only the base control resources are released here.

@@ -46,7 +46,7 @@ namespace LanmeZo
         /// <summary>
         /// Only stores the pointer and always reports success.
         /// </summary>
-        private unsafe int Init(CSunDlg* pSunDlg)
+        public unsafe int Init(CSunDlg* pSunDlg)
         {
             this.m_pSunDlg = pSunDlg;
             return 1;

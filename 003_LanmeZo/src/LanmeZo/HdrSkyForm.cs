@@ -97,7 +97,7 @@ namespace LanmeZo
             180,
             0,
             0,
-            0});
+            -2147483648});
             this.HdrRotation.Name = "HdrRotation";
             this.HdrRotation.Size = new System.Drawing.Size(82, 20);
             this.HdrRotation.TabIndex = 12;
@@ -228,6 +228,7 @@ namespace LanmeZo
         }
         private void Mirror_CheckedChanged(object sender, EventArgs e)
         {
+            SetSky(CCPServices.SkyMirror, Mirror.Checked ? 1 : 0);
         }
         /// <summary>
         /// A left click turns the dial position into a compass angle: 0 is straight up, growing

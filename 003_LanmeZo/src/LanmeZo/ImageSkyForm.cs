@@ -338,7 +338,10 @@ namespace LanmeZo
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
                 decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
-                ImageAz.Value = angle;
+                // atan2 gives -180 to 180; the box runs 0 to 359.99, so the left half wraps round.
+                if (angle < 0)
+                    angle += 360;
+                ImageAz.Value = Math.Min(angle, ImageAz.Maximum);
             }
         }
         /// <summary>
@@ -354,7 +357,10 @@ namespace LanmeZo
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
                 decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
-                ImageAz.Value = angle;
+                // atan2 gives -180 to 180; the box runs 0 to 359.99, so the left half wraps round.
+                if (angle < 0)
+                    angle += 360;
+                ImageAz.Value = Math.Min(angle, ImageAz.Maximum);
             }
         }
         /// <summary>

@@ -73,6 +73,8 @@ namespace LanmeZo
 
 	     try
 	     {
+			 // Value changes made while the controls are set up reach no handler; NavForm_Shown clears it.
+			 m_bIgnore = 1;
 	    	 InitializeComponent();
 
 			 m_Initialized = 0;

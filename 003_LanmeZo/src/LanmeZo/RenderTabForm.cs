@@ -40,6 +40,8 @@ namespace LanmeZo
 		//######################################################################
        public unsafe RenderTabForm()
 		{
+			// Value changes made while the controls are set up reach no handler.
+			m_bIgnore = 1;
 			// InitializeComponent must run first, because Init sets properties on controls that
 			// are created there.
 			InitializeComponent();
