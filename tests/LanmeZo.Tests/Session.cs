@@ -67,17 +67,23 @@ namespace LanmeZo.Tests
         public static ToolStripItem Item(this Control root, string name)
         {
             foreach (Control c in All(root))
-            {
-                var strips = new List<ToolStrip>();
-                if (c is ToolStrip) strips.Add((ToolStrip)c);
-                if (c.ContextMenuStrip != null) strips.Add(c.ContextMenuStrip);
-                foreach (ToolStrip strip in strips)
-                {
-                    ToolStripItem[] found = strip.Items.Find(name, true);
-                    if (found.Length > 0) return found[0];
-                }
-            }
+                foreach (ToolStrip strip in new[] { c as ToolStrip, c.ContextMenuStrip })
+                    if (strip != null)
+                        foreach (ToolStripItem item in Items(strip.Items))
+                            if (item.Name == name)
+                                return item;
             throw new ArgumentException(name);
+        }
+
+        private static IEnumerable<ToolStripItem> Items(ToolStripItemCollection items)
+        {
+            foreach (ToolStripItem item in items)
+            {
+                yield return item;
+                if (item is ToolStripDropDownItem)
+                    foreach (ToolStripItem sub in Items(((ToolStripDropDownItem)item).DropDownItems))
+                        yield return sub;
+            }
         }
 
         public static IEnumerable<Control> All(Control root)
