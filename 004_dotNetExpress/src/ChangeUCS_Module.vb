@@ -8,8 +8,8 @@ Imports EvnoTec.ZaldeLix.EditorInput 'Select Object, entity selection ...
 
 Module ChangeUCS_Module
     ''' <summary>
-    ''' RotationAng is in radians. The UCS origin is kept, and the new axes come from the database's
-    ''' current UCS axes. With RotationAng 0 and a world UCS, the result is identity.
+    ''' RotationAng is in radians. The UCS origin is kept, and both of the database's current UCS axes
+    ''' turn by RotationAng about Z. With RotationAng 0 the UCS stays as it is.
     ''' </summary>
     Public Sub RotateUCS(ByVal RotationAng As Double)
         Dim acActiveDoc As Document = Application.DocumentManager.MdiActiveDocument
@@ -20,10 +20,10 @@ Module ChangeUCS_Module
         Dim acVec2DUcsxdir As Vector2d = New EvnoTec.ZaldeLix.Geometry.Vector2d(acCurDb.Ucsxdir.X, acCurDb.Ucsxdir.Y)
         Dim dUcsAng As Double = acVec2DUcsxdir.Angle
         Dim acPt3dUcsOrg As Point3d = acCurDb.Ucsorg
-        Dim acVec3dNewUcsxdir As Vector3d = New Vector3d(acCurDb.Ucsxdir.X * Math.Cos(RotationAng) + acCurDb.Ucsxdir.Y * Math.Sin(RotationAng),
+        Dim acVec3dNewUcsxdir As Vector3d = New Vector3d(acCurDb.Ucsxdir.X * Math.Cos(RotationAng) - acCurDb.Ucsxdir.Y * Math.Sin(RotationAng),
                                                           acCurDb.Ucsxdir.X * Math.Sin(RotationAng) + acCurDb.Ucsxdir.Y * Math.Cos(RotationAng), 0)
-        Dim acVec3dNewUcsydir As Vector3d = New Vector3d(-(acCurDb.Ucsydir.X * Math.Cos(RotationAng) + acCurDb.Ucsydir.Y * Math.Sin(RotationAng)),
-                                                         -acCurDb.Ucsydir.X * Math.Sin(RotationAng) + acCurDb.Ucsydir.Y * Math.Cos(RotationAng), 0)
+        Dim acVec3dNewUcsydir As Vector3d = New Vector3d(acCurDb.Ucsydir.X * Math.Cos(RotationAng) - acCurDb.Ucsydir.Y * Math.Sin(RotationAng),
+                                                         acCurDb.Ucsydir.X * Math.Sin(RotationAng) + acCurDb.Ucsydir.Y * Math.Cos(RotationAng), 0)
         ' The Z axis is the cross product, so it stays perpendicular to both new in-plane axes.
         Dim acVec3dUcsZ As Vector3d = acVec3dNewUcsxdir.CrossProduct(acVec3dNewUcsydir)
 

@@ -13,7 +13,7 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
 {
     public enum DwgVersion { AC1015 = 23, AC1018 = 25, AC1021 = 27, AC1024 = 29, AC1027 = 31, Current = 31 }
 
-    public sealed class BlockTableRecord : DBObject, IEnumerable<ObjectId>
+    public sealed partial class BlockTableRecord : DBObject, IEnumerable<ObjectId>
     {
         internal readonly List<ObjectId> m_entities = new List<ObjectId>();
 
@@ -34,7 +34,7 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
         IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
-    public sealed class Database : RXObject
+    public sealed partial class Database : RXObject
     {
         private readonly List<DBObject> m_objects = new List<DBObject>();
         private readonly TransactionManager m_transactionManager;
@@ -149,6 +149,8 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
                     ObjectId id = db.AddObject(e, ms.ObjectId);
                     ms.m_entities.Add(id);
                 }
+                else
+                    DrawingFileTables.Read(db, w[0], lines[i]);
             }
         }
 
@@ -159,6 +161,8 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
             yield return "VAR UCSORG " + FormatPoint(db.Ucsorg);
             yield return "VAR UCSXDIR " + FormatVector(db.Ucsxdir);
             yield return "VAR UCSYDIR " + FormatVector(db.Ucsydir);
+            foreach (string line in DrawingFileTables.Write(db))
+                yield return line;
             foreach (Entity e in db.CurrentSpaceEntities())
             {
                 IFileEntity fe = e as IFileEntity;
@@ -334,7 +338,7 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
         protected override void DeleteUnmanagedObject() { }
     }
 
-    public class HostApplicationServices
+    public partial class HostApplicationServices
     {
         public static HostApplicationServices Current { get; set; } = new HostApplicationServices();
 
