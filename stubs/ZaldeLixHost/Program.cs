@@ -113,17 +113,17 @@ namespace ZaldeLix.Host
         /// </summary>
         private static unsafe bool Quit()
         {
-            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginQuit; if (f != null) f(r.ToPointer()); });
+            Reactors.EachEditor(null, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->beginQuit; if (f != null) f(r.ToPointer()); });
             foreach (HostDocument d in new List<HostDocument>(DocManager.Documents))
             {
                 if (!DocManager.Close(d, null))
                 {
-                    Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitAborted; if (f != null) f(r.ToPointer()); });
+                    Reactors.EachEditor(null, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->quitAborted; if (f != null) f(r.ToPointer()); });
                     CommandLine.Write("Quit cancelled." + Environment.NewLine);
                     return false;
                 }
             }
-            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitWillStart; if (f != null) f(r.ToPointer()); });
+            Reactors.EachEditor(null, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->quitWillStart; if (f != null) f(r.ToPointer()); });
             return true;
         }
 

@@ -125,7 +125,7 @@ namespace ZaldeLix.Host
                 if (CommandLine.Cancelled)
                     outcome = "cancelled";
             }
-            catch (Exception e) when (!(e is OutOfMemoryException))
+            catch (System.Exception e) when (!(e is OutOfMemoryException))
             {
                 outcome = "failed";
                 CommandLine.Write(name + " failed: " + e.Message + Environment.NewLine);
@@ -142,7 +142,7 @@ namespace ZaldeLix.Host
         {
             Reactors.EachEditor(DocManager.Current, (r, v) =>
             {
-                var f = ((ZcEditorReactorVtbl*)v)->unknownCommand;
+                var f = (delegate*<void*, char*, void*, void>)((ZcEditorReactorVtbl*)v)->unknownCommand;
                 if (f != null)
                     fixed (char* s = name) f(r.ToPointer(), s, null);
             });
@@ -171,9 +171,9 @@ namespace ZaldeLix.Host
                 s_argBuffer = IntPtr.Zero;
             }
             if (CommandLine.Cancelled)
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->lispCancelled; if (f != null) f(r.ToPointer()); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->lispCancelled; if (f != null) f(r.ToPointer()); });
             else
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->lispEnded; if (f != null) f(r.ToPointer()); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->lispEnded; if (f != null) f(r.ToPointer()); });
             return LispResult;
         }
 

@@ -81,7 +81,7 @@ namespace ZaldeLix.Host
             }
             Reactors.EachEditor(opener, (r, v) =>
             {
-                var f = ((ZcEditorReactorVtbl*)v)->endDwgOpen;
+                var f = (delegate*<void*, char*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->endDwgOpen;
                 if (f != null)
                     fixed (char* s = name) f(r.ToPointer(), s, (ZcDbDatabase*)db.UnmanagedObject);
             });
@@ -119,14 +119,14 @@ namespace ZaldeLix.Host
             ZcDbDatabase* db = (ZcDbDatabase*)doc.Database.UnmanagedObject;
             Reactors.Vetoed = false;
             if (!force)
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginClose; if (f != null) f(r.ToPointer(), db); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->beginClose; if (f != null) f(r.ToPointer(), db); });
             if (Reactors.Vetoed)
             {
                 Reactors.Vetoed = false;
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->docCloseAborted; if (f != null) f(r.ToPointer(), db); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->docCloseAborted; if (f != null) f(r.ToPointer(), db); });
                 return false;
             }
-            Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->docCloseWillStart; if (f != null) f(r.ToPointer(), db); });
+            Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->docCloseWillStart; if (f != null) f(r.ToPointer(), db); });
             if (saveAs != null)
                 doc.Database.SaveAs(saveAs, DwgVersion.Current);
             Reactors.EachDocManager((r, v) => Call(((ZcApDocManagerReactorVtbl*)v)->documentToBeDestroyed, r, doc.Pointer));
@@ -156,14 +156,14 @@ namespace ZaldeLix.Host
             fixed (char* cmd = command ?? "")
             {
                 char* c = cmd;
-                Reactors.EachDocManager((r, v) => { var f = ((ZcApDocManagerReactorVtbl*)v)->documentLockModeWillChange; if (f != null) f(r.ToPointer(), doc.Pointer, old, mode, old, c); });
+                Reactors.EachDocManager((r, v) => { var f = (delegate*<void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void>)((ZcApDocManagerReactorVtbl*)v)->documentLockModeWillChange; if (f != null) f(r.ToPointer(), doc.Pointer, old, mode, old, c); });
                 doc.LockMode = mode;
-                Reactors.EachDocManager((r, v) => { var f = ((ZcApDocManagerReactorVtbl*)v)->documentLockModeChanged; if (f != null) f(r.ToPointer(), doc.Pointer, old, mode, mode, c); });
+                Reactors.EachDocManager((r, v) => { var f = (delegate*<void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void>)((ZcApDocManagerReactorVtbl*)v)->documentLockModeChanged; if (f != null) f(r.ToPointer(), doc.Pointer, old, mode, mode, c); });
                 if (Reactors.Vetoed)
                 {
                     Reactors.Vetoed = false;
                     doc.LockMode = old;
-                    Reactors.EachDocManager((r, v) => { var f = ((ZcApDocManagerReactorVtbl*)v)->documentLockModeChangeVetoed; if (f != null) f(r.ToPointer(), doc.Pointer, c); });
+                    Reactors.EachDocManager((r, v) => { var f = (delegate*<void*, ZcApDocument*, char*, void>)((ZcApDocManagerReactorVtbl*)v)->documentLockModeChangeVetoed; if (f != null) f(r.ToPointer(), doc.Pointer, c); });
                     return false;
                 }
             }
@@ -181,7 +181,7 @@ namespace ZaldeLix.Host
             fixed (char* cmd = command ?? "")
             {
                 char* c = cmd;
-                Reactors.EachDocManager((r, v) => { var f = ((ZcApDocManagerReactorVtbl*)v)->documentLockModeChanged; if (f != null) f(r.ToPointer(), doc.Pointer, cur, back, back, c); });
+                Reactors.EachDocManager((r, v) => { var f = (delegate*<void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void>)((ZcApDocManagerReactorVtbl*)v)->documentLockModeChanged; if (f != null) f(r.ToPointer(), doc.Pointer, cur, back, back, c); });
             }
             Reactors.Vetoed = false;
         }
@@ -193,16 +193,18 @@ namespace ZaldeLix.Host
                 Close(doc, null, true);
         }
 
-        internal static void CallString(delegate*<void*, char*, void> f, IntPtr reactor, string text)
+        internal static void CallString(void* entry, IntPtr reactor, string text)
         {
+            var f = (delegate*<void*, char*, void>)entry;
             if (f == null)
                 return;
             fixed (char* s = text ?? "")
                 f(reactor.ToPointer(), s);
         }
 
-        private static void Call(delegate*<void*, ZcApDocument*, void> f, IntPtr reactor, ZcApDocument* doc)
+        private static void Call(void* entry, IntPtr reactor, ZcApDocument* doc)
         {
+            var f = (delegate*<void*, ZcApDocument*, void>)entry;
             if (f != null)
                 f(reactor.ToPointer(), doc);
         }

@@ -1,6 +1,8 @@
 // Stand-in for the CAD program's reactor interfaces (not rebuilt here): a reactor is a block whose
 // first slot points to a table of entry points, which the host calls with the reactor itself, as
-// a C++ host calls a reactor's virtual functions. An entry left null is not called.
+// a C++ host calls a reactor's virtual functions. An entry left null is not called. The entries are
+// kept as void* (Mono 6.8 cannot lay out function-pointer fields) and cast where they are called;
+// each comment gives the entry's shape.
 using System;
 using System.Collections.Generic;
 
@@ -9,44 +11,44 @@ namespace ZaldeLix.Host
     /// <summary>Editor notifications: per document (commands, LISP, open, close) and global.</summary>
     public unsafe struct ZcEditorReactorVtbl
     {
-        public delegate*<void*, char*, void*, void> unknownCommand;
-        public delegate*<void*, char*, void> commandWillStart;
-        public delegate*<void*, char*, void> commandEnded;
-        public delegate*<void*, char*, void> commandCancelled;
-        public delegate*<void*, char*, void> commandFailed;
-        public delegate*<void*, char*, void> lispWillStart;
-        public delegate*<void*, void> lispEnded;
-        public delegate*<void*, void> lispCancelled;
-        public delegate*<void*, char*, void> beginDwgOpen;
-        public delegate*<void*, char*, ZcDbDatabase*, void> endDwgOpen;
-        public delegate*<void*, ZcDbDatabase*, void> beginClose;
-        public delegate*<void*, ZcDbDatabase*, void> docCloseAborted;
-        public delegate*<void*, ZcDbDatabase*, void> docCloseWillStart;
-        public delegate*<void*, void> pickfirstModified;
-        public delegate*<void*, void> viewChanged;
-        public delegate*<void*, char*, void> sysVarWillChange;
-        public delegate*<void*, char*, bool, void> sysVarChanged;
-        public delegate*<void*, void> beginQuit;
-        public delegate*<void*, void> quitWillStart;
-        public delegate*<void*, void> quitAborted;
+        public void* unknownCommand;  // (void*, char*, void*, void)
+        public void* commandWillStart;  // (void*, char*, void)
+        public void* commandEnded;  // (void*, char*, void)
+        public void* commandCancelled;  // (void*, char*, void)
+        public void* commandFailed;  // (void*, char*, void)
+        public void* lispWillStart;  // (void*, char*, void)
+        public void* lispEnded;  // (void*, void)
+        public void* lispCancelled;  // (void*, void)
+        public void* beginDwgOpen;  // (void*, char*, void)
+        public void* endDwgOpen;  // (void*, char*, ZcDbDatabase*, void)
+        public void* beginClose;  // (void*, ZcDbDatabase*, void)
+        public void* docCloseAborted;  // (void*, ZcDbDatabase*, void)
+        public void* docCloseWillStart;  // (void*, ZcDbDatabase*, void)
+        public void* pickfirstModified;  // (void*, void)
+        public void* viewChanged;  // (void*, void)
+        public void* sysVarWillChange;  // (void*, char*, void)
+        public void* sysVarChanged;  // (void*, char*, bool, void)
+        public void* beginQuit;  // (void*, void)
+        public void* quitWillStart;  // (void*, void)
+        public void* quitAborted;  // (void*, void)
     }
 
     /// <summary>Document-manager notifications.</summary>
     public unsafe struct ZcApDocManagerReactorVtbl
     {
-        public delegate*<void*, ZcApDocument*, void> documentCreateStarted;
-        public delegate*<void*, ZcApDocument*, void> documentCreated;
-        public delegate*<void*, ZcApDocument*, void> documentToBeDestroyed;
-        public delegate*<void*, char*, void> documentDestroyed;
-        public delegate*<void*, ZcApDocument*, void> documentCreateCanceled;
-        public delegate*<void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void> documentLockModeWillChange;
-        public delegate*<void*, ZcApDocument*, char*, void> documentLockModeChangeVetoed;
-        public delegate*<void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void> documentLockModeChanged;
-        public delegate*<void*, ZcApDocument*, void> documentBecameCurrent;
-        public delegate*<void*, ZcApDocument*, void> documentToBeActivated;
-        public delegate*<void*, ZcApDocument*, void> documentToBeDeactivated;
-        public delegate*<void*, bool, void> documentActivationChanged;
-        public delegate*<void*, ZcApDocument*, void> documentActivated;
+        public void* documentCreateStarted;  // (void*, ZcApDocument*, void)
+        public void* documentCreated;  // (void*, ZcApDocument*, void)
+        public void* documentToBeDestroyed;  // (void*, ZcApDocument*, void)
+        public void* documentDestroyed;  // (void*, char*, void)
+        public void* documentCreateCanceled;  // (void*, ZcApDocument*, void)
+        public void* documentLockModeWillChange;  // (void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void)
+        public void* documentLockModeChangeVetoed;  // (void*, ZcApDocument*, char*, void)
+        public void* documentLockModeChanged;  // (void*, ZcApDocument*, ZcAp.DocLockMode, ZcAp.DocLockMode, ZcAp.DocLockMode, char*, void)
+        public void* documentBecameCurrent;  // (void*, ZcApDocument*, void)
+        public void* documentToBeActivated;  // (void*, ZcApDocument*, void)
+        public void* documentToBeDeactivated;  // (void*, ZcApDocument*, void)
+        public void* documentActivationChanged;  // (void*, bool, void)
+        public void* documentActivated;  // (void*, ZcApDocument*, void)
     }
 
     /// <summary>The reactors registered with the host, and the veto raised while one is notified.</summary>

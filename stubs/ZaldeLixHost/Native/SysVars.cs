@@ -71,7 +71,7 @@ namespace ZaldeLix.Host
             s_values[name] = value;
             Reactors.EachEditor(null, (r, v) =>
             {
-                var f = ((ZcEditorReactorVtbl*)v)->sysVarChanged;
+                var f = (delegate*<void*, char*, bool, void>)((ZcEditorReactorVtbl*)v)->sysVarChanged;
                 if (f != null)
                     fixed (char* s = key) f(r.ToPointer(), s, true);
             });
