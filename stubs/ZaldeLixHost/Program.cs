@@ -1,10 +1,11 @@
 // Stand-in for the CAD program zaldelix.exe (not rebuilt here). It starts the managed API the way
 // the CAD does, loads the plug-ins it is given, opens a drawing and reads typed commands.
+extern alias api;
 using System;
 using System.Collections.Generic;
 using System.IO;
 using EvnoTec.ZaldeLix.DatabaseServices;
-using ApiLoader = EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
+using ApiLoader = api::EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
 
 namespace ZaldeLix.Host
 {
@@ -67,7 +68,7 @@ namespace ZaldeLix.Host
             return 0;
         }
 
-        private static void Load(string path)
+        internal static void Load(string path)
         {
             try
             {
@@ -154,7 +155,7 @@ namespace ZaldeLix.Host
             {
                 string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Assembly file name: ");
                 if (!string.IsNullOrEmpty(path))
-                    Load(path);
+                    Program.Load(path);
             };
             table["NEW"] = args => DocManager.Open(null);
             table["OPEN"] = args =>

@@ -193,7 +193,7 @@ namespace ZaldeLix.Host
                 Close(doc, null, true);
         }
 
-        internal static void CallString(void* entry, IntPtr reactor, string text)
+        public static void CallString(void* entry, IntPtr reactor, string text)
         {
             var f = (delegate*<void*, char*, void>)entry;
             if (f == null)

@@ -54,15 +54,15 @@ namespace ZaldeLix.Host
     /// <summary>The reactors registered with the host, and the veto raised while one is notified.</summary>
     public static unsafe class Reactors
     {
-        internal static readonly List<IntPtr> Editor = new List<IntPtr>();
-        internal static readonly List<IntPtr> DocManager = new List<IntPtr>();
-        internal static bool Vetoed;
+        public static readonly List<IntPtr> Editor = new List<IntPtr>();
+        public static readonly List<IntPtr> DocManager = new List<IntPtr>();
+        public static bool Vetoed;
 
-        internal static ZcEditorReactorVtbl* EditorVtbl(IntPtr reactor) => *(ZcEditorReactorVtbl**)reactor;
-        internal static ZcApDocManagerReactorVtbl* DocManagerVtbl(IntPtr reactor) => *(ZcApDocManagerReactorVtbl**)reactor;
+        public static ZcEditorReactorVtbl* EditorVtbl(IntPtr reactor) => *(ZcEditorReactorVtbl**)reactor;
+        public static ZcApDocManagerReactorVtbl* DocManagerVtbl(IntPtr reactor) => *(ZcApDocManagerReactorVtbl**)reactor;
 
         /// <summary>Calls an entry on every global editor reactor and on the document's own ones.</summary>
-        internal static void EachEditor(HostDocument doc, Action<IntPtr, IntPtr> call)
+        public static void EachEditor(HostDocument doc, Action<IntPtr, IntPtr> call)
         {
             foreach (IntPtr r in Editor.ToArray())
                 call(r, (IntPtr)EditorVtbl(r));
@@ -71,7 +71,7 @@ namespace ZaldeLix.Host
                     call(r, (IntPtr)EditorVtbl(r));
         }
 
-        internal static void EachDocManager(Action<IntPtr, IntPtr> call)
+        public static void EachDocManager(Action<IntPtr, IntPtr> call)
         {
             foreach (IntPtr r in DocManager.ToArray())
                 call(r, (IntPtr)DocManagerVtbl(r));
