@@ -147,7 +147,7 @@ namespace ZwManaged.Tests
         [CommandMethod("AP_CONFIG")]
         public static void Config()
         {
-            IConfigurationSection profile = Application.UserConfigurationManager.OpenCurrentProfile();
+            IConfigurationSection profile = UserConfigurationManager.OpenCurrentProfile();
             IConfigurationSection sub = profile.CreateSubsection("ApTest");
             sub.WriteProperty("Name", "value");
             sub.WriteProperty("Size", 42);
@@ -162,7 +162,7 @@ namespace ZwManaged.Tests
             profile.DeleteSubsection("ApTest");
             Say("subsection " + profile.ContainsSubsection("ApTest"));
             profile.Close();
-            IConfigurationSection global = Application.UserConfigurationManager.OpenGlobalSection();
+            IConfigurationSection global = UserConfigurationManager.OpenGlobalSection();
             Say("global read-only " + global.IsReadOnly);
             global.Close();
         }
