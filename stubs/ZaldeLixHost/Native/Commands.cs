@@ -94,7 +94,7 @@ namespace ZaldeLix.Host
             CommandLine.Cancelled = false;
             try
             {
-                Marshal.GetDelegateForFunctionPointer<CommandFunction>(command.Function)();
+                Call(command.Function, typeof(CommandFunction));
             }
             finally
             {
@@ -137,6 +137,16 @@ namespace ZaldeLix.Host
                 : ((ZcEditorReactorVtbl*)v)->commandEnded, r, name));
         }
 
+        /// <summary>
+        /// Calls a function the API handed over as a native pointer. Under Mono the pointer of a
+        /// managed delegate gives that delegate back, whatever delegate type is asked for, so the
+        /// call does not depend on the type.
+        /// </summary>
+        public static object Call(IntPtr function, Type shape)
+        {
+            return Marshal.GetDelegateForFunctionPointer(function, shape).DynamicInvoke();
+        }
+
         /// <summary>Tells the editor reactors that a typed name is no command.</summary>
         public static void Unknown(string name)
         {
@@ -161,7 +171,7 @@ namespace ZaldeLix.Host
                 IntPtr fn;
                 if (!s_lispFunctions.TryGetValue(s_lispNames[name], out fn))
                     throw new InvalidOperationException("no function registered for " + name);
-                Marshal.GetDelegateForFunctionPointer<LispFunction>(fn)();
+                Call(fn, typeof(LispFunction));
             }
             finally
             {

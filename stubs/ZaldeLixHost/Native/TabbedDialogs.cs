@@ -68,7 +68,7 @@ namespace ZaldeLix.Host
                     int which = answer != null && answer.StartsWith("C", StringComparison.OrdinalIgnoreCase) || answer == null ? 1 : 0;
                     foreach (IntPtr[] actions in m.Actions)
                         if (actions[which] != IntPtr.Zero)
-                            Marshal.GetDelegateForFunctionPointer<TabAction>(actions[which])();
+                            CommandTable.Call(actions[which], typeof(TabAction));
                 }
                 finally
                 {
