@@ -216,9 +216,7 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
 
         public virtual Transaction StartTransaction()
         {
-            Transaction tr = new Transaction(UnmanagedObject, false);
-            Stack.Open.Add(tr);
-            return tr;
+            return new Transaction(UnmanagedObject, false);
         }
 
         public Transaction TopTransaction => Stack.Open.Count == 0 ? null : Stack.Open[Stack.Open.Count - 1];
@@ -248,8 +246,14 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
         private readonly List<DBObject> m_created = new List<DBObject>();
         private bool m_ended;
 
-        /// <summary>The unmanaged object is the native transaction manager the transaction belongs to.</summary>
-        protected internal Transaction(IntPtr unmanagedPointer, bool autoDelete) : base(unmanagedPointer, autoDelete) { }
+        /// <summary>
+        /// The unmanaged object is the native transaction manager the transaction belongs to; a new
+        /// transaction becomes its top transaction.
+        /// </summary>
+        protected internal Transaction(IntPtr unmanagedPointer, bool autoDelete) : base(unmanagedPointer, autoDelete)
+        {
+            Stack.Open.Add(this);
+        }
 
         internal TransactionStack Stack => (TransactionStack)NativeBlock.Target(UnmanagedObject);
 

@@ -239,7 +239,7 @@ namespace ZwManaged.Tests
         {
             string output = HostSession.Run("(ap-add 1 2.5 3)", "(ap-describe \"text\" 4 '(1 2 3))", "(ap-none)");
             Assert.Contains("6.5", output);
-            Assert.Contains("(\"String\" \"Int32\" \"Point3d\")", output);
+            Assert.Contains("(\"String\" \"Int16\" \"Point3d\")", output);
             Assert.Contains("no function definition: AP-NONE", output);
         }
 

@@ -27,5 +27,10 @@ namespace EvnoTec.ZaldeLix.ApplicationServices {
         /// </summary>
         protected sealed override void DeleteUnmanagedObject() {
         }
+
+        // The document's transactions are application transactions, which report this manager.
+        public override DatabaseServices.Transaction StartTransaction() {
+            return new AppTransaction(UnmanagedObject, false, this);
+        }
     }
 }
