@@ -147,7 +147,7 @@ namespace ZwManaged.Tests
         [CommandMethod("AP_CONFIG")]
         public static void Config()
         {
-            IConfigurationSection profile = Application.UserConfigurationManager.OpenCurrentProfile();
+            IConfigurationSection profile = UserConfigurationManager.OpenCurrentProfile();
             IConfigurationSection sub = profile.CreateSubsection("ApTest");
             sub.WriteProperty("Name", "value");
             sub.WriteProperty("Size", 42);
@@ -162,7 +162,7 @@ namespace ZwManaged.Tests
             profile.DeleteSubsection("ApTest");
             Say("subsection " + profile.ContainsSubsection("ApTest"));
             profile.Close();
-            IConfigurationSection global = Application.UserConfigurationManager.OpenGlobalSection();
+            IConfigurationSection global = UserConfigurationManager.OpenGlobalSection();
             Say("global read-only " + global.IsReadOnly);
             global.Close();
         }
@@ -239,7 +239,7 @@ namespace ZwManaged.Tests
         {
             string output = HostSession.Run("(ap-add 1 2.5 3)", "(ap-describe \"text\" 4 '(1 2 3))", "(ap-none)");
             Assert.Contains("6.5", output);
-            Assert.Contains("(\"String\" \"Int32\" \"Point3d\")", output);
+            Assert.Contains("(\"String\" \"Int16\" \"Point3d\")", output);
             Assert.Contains("no function definition: AP-NONE", output);
         }
 

@@ -94,7 +94,7 @@ namespace ZaldeLix.Host
             CommandLine.Cancelled = false;
             try
             {
-                Marshal.GetDelegateForFunctionPointer<CommandFunction>(command.Function)();
+                Call(command.Function, typeof(CommandFunction));
             }
             finally
             {
@@ -137,12 +137,22 @@ namespace ZaldeLix.Host
                 : ((ZcEditorReactorVtbl*)v)->commandEnded, r, name));
         }
 
+        /// <summary>
+        /// Calls a function the API handed over as a native pointer. Under Mono the pointer of a
+        /// managed delegate gives that delegate back, whatever delegate type is asked for, so the
+        /// call does not depend on the type.
+        /// </summary>
+        public static object Call(IntPtr function, Type shape)
+        {
+            return Marshal.GetDelegateForFunctionPointer(function, shape).DynamicInvoke();
+        }
+
         /// <summary>Tells the editor reactors that a typed name is no command.</summary>
         public static void Unknown(string name)
         {
             Reactors.EachEditor(DocManager.Current, (r, v) =>
             {
-                var f = ((ZcEditorReactorVtbl*)v)->unknownCommand;
+                var f = (delegate*<void*, char*, void*, void>)((ZcEditorReactorVtbl*)v)->unknownCommand;
                 if (f != null)
                     fixed (char* s = name) f(r.ToPointer(), s, null);
             });
@@ -161,7 +171,7 @@ namespace ZaldeLix.Host
                 IntPtr fn;
                 if (!s_lispFunctions.TryGetValue(s_lispNames[name], out fn))
                     throw new InvalidOperationException("no function registered for " + name);
-                Marshal.GetDelegateForFunctionPointer<LispFunction>(fn)();
+                Call(fn, typeof(LispFunction));
             }
             finally
             {
@@ -171,9 +181,9 @@ namespace ZaldeLix.Host
                 s_argBuffer = IntPtr.Zero;
             }
             if (CommandLine.Cancelled)
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->lispCancelled; if (f != null) f(r.ToPointer()); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->lispCancelled; if (f != null) f(r.ToPointer()); });
             else
-                Reactors.EachEditor(doc, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->lispEnded; if (f != null) f(r.ToPointer()); });
+                Reactors.EachEditor(doc, (r, v) => { var f = (delegate*<void*, void>)((ZcEditorReactorVtbl*)v)->lispEnded; if (f != null) f(r.ToPointer()); });
             return LispResult;
         }
 
