@@ -473,12 +473,13 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// The managed Manager handle sits 4 bytes into the reactor. A notice is forwarded only while
-	/// that handle has a live target, so it is dropped after the Manager is cleared.
+	/// The managed Manager handle sits 8 bytes into the reactor, after its table pointer. A notice
+	/// is forwarded only while that handle has a live target, so it is dropped after the Manager is
+	/// cleared.
 	/// </summary>
 	internal static unsafe void tjf(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
-		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
 		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
@@ -488,7 +489,7 @@ internal partial class Module1
 
 	internal static unsafe void tjg(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
-		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
 		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
@@ -501,7 +502,7 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe void tjh(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
 	{
-		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
 		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			tjn((dlq*)manager).GsToUnload(System.EventArgs.Empty);
@@ -510,7 +511,7 @@ internal partial class Module1
 
 	internal static unsafe void tji(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
 	{
-		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 4);
+		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
 		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			tjn((dlq*)manager).ConfWasModi(System.EventArgs.Empty);
@@ -681,7 +682,7 @@ internal partial class Module1
 	/// </summary>
 	internal static unsafe dqj* tob(dqj* self, int initPhysicalLength, int initGrowLength)
 	{
-		*(int*)self = 0;
+		*(ZcPlDSDEntry**)((nint)self + 16) = null;
 		*(int*)((nint)self + 4) = initPhysicalLength;
 		*(int*)((nint)self + 8) = 0;
 		*(int*)((nint)self + 12) = initGrowLength;
@@ -694,7 +695,7 @@ internal partial class Module1
 
 	internal static unsafe void toc(dqj* self)
 	{
-		tol(self, (ZcPlDSDEntry*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+		tol(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
 	}
 
 	internal static unsafe drh* tod(drh* self, int initPhysicalLength, int initGrowLength)
@@ -902,11 +903,11 @@ internal partial class Module1
 				physicalLength = *(int*)((nint)self + 4);
 				if (physicalLength < sourceLength)
 				{
-					oldBuffer = (ZcPlDSDEntry*)*(int*)self;
+					oldBuffer = *(ZcPlDSDEntry**)((nint)self + 16);
 					if (oldBuffer != null)
 					{
 						tol(self, oldBuffer, (uint)physicalLength);
-						*(int*)self = 0;
+						*(ZcPlDSDEntry**)((nint)self + 16) = null;
 					}
 					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
 					if (!tok(self))
@@ -917,8 +918,8 @@ internal partial class Module1
 				length = *(int*)((nint)source + 8);
 				*(int*)((nint)self + 8) = length;
 				count = (uint)length;
-				sourceEntry = (ZcPlDSDEntry*)*(int*)source;
-				destination = (ZcPlDSDEntry*)*(int*)self;
+				sourceEntry = *(ZcPlDSDEntry**)((nint)source + 16);
+				destination = *(ZcPlDSDEntry**)((nint)self + 16);
 				if (count != 0u)
 				{
 					do
@@ -953,7 +954,8 @@ internal partial class Module1
 		if ((byte)(length == 0 ? 1 : 0) == 0)
 		{
 			ZcPlDSDEntry* destination, source;
-			int position, isValid;
+			nint position;
+			int isValid;
 			if (index >= 0 && index < length)
 			{
 				isValid = 1;
@@ -968,7 +970,7 @@ internal partial class Module1
 				if (index < length - 1)
 				{
 					count = (uint)(length - index - 1);
-					position = index * 8 + *(int*)self;
+					position = index * 8 + *(nint*)((nint)self + 16);
 					source = (ZcPlDSDEntry*)(position + 8);
 					destination = (ZcPlDSDEntry*)position;
 					if (count != 0u)
@@ -998,7 +1000,7 @@ internal partial class Module1
 	{
 		uint count;
 		ZcPlDSDEntry* destination, source;
-		int buffer;
+		nint buffer;
 		int length = *(int*)((nint)self + 8);
 		if (endIndex >= length - 1)
 		{
@@ -1009,7 +1011,7 @@ internal partial class Module1
 		// 2..6, leaving length 7.
 		int removedCount = endIndex - startIndex + 1;
 		count = (uint)(length - endIndex - 1);
-		buffer = *(int*)self;
+		buffer = *(nint*)((nint)self + 16);
 		source = (ZcPlDSDEntry*)(endIndex * 8 + buffer + 8);
 		destination = (ZcPlDSDEntry*)(startIndex * 8 + buffer);
 		if (count != 0u)
@@ -1040,7 +1042,7 @@ internal partial class Module1
 
 	internal static unsafe ZcPlDSDEntry* trx(dqj* self)
 	{
-		return (ZcPlDSDEntry*)*(int*)self;
+		return *(ZcPlDSDEntry**)((nint)self + 16);
 	}
 
 	/// <summary>
@@ -1071,10 +1073,10 @@ internal partial class Module1
 		int physicalLength = *(int*)((nint)self + 4);
 		if (newLength != physicalLength && newLength >= 0)
 		{
-			oldBuffer = (ZcPlDSDEntry*)*(int*)self;
+			oldBuffer = *(ZcPlDSDEntry**)((nint)self + 16);
 			uint oldPhysicalLength = (uint)physicalLength;
 			*(int*)((nint)self + 4) = newLength;
-			*(int*)self = 0;
+			*(ZcPlDSDEntry**)((nint)self + 16) = null;
 			if (newLength < *(int*)((nint)self + 8))
 			{
 				*(int*)((nint)self + 8) = newLength;
@@ -1083,7 +1085,7 @@ internal partial class Module1
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
-				destination = (ZcPlDSDEntry*)*(int*)self;
+				destination = *(ZcPlDSDEntry**)((nint)self + 16);
 				if (count != 0u)
 				{
 					do

@@ -4,7 +4,10 @@ using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
 using System.Security;
 using std;
+using EvnoTec.ZaldeLix.DatabaseServices;
+using EvnoTec.ZaldeLix.PlottingServices;
 using EvnoTec.ZaldeLix.Publishing;
+using EvnoTec.ZaldeLix.Runtime;
 
 internal partial class Module1
 {
@@ -833,56 +836,99 @@ internal partial class Module1
         _atexit_m((delegate*<void>)(&vmi));
     }
 
+    /// <summary>
+    /// The publish reactors' notifications. A reactor keeps its event bits at 8 and its Publisher
+    /// handle at 12; a notice whose bit is not set is not raised.
+    /// </summary>
     internal static unsafe void vmm(ZcPublishReactor* a, ZcPublishBeforeJobInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 0))
+            vos((fvk*)((nint)a + 12)).FireAboutToBeginBackgroundPublishing(new AboutToBeginBackgroundPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
     }
 
     internal static unsafe void vmn(ZcPublishReactor* a, ZcPublishBeginJobInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 1))
+            vos((fvk*)((nint)a + 12)).FireAboutToBeginPublishing(new AboutToBeginPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, new PlotLogger((IntPtr)pInfo->plotLogger, false), pInfo->jobWillPublishInBackground));
     }
 
     internal static unsafe void vmo(ZcPublishReactor* a, ZcPublishSheetInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 2))
+            vos((fvk*)((nint)a + 12)).FireBeginPublishingSheet(new BeginPublishingSheetEventArgs(new PlotLogger((IntPtr)pInfo->plotLogger, false), new DsdEntry((IntPtr)pInfo->dsdEntry, false), new string(pInfo->uniqueId)));
     }
 
     internal static unsafe void vmp(ZcPublishReactor* a, ZcPublishAggregationInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 3))
+            vos((fvk*)((nint)a + 12)).FireBeginAggregation(new BeginAggregationEventArgs((IntPtr)pInfo, new string(pInfo->dwfPassword), new string(pInfo->dwfFileName), new PlotLogger((IntPtr)pInfo->plotLogger, false)));
     }
 
     internal static unsafe void vmq(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 4))
+            vos((fvk*)((nint)a + 12)).FireAboutToEndPublishing(PublishArgs(pInfo));
     }
 
     internal static unsafe void vmr(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 5))
+            vos((fvk*)((nint)a + 12)).FireAboutToMoveFile(PublishArgs(pInfo));
     }
 
     internal static unsafe void vms(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 6))
+            vos((fvk*)((nint)a + 12)).FireEndPublish(PublishArgs(pInfo));
     }
 
     internal static unsafe void vmt(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 7))
+            vos((fvk*)((nint)a + 12)).FireCancelledOrFailedPublishing(PublishArgs(pInfo));
     }
+
+    private static unsafe bool PublishReactorFlag(void* reactor, int flag) => (*(int*)((nint)reactor + 8) & flag) != 0;
+
+    private static unsafe PublishEventArgs PublishArgs(ZcPublishReactorInfo* pInfo) =>
+        new PublishEventArgs(new string(pInfo->dwfPassword), new string(pInfo->dwfFileName), pInfo->isMultiSheetDwf, new string(pInfo->tempDwfFileName));
+
+    private static unsafe PublishSheetEventArgs SheetArgs(ZcDMMSheetReactorInfo* pInfo) =>
+        new PublishSheetEventArgs((IntPtr)pInfo, (PlotRotation)pInfo->plotRotation, (PlotPaperUnit)pInfo->plotPaperUnit, new PlotLogger((IntPtr)pInfo->plotLogger, false),
+            (PlotType)pInfo->plotType, (Database)RXObject.Create((IntPtr)pInfo->database, false), new ObjectId(new IntPtr(pInfo->plotLayoutId.m_id)));
+
+    private static unsafe PublishEntityEventArgs EntityArgs(ZcDMMEntityReactorInfo* pInfo) =>
+        new PublishEntityEventArgs((IntPtr)pInfo, (Entity)RXObject.Create((IntPtr)pInfo->entity, false), new PlotLogger((IntPtr)pInfo->plotLogger, false),
+            pInfo->isCancelled, new string(pInfo->uniqueEntityId), new ObjectId(new IntPtr(pInfo->effectiveBlockLayerId.m_id)));
 
     internal static unsafe void vmx(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 0))
+            vos((fvk*)((nint)a + 12)).FireBeginSheet(SheetArgs(pInfo));
     }
 
     internal static unsafe void vmy(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 1))
+            vos((fvk*)((nint)a + 12)).FireBeginEntity(EntityArgs(pInfo));
     }
 
     internal static unsafe void vmz(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 2))
+            vos((fvk*)((nint)a + 12)).FireEndEntity(EntityArgs(pInfo));
     }
 
     internal static unsafe void vna(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 3))
+            vos((fvk*)((nint)a + 12)).FireEndSheet(SheetArgs(pInfo));
     }
 
     internal static unsafe void vne(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
     {
+        if (PublishReactorFlag(a, 1 << 0))
+            vos((fvk*)((nint)a + 12)).FireInitPublishOptionsDialog(new PublishUIEventArgs(pUnk, new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
     }
 
     internal static unsafe void vnf(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
@@ -923,39 +969,39 @@ internal partial class Module1
 
     internal static unsafe void vnq(MgDwfMetadataManagerReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool vnr(MgDwfMetadataManagerReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
         // Clears the given flag bits and returns true once no flags remain set.
-        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+        return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     internal static unsafe void vnz(MgPublishReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool voa(MgPublishReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
-        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
+        return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     internal static unsafe void vom(MgPublishUIReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) | flag;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool von(MgPublishUIReactor* a, int flag)
     {
-        *(int*)((nint)a + 4) = *(int*)((nint)a + 4) & ~flag;
-        return (byte)(*(int*)((nint)a + 4) == 0 ? 1 : 0) != 0;
+        *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
+        return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     [SecuritySafeCritical]

@@ -91,6 +91,77 @@ internal partial class Module1
 
     // ---- plotting, publishing, graphics system ----
 
+    internal static int zcplProcessPlotState() => Host.zcplProcessPlotState();
+    internal static unsafe void zcplPlotReactorMgrAddReactor(ZcPlPlotReactor* reactor) => Host.zcplPlotReactorMgrAddReactor(reactor);
+    internal static unsafe void zcplPlotReactorMgrRemoveReactor(ZcPlPlotReactor* reactor) => Host.zcplPlotReactorMgrRemoveReactor(reactor);
+    internal static unsafe int yii(ZcPlPlotPageInfo* page) => Host.yii(page);
+    internal static unsafe int yij(ZcPlPlotPageInfo* page) => Host.yij(page);
+    internal static unsafe int yik(ZcPlPlotPageInfo* page) => Host.yik(page);
+    internal static unsafe int yil(ZcPlPlotPageInfo* page) => Host.yil(page);
+    internal static unsafe int yim(ZcPlPlotPageInfo* page) => Host.yim(page);
+
+    internal static unsafe ZcPlDSDData* ConstructDsdData(ZcPlDSDData* place) => Host.ConstructDsdData(place);
+    internal static unsafe ZcPlDSDData* yeq(ZcPlDSDData* place, ZcPlDSDData* source) => Host.yeq(place, source);
+    internal static unsafe ZcPlDSDData* yer(ZcPlDSDData* target, ZcPlDSDData* source) => Host.yer(target, source);
+    internal static unsafe char* yes(ZcPlDSDData* data) => Host.yes(data);
+    internal static unsafe char* yeu(ZcPlDSDData* data) => Host.yeu(data);
+    internal static unsafe void yew(ZcPlDSDData* data, dqj* entries) => Host.yew(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
+    internal static unsafe void yex(ZcPlDSDData* data, dqj* entries) => Host.yex(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
+    internal static unsafe ZcPlDSDEntry.SheetType yey(ZcPlDSDData* data) => Host.yey(data);
+    internal static unsafe void yez(ZcPlDSDData* data, ZcPlDSDEntry.SheetType value) => Host.yez(data, value);
+    internal static unsafe char* yfa(ZcPlDSDData* data) => Host.yfa(data);
+    internal static unsafe uint yfe(ZcPlDSDData* data) => Host.yfe(data);
+    internal static unsafe void yff(ZcPlDSDData* data, uint value) => Host.yff(data, value);
+    internal static unsafe uint yfg(ZcPlDSDData* data) => Host.yfg(data);
+    internal static unsafe void yfh(ZcPlDSDData* data, uint value) => Host.yfh(data, value);
+    internal static unsafe char* yfi(ZcPlDSDData* data) => Host.yfi(data);
+    internal static unsafe uint yfk(ZcPlDSDData* data) => Host.yfk(data);
+    internal static unsafe void yfl(ZcPlDSDData* data, uint value) => Host.yfl(data, value);
+    internal static unsafe void yfm(ZcPlDSDData* data, bool value) => Host.yfm(data, value);
+    internal static unsafe bool yfn(ZcPlDSDData* data) => Host.yfn(data);
+    internal static unsafe bool yfo(ZcPlDSDData* data) => Host.yfo(data);
+    internal static unsafe void yfp(ZcPlDSDData* data, bool value) => Host.yfp(data, value);
+    internal static unsafe bool yfq(ZcPlDSDData* data) => Host.yfq(data);
+    internal static unsafe void yfr(ZcPlDSDData* data, bool value) => Host.yfr(data, value);
+    internal static unsafe char* yfs(ZcPlDSDData* data) => Host.yfs(data);
+    internal static unsafe char* yfu(ZcPlDSDData* data) => Host.yfu(data);
+    internal static unsafe char* yfw(ZcPlDSDData* data) => Host.yfw(data);
+    internal static unsafe bool yga(ZcPlDSDData* data) => Host.yga(data);
+    internal static unsafe void ygb(ZcPlDSDData* data, bool value) => Host.ygb(data, value);
+    internal static unsafe bool ygc(ZcPlDSDData* data) => Host.ygc(data);
+    internal static unsafe void ygd(ZcPlDSDData* data, bool value) => Host.ygd(data, value);
+    internal static unsafe bool yge(ZcPlDSDData* data) => Host.yge(data);
+    internal static unsafe void ygf(ZcPlDSDData* data, bool value) => Host.ygf(data, value);
+    internal static unsafe bool ygg(ZcPlDSDData* data) => Host.ygg(data);
+    internal static unsafe void ygh(ZcPlDSDData* data, bool value) => Host.ygh(data, value);
+    internal static unsafe ZcPlDSDEntry* ConstructDsdEntry(ZcPlDSDEntry* place) => Host.ConstructDsdEntry(place);
+    internal static unsafe void DestroyDsdEntry(ZcPlDSDEntry* entry) => Host.DestroyDsdEntry(entry);
+    internal static unsafe ZcPlDSDEntry* ygi(ZcPlDSDEntry* place, ZcPlDSDEntry* source) => Host.ygi(place, source);
+    internal static unsafe ZcPlDSDEntry* ygk(ZcPlDSDEntry* target, ZcPlDSDEntry* source) => Host.ygk(target, source);
+    internal static unsafe char* ygl(ZcPlDSDEntry* entry) => Host.ygl(entry);
+    internal static unsafe char* ygn(ZcPlDSDEntry* entry) => Host.ygn(entry);
+    internal static unsafe char* ygp(ZcPlDSDEntry* entry) => Host.ygp(entry);
+    internal static unsafe char* ygr(ZcPlDSDEntry* entry) => Host.ygr(entry);
+    internal static unsafe char* ygt(ZcPlDSDEntry* entry) => Host.ygt(entry);
+
+    internal static unsafe void zcPublishAddReactor(ZcPublishReactor* reactor) => Host.zcPublishAddReactor(reactor);
+    internal static unsafe void zcPublishRemoveReactor(ZcPublishReactor* reactor) => Host.zcPublishRemoveReactor(reactor);
+    internal static unsafe void zcDMMAddReactor(ZcDMMReactor* reactor) => Host.zcDMMAddReactor(reactor);
+    internal static unsafe void zcDMMRemoveReactor(ZcDMMReactor* reactor) => Host.zcDMMRemoveReactor(reactor);
+    internal static unsafe void zcPublishUIAddReactor(ZcPublishUIReactor* reactor) => Host.zcPublishUIAddReactor(reactor);
+    internal static unsafe void zcPublishUIRemoveReactor(ZcPublishUIReactor* reactor) => Host.zcPublishUIRemoveReactor(reactor);
+    internal static unsafe int zcplPublishDsd(char* dsdFile, ZcPlPlotProgressDialog* progressDialog) => Host.zcplPublishDsd(dsdFile, progressDialog);
+    internal static unsafe int zcplPublishExecute(ZcPlDSDData* data, ZcPlPlotConfig* plotConfig) => Host.zcplPublishExecute(data, plotConfig);
+    internal static int zcplPublishSelectedLayouts(bool overridePageSetup) => Host.zcplPublishSelectedLayouts(overridePageSetup);
+    internal static unsafe void zcplShowPublishDialog(ZcPlDSDData* data, ZcPlPlotConfig* plotConfig, char** pageSetups, char** pageSetupPaths, int pageSetupCount, char* optionsTitle, char* optionsButton) => Host.zcplShowPublishDialog(data, plotConfig, pageSetups, pageSetupPaths, pageSetupCount, optionsTitle, optionsButton);
+    internal static unsafe int zcplShowDwfOptionsDialog(ZcPlDSDData* data, ZcPlPlotConfig* plotConfig, char* title, ZcPlDSDData* result) => Host.zcplShowDwfOptionsDialog(data, plotConfig, title, result);
+
+    internal static unsafe ZcGsManager* zcgsGetGsManager(ZcApDocument* doc) => Host.zcgsGetGsManager(doc);
+    internal static unsafe void zcgsAddReactor(ZcGsReactor* reactor) => Host.zcgsAddReactor(reactor);
+    internal static unsafe void zcgsRemoveReactor(ZcGsReactor* reactor) => Host.zcgsRemoveReactor(reactor);
+    internal static unsafe ZcGsView* zcgsGetGsView(int viewportNumber, bool createIfNone) => Host.zcgsGetGsView(viewportNumber, createIfNone);
+    internal static unsafe bool zcgsGetViewParameters(int viewportNumber, ZcGsView* view) => Host.zcgsGetViewParameters(viewportNumber, view);
+    internal static unsafe bool zcgsSetViewParameters(int viewportNumber, ZcGsView* view, bool regenRequired, bool rescaleRequired, bool syncRequired) => Host.zcgsSetViewParameters(viewportNumber, view, regenRequired, rescaleRequired, syncRequired);
 
     // ---- windows: palettes, status bar, dialogs, window wrappers ----
 

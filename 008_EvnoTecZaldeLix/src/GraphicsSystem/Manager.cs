@@ -108,7 +108,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
                     try {
                         mpGsRctrImp = global::Module1.tja(pReactorImp, this);
                     }
-                    catch (Exception) {
+                    catch (System.Exception) {
                         // Frees the raw allocation before rethrowing so a failed setup does not
                         // leak it. A bare throw keeps the original stack trace.
                         global::Module1.delete(pReactorImp);
@@ -121,6 +121,17 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
 
             }
             global::Module1.tjd(mpGsRctrImp, (int)flag);
+        }
+
+        /// <summary>
+        /// Clears the flag of an event whose last handler went; with no flag left, the native reactor
+        /// leaves the GS system and is freed, so the next AddReactor makes a new one.
+        /// </summary>
+        internal unsafe void RemoveReactor(int flag) {
+            if (mpGsRctrImp != null && global::Module1.tje(mpGsRctrImp, flag)) {
+                global::Module1.DestroyGsReactor(mpGsRctrImp);
+                mpGsRctrImp = null;
+            }
         }
 
         /// <summary>

@@ -22,15 +22,16 @@ internal unsafe struct MgInputContextReactorImp { private fixed byte data[32]; }
 internal unsafe struct MgUserInteractionContext { private fixed byte data[32]; }
 internal unsafe struct MgPaletteSetImp { private fixed byte data[32]; }
 internal unsafe struct MgPaletteImp { private fixed byte data[32]; }
-internal unsafe struct MgPublishReactor { private fixed byte data[32]; }
-internal unsafe struct MgPublishUIReactor { private fixed byte data[32]; }
-internal unsafe struct MgDwfMetadataManagerReactor { private fixed byte data[32]; }
+internal unsafe partial struct MgPublishReactor { private fixed byte data[32]; }
+internal unsafe partial struct MgPublishUIReactor { private fixed byte data[32]; }
+internal unsafe partial struct MgDwfMetadataManagerReactor { private fixed byte data[32]; }
 internal unsafe struct ContextMenuExtImpl { private fixed byte data[32]; }
 internal unsafe struct CApplicationReactorImpl { private fixed byte data[32]; }
 internal unsafe struct coq { private fixed byte data[32]; }
 internal unsafe struct uo { private fixed byte data[32]; }
 internal unsafe struct gbj { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
 internal unsafe struct feq { private fixed byte data[32]; }
+// The sheet-list array: lengths at 4, 8 and 12 as the 32-bit layout keeps them; the buffer pointer at 16.
 internal unsafe struct dqj { private fixed byte data[32]; }
 internal unsafe struct gj { private fixed byte data[32]; }
 internal unsafe struct fep { private fixed byte data[32]; }

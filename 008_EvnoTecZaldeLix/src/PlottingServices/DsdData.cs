@@ -20,6 +20,12 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     internal DsdData( IntPtr unmanagedPointer, bool autoDelete )
       : base( unmanagedPointer, autoDelete ) {
     }
+    /// <summary>
+    /// A new, empty description that this wrapper owns.
+    /// </summary>
+    public unsafe DsdData()
+      : this( new IntPtr( Module1.ConstructDsdData( (ZcPlDSDData*) Module1.yec( 8/*sizeof( AcPlDSDData )*/ ) ) ), true ) {
+    }
     public unsafe DsdData Copy() {
       DsdData ret = new DsdData();
       Module1.yer( ret.GetImpObj(), GetImpObj() );
@@ -51,7 +57,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
       dqj* retVal;
       // The list block is owned by the returned collection (autoDelete true), so callers must
       // dispose it. If initialisation throws, the block is freed before the exception propagates.
-      dqj* ptr = (dqj*) Module1.@new( 16/* = sizeof( AcArray<AcPlDSDEntry *> ) */);
+      dqj* ptr = (dqj*) Module1.@new( (ulong) sizeof( dqj ) );
 
       try {
         retVal = ptr != null ? Module1.tob( ptr, 0, 8 ) : null;

@@ -18,6 +18,12 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		internal DsdEntry(IntPtr unmanagedPointer, [MarshalAs(UnmanagedType.U1)] bool autoDelete) : base(unmanagedPointer, autoDelete)
 		{
 		}
+
+		/// <summary> A new, empty entry that this wrapper owns.
+		/// </summary>
+		public unsafe DsdEntry() : this(new IntPtr(Module1.ConstructDsdEntry((ZcPlDSDEntry*)Module1.yec(8u))), true)
+		{
+		}
 		
 		public unsafe void CopyToUnmanagedObject(System.IntPtr unmanagedPointer)
 		{

@@ -21,9 +21,9 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public virtual unsafe object Current {
       get {
         if( ( m_Ii >= 0 ) && ( m_Ii < m_DECcol.Count ) ) {
-          // The list's first field holds the address of its slots, and each slot is 8 bytes wide:
-          // index 3 is at offset 24. The wrapper does not own the entry (autoDelete false).
-          return new DsdEntry( new IntPtr( ( m_Ii * 8 /* sizeof( AcPlDSDEntry * ) */ ) + *(int*) m_DECcol.GetImpObj() ), false );
+          // The list keeps the address of its slots at 16, and each slot is 8 bytes wide: index 3
+          // is at offset 24. The wrapper does not own the entry (autoDelete false).
+          return new DsdEntry( new IntPtr( ( m_Ii * 8 /* sizeof( AcPlDSDEntry * ) */ ) + *(nint*) ( (nint) m_DECcol.GetImpObj() + 16 ) ), false );
         } else {
           throw new InvalidOperationException();
         }
@@ -54,6 +54,12 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public DsdEntryCollection( IntPtr unmanagedPointer, bool autoDelete )
       : base( unmanagedPointer, autoDelete ) {
     }
+    /// <summary>
+    /// A new, empty list that this wrapper owns.
+    /// </summary>
+    public unsafe DsdEntryCollection()
+      : this( new IntPtr( Module1.tob( (dqj*) Module1.@new( (ulong) sizeof( dqj ) ), 0, 8 ) ), true ) {
+    }
     public static unsafe DsdEntryCollection CopyFromUnmanagedObject( IntPtr unmanagedPointer ) {
       DsdEntryCollection ret = new DsdEntryCollection();
       Module1.trq( ret.GetImpObj(), (dqj*) unmanagedPointer.ToPointer() );
@@ -74,7 +80,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
             void* ptr = Module1.yec( 8/*sizeof( AcPlDSDEntry )*/ );
 
             try {
-              ZcPlDSDEntry* retVal = Module1.ygi( (ZcPlDSDEntry*) ptr, (ZcPlDSDEntry*) ( i * 8 /* sizeof( AcPlDSDEntry *) */ + *(int*) GetImpObj() ) );
+              ZcPlDSDEntry* retVal = Module1.ygi( (ZcPlDSDEntry*) ptr, (ZcPlDSDEntry*) ( i * 8 /* sizeof( AcPlDSDEntry *) */ + *(nint*) ( (nint) GetImpObj() + 16 ) ) );
               array.SetValue( new DsdEntry( new IntPtr( retVal ), true ), ( int ) ( i + size ) );
             } catch {
               Module1.___CxxCallUnwindDelDtor( &Module1.riz, ptr );
@@ -95,15 +101,15 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public virtual bool IsReadOnly { get { return false; } }
     public virtual unsafe object this[int index] {
       get {
-        if( ( index >= 0 ) && ( index <= *(int*) ( (nint) GetImpObj() + 8 ) ) ) {
-          return new DsdEntry( new IntPtr( ( ( index * 8 ) /* sizeof( AcPlDSDEntry * ) */ + *(int*) GetImpObj() ) ), false );
+        if( ( index >= 0 ) && ( index < *(int*) ( (nint) GetImpObj() + 8 ) ) ) {
+          return new DsdEntry( new IntPtr( ( ( index * 8 ) /* sizeof( AcPlDSDEntry * ) */ + *(nint*) ( (nint) GetImpObj() + 16 ) ) ), false );
         } else {
           throw new System.ArgumentOutOfRangeException();
         }
       }
       set {
-        if( ( index >= 0 ) && ( index <= *(int*) ( (nint) GetImpObj() + 8 ) ) ) {
-          ZcPlDSDEntry* ptr = (ZcPlDSDEntry*) *(int*) GetImpObj();
+        if( ( index >= 0 ) && ( index < *(int*) ( (nint) GetImpObj() + 8 ) ) ) {
+          ZcPlDSDEntry* ptr = *(ZcPlDSDEntry**) ( (nint) GetImpObj() + 16 );
           Module1.ygk( (ZcPlDSDEntry*) ( index * 8 /* sizeof( ZcPlDSDEntry * ) */ + (nint) ptr ), ( (DsdEntry) value ).GetImpObj() );
         } else {
           throw new System.ArgumentOutOfRangeException();
@@ -141,7 +147,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     /// </summary>
     public virtual void Remove( object value ) { throw new System.NotSupportedException(); }
     public virtual unsafe void RemoveAt( int index ) {
-      if( index >= 0 && index <= *(int*) ( (nint) GetImpObj() + 8 ) ) {
+      if( index >= 0 && index < *(int*) ( (nint) GetImpObj() + 8 ) ) {
         Module1.trt( GetImpObj(), index );
       } else {
         throw new System.ArgumentOutOfRangeException();

@@ -361,9 +361,9 @@ namespace EvnoTec.ZaldeLix.Publishing
         {
             if (mDMMReactor == null)
             {
-                // Reserves 12 bytes of unmanaged memory for the native reactor before it is
+                // Reserves 16 bytes of unmanaged memory for the native reactor before it is
                 // constructed in place. The size has to match the native layout.
-                MgDwfMetadataManagerReactor* pmgdwf = (MgDwfMetadataManagerReactor*)Marshal.AllocHGlobal(12);
+                MgDwfMetadataManagerReactor* pmgdwf = (MgDwfMetadataManagerReactor*)Marshal.AllocHGlobal(16);
                 try
                 {
                     // Constructs the reactor in place and hands it this Publisher, so the reactor
@@ -390,7 +390,7 @@ namespace EvnoTec.ZaldeLix.Publishing
         {
             if (mPLReactor == null)
             {
-                MgPublishReactor* pmgpr = (MgPublishReactor*)Marshal.AllocHGlobal(12);
+                MgPublishReactor* pmgpr = (MgPublishReactor*)Marshal.AllocHGlobal(16);
                 try
                 {
                     mPLReactor = pmgpr == null ? null : pmgpr->ctor_MgPublishReactor(this);
@@ -411,7 +411,7 @@ namespace EvnoTec.ZaldeLix.Publishing
         {
             if (mZwpublishUIReactor == null)
             {
-                MgPublishUIReactor* pmgput = (MgPublishUIReactor*)Marshal.AllocHGlobal(12);
+                MgPublishUIReactor* pmgput = (MgPublishUIReactor*)Marshal.AllocHGlobal(16);
                 try
                 {
                     mZwpublishUIReactor = pmgput == null ? null : pmgput->ctor_MgPublishUIReactor(this);
@@ -423,6 +423,34 @@ namespace EvnoTec.ZaldeLix.Publishing
                 }
             }
             mZwpublishUIReactor->SetFlag(Zwflag);
+        }
+        /// <summary>
+        /// Clears an event's bit on the publish reactor. With no bit left the reactor leaves the
+        /// host and is freed, so the next subscription makes a new one.
+        /// </summary>
+        private unsafe void ZwremovePublishEvent(int Zwflag)
+        {
+            if (mPLReactor != null && Module1.voa(mPLReactor, Zwflag))
+            {
+                Module1.DestroyPublishReactor(mPLReactor);
+                mPLReactor = null;
+            }
+        }
+        private unsafe void ZwremoveDwfMetadataManagerReactorEvent(int Zwflag)
+        {
+            if (mDMMReactor != null && Module1.vnr(mDMMReactor, Zwflag))
+            {
+                Module1.DestroyDwfMetadataManagerReactor(mDMMReactor);
+                mDMMReactor = null;
+            }
+        }
+        private unsafe void ZwremovePublishUIEvent(int Zwflag)
+        {
+            if (mZwpublishUIReactor != null && Module1.von(mZwpublishUIReactor, Zwflag))
+            {
+                Module1.DestroyPublishUIReactor(mZwpublishUIReactor);
+                mZwpublishUIReactor = null;
+            }
         }
         /// <summary>
         /// Fires an AboutToBeginBackgroundPublishing event.
@@ -684,14 +712,14 @@ namespace EvnoTec.ZaldeLix.Publishing
             add
             {
                 if (mZwpEndEntityEvent == null)
-                    addDwfMetadataManagerReactorFlag(1 << 0);
+                    addDwfMetadataManagerReactorFlag(1 << 2);
                 mZwpEndEntityEvent = (EndEntityEventHandler)Delegate.Combine(mZwpEndEntityEvent, value);
             }
             remove 
             {
                 mZwpEndEntityEvent = (EndEntityEventHandler)Delegate.Remove(mZwpEndEntityEvent, value);
                 if (mZwpEndEntityEvent == null)
-                    ZwremoveDwfMetadataManagerReactorEvent(1 << 0);
+                    ZwremoveDwfMetadataManagerReactorEvent(1 << 2);
             }
         }
 
@@ -743,28 +771,76 @@ namespace EvnoTec.ZaldeLix.Publishing
             }
         }
         /// <summary>
-        /// This method body is empty, and calling it has no effect.
+        /// Hands the sheet list to the host's publisher, which publishes each sheet and reports
+        /// through the reactors. A null plot configuration lets each sheet use its own.
         /// </summary>
-        public void PublishExecute(DsdData dsdData, PlotConfig plotConfig)
+        public unsafe void PublishExecute(DsdData dsdData, PlotConfig plotConfig)
         {
+            Module1.zcplPublishExecute(dsdData.GetImpObj(), plotConfig == null ? null : plotConfig.GetImpObj());
         }
+        /// <summary>
+        /// Publishes the current drawing's layouts; bOverride is handed on to the host's publisher.
+        /// </summary>
         public void PublishSelectedLayouts(bool bOverride)
         {
+            Module1.zcplPublishSelectedLayouts(bOverride);
         }
-        public void ShowPublishDialog(DsdData dsdData, PlotConfig plotConfig, StringCollection namePageSetups, StringCollection namePageSetupPaths, string optionsDialogTitle, string optionsButtonText)
-        {                  
+        /// <summary>
+        /// Shows the host's publish dialog over the sheet list, with the named page setups (and the
+        /// files they come from, where given) and the options button's text and dialog title.
+        /// </summary>
+        public unsafe void ShowPublishDialog(DsdData dsdData, PlotConfig plotConfig, StringCollection namePageSetups, StringCollection namePageSetupPaths, string optionsDialogTitle, string optionsButtonText)
+        {
+            int count = namePageSetups == null ? 0 : namePageSetups.Count;
+            IntPtr[] names = new IntPtr[count];
+            IntPtr[] paths = new IntPtr[count];
+            try
+            {
+                for (int i = 0; i < count; i++)
+                {
+                    names[i] = Marshal.StringToHGlobalUni(namePageSetups[i]);
+                    paths[i] = Marshal.StringToHGlobalUni(namePageSetupPaths != null && i < namePageSetupPaths.Count ? namePageSetupPaths[i] : "");
+                }
+                fixed (IntPtr* pNames = names, pPaths = paths)
+                fixed (char* pTitle = optionsDialogTitle ?? "", pButton = optionsButtonText ?? "")
+                    Module1.zcplShowPublishDialog(dsdData.GetImpObj(), plotConfig == null ? null : plotConfig.GetImpObj(), (char**)pNames, (char**)pPaths, count, pTitle, pButton);
+            }
+            finally
+            {
+                for (int i = 0; i < count; i++)
+                {
+                    Marshal.FreeHGlobal(names[i]);
+                    Marshal.FreeHGlobal(paths[i]);
+                }
+            }
         }
 
-        public OptionsDialogResult ShowDwfOptionsDialog(DsdData dsdData, PlotConfig plotConfig, string optionsDialogTitle)
+        /// <summary>
+        /// Shows the host's DWF options dialog over a copy of the sheet list. On OK the result holds
+        /// the edited copy and the plot configuration; on Cancel only the status.
+        /// </summary>
+        public unsafe OptionsDialogResult ShowDwfOptionsDialog(DsdData dsdData, PlotConfig plotConfig, string optionsDialogTitle)
         {
-            // Returns the default value of OptionsDialogResult without showing any dialog.
             OptionsDialogResult ret = default(OptionsDialogResult);
+            DsdData edited = new DsdData();
+            fixed (char* pTitle = optionsDialogTitle ?? "")
+                ret.m_DRdlgRes = (DialogResult)Module1.zcplShowDwfOptionsDialog(dsdData.GetImpObj(), plotConfig == null ? null : plotConfig.GetImpObj(), pTitle, edited.GetImpObj());
+            if (ret.m_DRdlgRes == DialogResult.OK)
+            {
+                ret.m_DDdsdData = edited;
+                ret.m_PCplotConfig = plotConfig;
+            }
+            else
+                edited.Dispose();
             return ret;
         }
-        public int PublishDsd(string dsdFile, PlotProgressDialog plotProgressDialog)
+        /// <summary>
+        /// Publishes a sheet-list file through the host's publisher; 0 when it was published.
+        /// </summary>
+        public unsafe int PublishDsd(string dsdFile, PlotProgressDialog plotProgressDialog)
         {
-            // Always returns 0, and neither argument is used.
-            return 0;
+            fixed (char* pFile = dsdFile)
+                return Module1.zcplPublishDsd(pFile, plotProgressDialog == null ? null : plotProgressDialog.GetImpObj());
         }
     }
 }

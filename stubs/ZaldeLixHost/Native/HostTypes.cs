@@ -91,7 +91,7 @@ public unsafe struct ZcPlDSDEntry
 }
 public unsafe struct ZcPlPlotEngine { private IntPtr vtbl; }
 public unsafe struct ZcPlPlotInfo { private IntPtr state; }
-public unsafe struct ZcPlPlotPageInfo { private IntPtr state; }
+public unsafe struct ZcPlPlotPageInfo { public int entityCount, rasterCount, oleObjectCount, gradientCount, shadedViewportType; }
 public unsafe struct ZcPlPlotConfig { private IntPtr state; }
 public unsafe struct ZcPlPlotLogger { private IntPtr vtbl; }
 public unsafe struct ZcPlPlotProgressDialog { private IntPtr vtbl; }
@@ -109,12 +109,12 @@ public unsafe struct ZcPlPlotReactor
 public unsafe struct ZCPL_PREVIEWENDPLOT { public int nStatus; }
 public unsafe struct ZcPublishReactor { private IntPtr vtbl; }
 public unsafe struct ZcPublishUIReactor { private IntPtr vtbl; }
-public unsafe struct ZcPublishReactorInfo { private IntPtr state; }
-public unsafe struct ZcPublishUIReactorInfo { private IntPtr state; }
-public unsafe struct ZcPublishBeginJobInfo { private IntPtr state; }
-public unsafe struct ZcPublishBeforeJobInfo { private IntPtr state; }
-public unsafe struct ZcPublishAggregationInfo { private IntPtr state; }
-public unsafe struct ZcPublishSheetInfo { private IntPtr state; }
+public unsafe struct ZcPublishReactorInfo { public char* dwfFileName; public char* dwfPassword; public char* tempDwfFileName; public bool isMultiSheetDwf; }
+public unsafe struct ZcPublishUIReactorInfo { public ZcPlDSDData* dsdData; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishBeginJobInfo { public ZcPlDSDData* dsdData; public ZcPlPlotLogger* plotLogger; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishBeforeJobInfo { public ZcPlDSDData* dsdData; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishAggregationInfo { public ZcPlPlotLogger* plotLogger; public char* dwfFileName; public char* dwfPassword; }
+public unsafe struct ZcPublishSheetInfo { public ZcPlDSDEntry* dsdEntry; public ZcPlPlotLogger* plotLogger; public char* uniqueId; }
 public unsafe struct ZcDMMReactor { private IntPtr vtbl; }
 public unsafe struct ZcDMMNode { private IntPtr state; }
 public unsafe struct ZcDMMWideString { private IntPtr state; }
@@ -122,8 +122,8 @@ public unsafe struct ZcDMMXMLAttribute { private IntPtr state; }
 public unsafe struct ZcDMMResourceInfo { private IntPtr state; }
 public unsafe struct ZcDMMEPlotProperty { private IntPtr state; }
 public unsafe struct ZcDMMEPlotProperties { private IntPtr state; }
-public unsafe struct ZcDMMSheetReactorInfo { private IntPtr state; }
-public unsafe struct ZcDMMEntityReactorInfo { private IntPtr state; }
+public unsafe struct ZcDMMSheetReactorInfo { public ZcDbDatabase* database; public ZcPlPlotLogger* plotLogger; public ZcDbObjectId plotLayoutId; public int plotRotation, plotPaperUnit; public ZcPlPlotReactor.PlotType plotType; }
+public unsafe struct ZcDMMEntityReactorInfo { public ZcDbEntity* entity; public ZcPlPlotLogger* plotLogger; public char* uniqueEntityId; public ZcDbObjectId effectiveBlockLayerId; public bool isCancelled; }
 public unsafe struct ZcMg3dDwfNavigationTreeNode { private IntPtr state; }
 public unsafe struct Zc3dDwfNavTreeNode { private IntPtr state; }
 public unsafe struct ZcNameValuePair { private IntPtr name; private IntPtr value; }

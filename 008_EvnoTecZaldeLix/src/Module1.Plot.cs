@@ -1,0 +1,292 @@
+using System;
+using System.Runtime.InteropServices;
+using EvnoTec.ZaldeLix.GraphicsSystem;
+using EvnoTec.ZaldeLix.Publishing;
+using ZaldeLix.Host;
+
+/// <summary>
+/// The native glue of plotting, publishing and the graphics system. Each reactor is a block whose
+/// first slot points to its table of entry points, which are the Module1 notification thunks. The
+/// publish, DWF-metadata and publish-UI reactors keep their event bits at 8 and their Publisher
+/// handle at 12; the GS reactor its Manager handle at 8 and its event bits at 12.
+/// </summary>
+internal partial class Module1
+{
+    private static unsafe ZcPlPlotReactorVtbl* s_plotReactorVtbl;
+    private static unsafe ZcPublishReactorVtbl* s_publishReactorVtbl;
+    private static unsafe ZcDMMReactorVtbl* s_dmmReactorVtbl;
+    private static unsafe ZcPublishUIReactorVtbl* s_publishUIReactorVtbl;
+    private static unsafe ZcGsReactorVtbl* s_gsReactorVtbl;
+
+    // ---- the plot reactor that PlotReactorManager keeps while it has handlers ----
+
+    private static unsafe ZcPlPlotReactorVtbl* PlotReactorVtbl()
+    {
+        if (s_plotReactorVtbl == null)
+        {
+            ZcPlPlotReactorVtbl* v = (ZcPlPlotReactorVtbl*)@new((ulong)sizeof(ZcPlPlotReactorVtbl));
+            v->beginPlot = (delegate*<void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>)&OnBeginPlot;
+            v->beginDocument = (delegate*<void*, ZcPlPlotInfo*, char*, int, bool, char*, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotInfo*, char*, int, bool, char*, void>)&OnBeginDocument;
+            v->beginPage = (delegate*<void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>)&OnBeginPage;
+            v->endPage = (delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.SheetCancelStatus, void>)&OnEndPage;
+            v->endDocument = (delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndDocument;
+            v->endPlot = (delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndPlot;
+            v->plotCancelled = (delegate*<void*, void>)(delegate*<UnmanagedPlotReactor*, void>)&OnPlotCancelled;
+            v->pageCancelled = (delegate*<void*, void>)(delegate*<UnmanagedPlotReactor*, void>)&OnPageCancelled;
+            s_plotReactorVtbl = v;
+        }
+        return s_plotReactorVtbl;
+    }
+
+    /// <summary>Makes a plot reactor and registers it with the host's plot reactor manager.</summary>
+    internal static unsafe UnmanagedPlotReactor* CreateUnmanagedPlotReactor()
+    {
+        UnmanagedPlotReactor* reactor = (UnmanagedPlotReactor*)@new((ulong)sizeof(UnmanagedPlotReactor));
+        *(ZcPlPlotReactorVtbl**)reactor = PlotReactorVtbl();
+        zcplPlotReactorMgrAddReactor((ZcPlPlotReactor*)reactor);
+        return reactor;
+    }
+
+    /// <summary>Deletes a plot reactor, which first leaves the plot reactor manager.</summary>
+    internal static unsafe void yip(ZcPlPlotReactor* reactor)
+    {
+        zcplPlotReactorMgrRemoveReactor(reactor);
+        delete(reactor);
+    }
+
+    // ---- the sheet-list array (dqj): entries are 8 bytes, constructed over the physical length ----
+
+    /// <summary>
+    /// Allocates a buffer of physical-length entries, each default-constructed. On failure both
+    /// lengths are zeroed and false is returned.
+    /// </summary>
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool tok(dqj* self)
+    {
+        int physicalLength = *(int*)((nint)self + 4);
+        ZcPlDSDEntry* buffer = (ZcPlDSDEntry*)@new((ulong)physicalLength * 8);
+        *(ZcPlDSDEntry**)((nint)self + 16) = buffer;
+        if (buffer == null)
+        {
+            *(int*)((nint)self + 4) = 0;
+            *(int*)((nint)self + 8) = 0;
+            return false;
+        }
+        for (int i = 0; i < physicalLength; i++)
+            ConstructDsdEntry((ZcPlDSDEntry*)((nint)buffer + i * 8));
+        return true;
+    }
+
+    /// <summary>Destroys nCount entries of a buffer and frees it. A null buffer is ignored.</summary>
+    [return: MarshalAs(UnmanagedType.U1)]
+    internal static unsafe bool tol(dqj* self, ZcPlDSDEntry* pBuf, uint nCount)
+    {
+        if (pBuf != null)
+        {
+            for (uint i = 0; i < nCount; i++)
+                DestroyDsdEntry((ZcPlDSDEntry*)((nint)pBuf + i * 8));
+            delete(pBuf);
+        }
+        return true;
+    }
+
+    /// <summary>
+    /// Inserts a copy of value at index, moving the later entries up one place. A full array grows
+    /// by its grow length first; the value is copied before, as it may lie in the old buffer.
+    /// </summary>
+    internal static unsafe dqj* trs(dqj* self, int index, ZcPlDSDEntry* value)
+    {
+        ZcPlDSDEntry copy = default;
+        ygi(&copy, value);
+        int length = *(int*)((nint)self + 8);
+        if (length >= *(int*)((nint)self + 4))
+            tsa(self, length + Math.Max(*(int*)((nint)self + 12), 1));
+        ZcPlDSDEntry* buffer = *(ZcPlDSDEntry**)((nint)self + 16);
+        for (int i = length; i > index; i--)
+            ygk((ZcPlDSDEntry*)((nint)buffer + i * 8), (ZcPlDSDEntry*)((nint)buffer + (i - 1) * 8));
+        ygk((ZcPlDSDEntry*)((nint)buffer + index * 8), &copy);
+        *(int*)((nint)self + 8) = length + 1;
+        DestroyDsdEntry(&copy);
+        return self;
+    }
+
+    // ---- the publish, DWF-metadata and publish-UI reactors of the Publisher ----
+
+    private static unsafe ZcPublishReactorVtbl* PublishReactorVtbl()
+    {
+        if (s_publishReactorVtbl == null)
+        {
+            ZcPublishReactorVtbl* v = (ZcPublishReactorVtbl*)@new((ulong)sizeof(ZcPublishReactorVtbl));
+            v->aboutToBeginBackgroundPublishing = (delegate*<void*, ZcPublishBeforeJobInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishBeforeJobInfo*, void>)&vmm;
+            v->aboutToBeginPublishing = (delegate*<void*, ZcPublishBeginJobInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishBeginJobInfo*, void>)&vmn;
+            v->beginPublishingSheet = (delegate*<void*, ZcPublishSheetInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishSheetInfo*, void>)&vmo;
+            v->beginAggregation = (delegate*<void*, ZcPublishAggregationInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishAggregationInfo*, void>)&vmp;
+            v->aboutToEndPublishing = (delegate*<void*, ZcPublishReactorInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmq;
+            v->aboutToMoveFile = (delegate*<void*, ZcPublishReactorInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmr;
+            v->endPublish = (delegate*<void*, ZcPublishReactorInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vms;
+            v->cancelledOrFailedPublishing = (delegate*<void*, ZcPublishReactorInfo*, void>)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmt;
+            s_publishReactorVtbl = v;
+        }
+        return s_publishReactorVtbl;
+    }
+
+    private static unsafe ZcDMMReactorVtbl* DmmReactorVtbl()
+    {
+        if (s_dmmReactorVtbl == null)
+        {
+            ZcDMMReactorVtbl* v = (ZcDMMReactorVtbl*)@new((ulong)sizeof(ZcDMMReactorVtbl));
+            v->beginSheet = (delegate*<void*, ZcDMMSheetReactorInfo*, void>)(delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vmx;
+            v->beginEntity = (delegate*<void*, ZcDMMEntityReactorInfo*, void>)(delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmy;
+            v->endEntity = (delegate*<void*, ZcDMMEntityReactorInfo*, void>)(delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmz;
+            v->endSheet = (delegate*<void*, ZcDMMSheetReactorInfo*, void>)(delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vna;
+            s_dmmReactorVtbl = v;
+        }
+        return s_dmmReactorVtbl;
+    }
+
+    private static unsafe ZcPublishUIReactorVtbl* PublishUIReactorVtbl()
+    {
+        if (s_publishUIReactorVtbl == null)
+        {
+            ZcPublishUIReactorVtbl* v = (ZcPublishUIReactorVtbl*)@new((ulong)sizeof(ZcPublishUIReactorVtbl));
+            v->initPublishOptionsDialog = (delegate*<void*, IUnknown**, ZcPublishUIReactorInfo*, void>)(delegate*<ZcPublishUIReactor*, IUnknown**, ZcPublishUIReactorInfo*, void>)&vne;
+            s_publishUIReactorVtbl = v;
+        }
+        return s_publishUIReactorVtbl;
+    }
+
+    /// <summary>Constructs a Publisher's reactor in place: its table, no event bits, the Publisher handle.</summary>
+    private static unsafe void ConstructPublisherReactor(void* reactor, void* vtbl, Publisher publisher)
+    {
+        *(void**)reactor = vtbl;
+        *(int*)((nint)reactor + 8) = 0;
+        vop((fvk*)((nint)reactor + 12));
+        vor((fvk*)((nint)reactor + 12), publisher);
+    }
+
+    /// <summary>Frees a Publisher's reactor, which was allocated with AllocHGlobal, and its handle.</summary>
+    private static unsafe void FreePublisherReactor(void* reactor)
+    {
+        voq((fvk*)((nint)reactor + 12));
+        Marshal.FreeHGlobal((IntPtr)reactor);
+    }
+
+    internal static unsafe MgPublishReactor* ConstructPublishReactor(MgPublishReactor* reactor, Publisher publisher)
+    {
+        ConstructPublisherReactor(reactor, PublishReactorVtbl(), publisher);
+        zcPublishAddReactor((ZcPublishReactor*)reactor);
+        return reactor;
+    }
+
+    internal static unsafe void DestroyPublishReactor(MgPublishReactor* reactor)
+    {
+        zcPublishRemoveReactor((ZcPublishReactor*)reactor);
+        FreePublisherReactor(reactor);
+    }
+
+    internal static unsafe MgDwfMetadataManagerReactor* ConstructDwfMetadataManagerReactor(MgDwfMetadataManagerReactor* reactor, Publisher publisher)
+    {
+        ConstructPublisherReactor(reactor, DmmReactorVtbl(), publisher);
+        zcDMMAddReactor((ZcDMMReactor*)reactor);
+        return reactor;
+    }
+
+    internal static unsafe void DestroyDwfMetadataManagerReactor(MgDwfMetadataManagerReactor* reactor)
+    {
+        zcDMMRemoveReactor((ZcDMMReactor*)reactor);
+        FreePublisherReactor(reactor);
+    }
+
+    internal static unsafe MgPublishUIReactor* ConstructPublishUIReactor(MgPublishUIReactor* reactor, Publisher publisher)
+    {
+        ConstructPublisherReactor(reactor, PublishUIReactorVtbl(), publisher);
+        zcPublishUIAddReactor((ZcPublishUIReactor*)reactor);
+        return reactor;
+    }
+
+    internal static unsafe void DestroyPublishUIReactor(MgPublishUIReactor* reactor)
+    {
+        zcPublishUIRemoveReactor((ZcPublishUIReactor*)reactor);
+        FreePublisherReactor(reactor);
+    }
+
+    // ---- the GS reactor of a GraphicsSystem.Manager ----
+
+    private static unsafe ZcGsReactorVtbl* GsReactorVtbl()
+    {
+        if (s_gsReactorVtbl == null)
+        {
+            ZcGsReactorVtbl* v = (ZcGsReactorVtbl*)@new((ulong)sizeof(ZcGsReactorVtbl));
+            v->viewWasCreated = (delegate*<void*, ZcGsView*, void>)(delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjf;
+            v->viewToBeDestroyed = (delegate*<void*, ZcGsView*, void>)(delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjg;
+            v->gsToBeUnloaded = (delegate*<void*, ZcGsClassFactory*, void>)(delegate*<CGsReactorImpl*, ZcGsClassFactory*, void>)&tjh;
+            v->configWasModified = (delegate*<void*, void>)(delegate*<CGsReactorImpl*, void>)&tji;
+            s_gsReactorVtbl = v;
+        }
+        return s_gsReactorVtbl;
+    }
+
+    /// <summary>Constructs a Manager's GS reactor in place and registers it with the graphics system.</summary>
+    internal static unsafe CGsReactorImpl* tja(CGsReactorImpl* reactor, Manager manager)
+    {
+        *(ZcGsReactorVtbl**)reactor = GsReactorVtbl();
+        tjj((dlq*)((nint)reactor + 8));
+        tjl((dlq*)((nint)reactor + 8), manager);
+        *(int*)((nint)reactor + 12) = 0;
+        zcgsAddReactor((ZcGsReactor*)reactor);
+        return reactor;
+    }
+
+    /// <summary>Unregisters a Manager's GS reactor and frees it and its handle.</summary>
+    internal static unsafe void DestroyGsReactor(CGsReactorImpl* reactor)
+    {
+        zcgsRemoveReactor((ZcGsReactor*)reactor);
+        tjk((dlq*)((nint)reactor + 8));
+        delete(reactor);
+    }
+}
+
+internal unsafe partial struct MgPublishReactor
+{
+    internal MgPublishReactor* ctor_MgPublishReactor(Publisher publisher)
+    {
+        fixed (MgPublishReactor* self = &this)
+            return Module1.ConstructPublishReactor(self, publisher);
+    }
+
+    internal void SetFlag(int flag)
+    {
+        fixed (MgPublishReactor* self = &this)
+            Module1.vnz(self, flag);
+    }
+}
+
+internal unsafe partial struct MgDwfMetadataManagerReactor
+{
+    internal MgDwfMetadataManagerReactor* ctor_MgDwfMetadataManagerReactor(Publisher publisher)
+    {
+        fixed (MgDwfMetadataManagerReactor* self = &this)
+            return Module1.ConstructDwfMetadataManagerReactor(self, publisher);
+    }
+
+    internal void SetFlag(int flag)
+    {
+        fixed (MgDwfMetadataManagerReactor* self = &this)
+            Module1.vnq(self, flag);
+    }
+}
+
+internal unsafe partial struct MgPublishUIReactor
+{
+    internal MgPublishUIReactor* ctor_MgPublishUIReactor(Publisher publisher)
+    {
+        fixed (MgPublishUIReactor* self = &this)
+            return Module1.ConstructPublishUIReactor(self, publisher);
+    }
+
+    internal void SetFlag(int flag)
+    {
+        fixed (MgPublishUIReactor* self = &this)
+            Module1.vom(self, flag);
+    }
+}
