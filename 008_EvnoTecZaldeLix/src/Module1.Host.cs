@@ -16,6 +16,13 @@ internal partial class Module1
     internal static unsafe void* yec(ulong size) => Host.Allocate(size);
     internal static unsafe void riz(void* p) => Host.Free(p);
 
+    internal static unsafe void memmove(void* destination, void* source, uint count) => Host.MemMove(destination, source, count);
+    internal static unsafe void _atexit_m(delegate*<void> function) => Host.AtExit(function);
+    internal static unsafe int VariantClear(tagVARIANT* variant) => Host.VariantClear(variant);
+    internal static unsafe char* SysAllocString(char* text) => Host.SysAllocString(text);
+    internal static void ThrowHResult(int hr) => Host.ThrowHResult(hr);
+    internal static unsafe void zcutDelBuffer(void** p) => Host.zcutDelBuffer(p);
+
     /// <summary>Runs the destructor of an object whose construction failed, then goes on unwinding.</summary>
     internal static unsafe void ___CxxCallUnwindDelDtor(delegate*<void*, void> dtor, void* p) => dtor(p);
 
@@ -34,6 +41,9 @@ internal partial class Module1
     internal static unsafe IntPtr SetWindowLongW(HWND__* h, int index, IntPtr value) => Host.SetWindowLongW(h, index, value);
     internal static unsafe IntPtr SendMessageA(HWND__* h, uint msg, uint wParam, int lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
     internal static unsafe IntPtr SendMessageW(HWND__* h, uint msg, uint wParam, HICON__* lParam) => Host.SendMessage(h, msg, wParam, (IntPtr)lParam);
+    internal static void ZcUiShowFloatingWindows(bool show) => Host.ZcUiShowFloatingWindows(show);
+    internal static unsafe void ZcUiRegisterTabExtension(int dialog, delegate*<CZdUiTabExtensionManager*, void> addTabs) => Host.ZcUiRegisterTabExtension(dialog, addTabs);
+    internal static unsafe void ZcUiTabExtensionManagerAddTab(CZdUiTabExtensionManager* manager, char* name, HWND__* control, void* onOK, void* onCancel, void* onHelp) => Host.ZcUiTabExtensionManagerAddTab(manager, name, control, onOK, onCancel, onHelp);
 
     internal static unsafe void zcapDocumentPushDbmod(ZcApDocument* doc) => Host.zcapDocumentPushDbmod(doc);
     internal static unsafe void zcapDocumentPopDbmod(ZcApDocument* doc) => Host.zcapDocumentPopDbmod(doc);
@@ -75,6 +85,7 @@ internal partial class Module1
     internal static void zcedRetT() => Host.zcedRetT();
     internal static void zcedRetVoid() => Host.zcedRetVoid();
     internal static unsafe void zcutPrintf(char* text) => Host.zcutPrintf(text);
+    internal static unsafe void zcedRegisterIdle(delegate*<void> onIdle) => Host.zcedRegisterIdle(onIdle);
     internal static unsafe int zcedGetVar(char* name, resbuf* result) => Host.zcedGetVar(name, result);
     internal static unsafe int zcedSetVar(char* name, resbuf* value) => Host.zcedSetVar(name, value);
 
