@@ -47,10 +47,11 @@ internal partial class Module1
         return reactor;
     }
 
-    /// <summary>Deletes a plot reactor, which first leaves the plot reactor manager.</summary>
-    internal static unsafe void yip(ZcPlPlotReactor* reactor)
+    /// <summary>Unregisters a plot reactor from the host's plot reactor manager, destroys and frees it.</summary>
+    internal static unsafe void DeleteUnmanagedPlotReactor(UnmanagedPlotReactor* reactor)
     {
-        zcplPlotReactorMgrRemoveReactor(reactor);
+        zcplPlotReactorMgrRemoveReactor((ZcPlPlotReactor*)reactor);
+        DestroyUnmanagedPlotReactor(reactor);
         delete(reactor);
     }
 

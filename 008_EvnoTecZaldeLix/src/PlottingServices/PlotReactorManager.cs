@@ -20,7 +20,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     /// </summary>
     internal static unsafe void DecrementHandlerCount() {
       if( m_nHandlers > 0 && --m_nHandlers == 0 ) {
-        Module1.DestroyUnmanagedPlotReactor( m_pReactor );
+        Module1.DeleteUnmanagedPlotReactor( m_pReactor );
         m_pReactor = null;
       }
     }
