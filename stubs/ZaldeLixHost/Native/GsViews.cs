@@ -87,7 +87,7 @@ namespace ZaldeLix.Host
                 vp.View = NativeBlock.Alloc(new HostGsView());
                 Loaded = true;
                 ZcGsView* made = (ZcGsView*)vp.View;
-                PlotReactors.Each<ZcGsReactorVtbl>(PlotReactors.Gs, (r, v) => { if (v.viewWasCreated != null) v.viewWasCreated((void*)r, made); });
+                PlotReactors.Each(PlotReactors.Gs, (r, v) => { var f = (delegate*<void*, ZcGsView*, void>)((ZcGsReactorVtbl*)v)->viewWasCreated; if (f != null) f((void*)r, made); });
             }
             return (ZcGsView*)vp.View;
         }
@@ -140,7 +140,7 @@ namespace ZaldeLix.Host
         public static void Configure(bool smoothDisplay)
         {
             SmoothDisplay = smoothDisplay;
-            PlotReactors.Each<ZcGsReactorVtbl>(PlotReactors.Gs, (r, v) => { if (v.configWasModified != null) v.configWasModified((void*)r); });
+            PlotReactors.Each(PlotReactors.Gs, (r, v) => { var f = (delegate*<void*, void>)((ZcGsReactorVtbl*)v)->configWasModified; if (f != null) f((void*)r); });
         }
 
         private static void DestroyView(HostViewport vp)
@@ -148,7 +148,7 @@ namespace ZaldeLix.Host
             if (vp.View == IntPtr.Zero)
                 return;
             ZcGsView* view = (ZcGsView*)vp.View;
-            PlotReactors.Each<ZcGsReactorVtbl>(PlotReactors.Gs, (r, v) => { if (v.viewToBeDestroyed != null) v.viewToBeDestroyed((void*)r, view); });
+            PlotReactors.Each(PlotReactors.Gs, (r, v) => { var f = (delegate*<void*, ZcGsView*, void>)((ZcGsReactorVtbl*)v)->viewToBeDestroyed; if (f != null) f((void*)r, view); });
             NativeBlock.Free(vp.View);
             vp.View = IntPtr.Zero;
         }
@@ -159,7 +159,7 @@ namespace ZaldeLix.Host
             if (!Loaded || s_viewports.Values.Any(list => list.Any(vp => vp.View != IntPtr.Zero)))
                 return;
             Loaded = false;
-            PlotReactors.Each<ZcGsReactorVtbl>(PlotReactors.Gs, (r, v) => { if (v.gsToBeUnloaded != null) v.gsToBeUnloaded((void*)r, null); });
+            PlotReactors.Each(PlotReactors.Gs, (r, v) => { var f = (delegate*<void*, ZcGsClassFactory*, void>)((ZcGsReactorVtbl*)v)->gsToBeUnloaded; if (f != null) f((void*)r, null); });
         }
 
         /// <summary>The graphics system follows the document manager: a closing drawing's views go.</summary>
@@ -167,10 +167,12 @@ namespace ZaldeLix.Host
         {
             if (s_documentReactor != IntPtr.Zero)
                 return;
-            ZcApDocManagerReactorVtbl* vtbl = (ZcApDocManagerReactorVtbl*)Native.Allocate((ulong)sizeof(ZcApDocManagerReactorVtbl));
-            vtbl->documentToBeDestroyed = &DocumentToBeDestroyed;
+            // The document manager's table (ZcApDocManagerReactorVtbl) has 13 entries, one address
+            // each; only the third, documentToBeDestroyed, is set.
+            IntPtr* vtbl = (IntPtr*)Native.Allocate(13 * (ulong)IntPtr.Size);
+            vtbl[2] = (IntPtr)(delegate*<void*, ZcApDocument*, void>)&DocumentToBeDestroyed;
             s_documentReactor = (IntPtr)Native.Allocate((ulong)IntPtr.Size);
-            *(ZcApDocManagerReactorVtbl**)s_documentReactor = vtbl;
+            *(IntPtr**)s_documentReactor = vtbl;
             Native.zcapDocManagerAddReactor((void*)s_documentReactor);
         }
 

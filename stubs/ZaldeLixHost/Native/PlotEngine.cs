@@ -39,12 +39,12 @@ namespace ZaldeLix.Host
             State = 1;
             try
             {
-                PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.beginPlot != null) v.beginPlot((void*)r, progress, type); });
+                PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>)((ZcPlPlotReactorVtbl*)v)->beginPlot; if (f != null) f((void*)r, progress, type); });
                 fixed (char* name = documentName, file = fileName ?? "")
                 {
-                    char* n = name, f = file;
+                    char* n = name, pf = file;
                     ZcPlPlotInfo* first = infos.Length > 0 ? (ZcPlPlotInfo*)infos[0] : null;
-                    PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.beginDocument != null) v.beginDocument((void*)r, first, n, copies, fileName != null, f); });
+                    PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotInfo*, char*, int, bool, char*, void>)((ZcPlPlotReactorVtbl*)v)->beginDocument; if (f != null) f((void*)r, first, n, copies, fileName != null, pf); });
                 }
                 for (int i = 0; i < sheets.Count; i++)
                 {
@@ -54,19 +54,19 @@ namespace ZaldeLix.Host
                     ZcPlPlotPageInfo* page = &pageInfo;
                     ZcPlPlotInfo* info = (ZcPlPlotInfo*)infos[i];
                     bool last = i == sheets.Count - 1;
-                    PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.beginPage != null) v.beginPage((void*)r, page, info, last); });
+                    PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>)((ZcPlPlotReactorVtbl*)v)->beginPage; if (f != null) f((void*)r, page, info, last); });
                     if (!plotPage(sheets[i], i))
                     {
-                        PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.pageCancelled != null) v.pageCancelled((void*)r); });
-                        PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.endPage != null) v.endPage((void*)r, ZcPlPlotProgress.SheetCancelStatus.kSheetCanceledByCaller); });
-                        PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.plotCancelled != null) v.plotCancelled((void*)r); });
+                        PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, void>)((ZcPlPlotReactorVtbl*)v)->pageCancelled; if (f != null) f((void*)r); });
+                        PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void>)((ZcPlPlotReactorVtbl*)v)->endPage; if (f != null) f((void*)r, ZcPlPlotProgress.SheetCancelStatus.kSheetCanceledByCaller); });
+                        PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, void>)((ZcPlPlotReactorVtbl*)v)->plotCancelled; if (f != null) f((void*)r); });
                         status = ZcPlPlotProgress.PlotCancelStatus.kPlotCanceledByCaller;
                         break;
                     }
-                    PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.endPage != null) v.endPage((void*)r, ZcPlPlotProgress.SheetCancelStatus.kSheetContinue); });
+                    PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void>)((ZcPlPlotReactorVtbl*)v)->endPage; if (f != null) f((void*)r, ZcPlPlotProgress.SheetCancelStatus.kSheetContinue); });
                 }
-                PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.endDocument != null) v.endDocument((void*)r, status); });
-                PlotReactors.Each<ZcPlPlotReactorVtbl>(PlotReactors.Plot, (r, v) => { if (v.endPlot != null) v.endPlot((void*)r, status); });
+                PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>)((ZcPlPlotReactorVtbl*)v)->endDocument; if (f != null) f((void*)r, status); });
+                PlotReactors.Each(PlotReactors.Plot, (r, v) => { var f = (delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>)((ZcPlPlotReactorVtbl*)v)->endPlot; if (f != null) f((void*)r, status); });
             }
             finally
             {

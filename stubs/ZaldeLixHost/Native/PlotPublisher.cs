@@ -41,10 +41,10 @@ namespace ZaldeLix.Host
         {
             ZcPublishBeforeJobInfo beforeInfo = new ZcPublishBeforeJobInfo { dsdData = data };
             ZcPublishBeforeJobInfo* before = &beforeInfo;
-            PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.aboutToBeginBackgroundPublishing != null) v.aboutToBeginBackgroundPublishing((void*)r, before); });
+            PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishBeforeJobInfo*, void>)((ZcPublishReactorVtbl*)v)->aboutToBeginBackgroundPublishing; if (f != null) f((void*)r, before); });
             ZcPublishBeginJobInfo beginInfo = new ZcPublishBeginJobInfo { dsdData = data, plotLogger = logger };
             ZcPublishBeginJobInfo* begin = &beginInfo;
-            PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.aboutToBeginPublishing != null) v.aboutToBeginPublishing((void*)r, begin); });
+            PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishBeginJobInfo*, void>)((ZcPublishReactorVtbl*)v)->aboutToBeginPublishing; if (f != null) f((void*)r, begin); });
 
             bool multi = dsd.IsMultiSheet;
             string destination = dsd.DestinationName;
@@ -87,7 +87,7 @@ namespace ZaldeLix.Host
                 {
                     ZcPublishAggregationInfo aggregationInfo = new ZcPublishAggregationInfo { plotLogger = logger, dwfFileName = pDestination, dwfPassword = pPassword };
                     ZcPublishAggregationInfo* aggregation = &aggregationInfo;
-                    PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.beginAggregation != null) v.beginAggregation((void*)r, aggregation); });
+                    PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishAggregationInfo*, void>)((ZcPublishReactorVtbl*)v)->beginAggregation; if (f != null) f((void*)r, aggregation); });
                     string temp = Path.GetTempFileName();
                     moves.Add(new KeyValuePair<string, string>(temp, destination));
                     ok = PlotEngine.TryWrite(temp, new[] { "ZALDELIX-" + dsd.SheetType + " 1", "SHEETS " + sheets.Count.ToString(CultureInfo.InvariantCulture) }.Concat(output));
@@ -96,7 +96,7 @@ namespace ZaldeLix.Host
                 ZcPublishReactorInfo* info = &jobInfo;
                 if (ok)
                 {
-                    PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.aboutToEndPublishing != null) v.aboutToEndPublishing((void*)r, info); });
+                    PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishReactorInfo*, void>)((ZcPublishReactorVtbl*)v)->aboutToEndPublishing; if (f != null) f((void*)r, info); });
                     foreach (KeyValuePair<string, string> move in moves)
                         if (ok)
                             ok = Move(move.Key, move.Value, jobInfo);
@@ -106,12 +106,12 @@ namespace ZaldeLix.Host
                 info->tempDwfFileName = null;
                 if (ok)
                 {
-                    PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.endPublish != null) v.endPublish((void*)r, info); });
+                    PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishReactorInfo*, void>)((ZcPublishReactorVtbl*)v)->endPublish; if (f != null) f((void*)r, info); });
                     CommandLine.Write("Published " + sheets.Count + " sheet(s) to " + destination + "." + Environment.NewLine);
                 }
                 else
                 {
-                    PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.cancelledOrFailedPublishing != null) v.cancelledOrFailedPublishing((void*)r, info); });
+                    PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishReactorInfo*, void>)((ZcPublishReactorVtbl*)v)->cancelledOrFailedPublishing; if (f != null) f((void*)r, info); });
                     CommandLine.Write("Publishing failed." + Environment.NewLine);
                 }
             }
@@ -126,7 +126,7 @@ namespace ZaldeLix.Host
                 moveInfo.dwfFileName = pFile;
                 moveInfo.tempDwfFileName = pTemp;
                 ZcPublishReactorInfo* info = &moveInfo;
-                PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.aboutToMoveFile != null) v.aboutToMoveFile((void*)r, info); });
+                PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishReactorInfo*, void>)((ZcPublishReactorVtbl*)v)->aboutToMoveFile; if (f != null) f((void*)r, info); });
             }
             try
             {
@@ -150,7 +150,7 @@ namespace ZaldeLix.Host
             {
                 ZcPublishSheetInfo sheetInfo = new ZcPublishSheetInfo { dsdEntry = (ZcPlDSDEntry*)entryBlock, plotLogger = logger, uniqueId = pId };
                 ZcPublishSheetInfo* pSheet = &sheetInfo;
-                PlotReactors.Each<ZcPublishReactorVtbl>(PlotReactors.Publish, (r, v) => { if (v.beginPublishingSheet != null) v.beginPublishingSheet((void*)r, pSheet); });
+                PlotReactors.Each(PlotReactors.Publish, (r, v) => { var f = (delegate*<void*, ZcPublishSheetInfo*, void>)((ZcPublishReactorVtbl*)v)->beginPublishingSheet; if (f != null) f((void*)r, pSheet); });
             }
             NativeBlock.Free(entryBlock);
             ZcDMMSheetReactorInfo sheetData = new ZcDMMSheetReactorInfo
@@ -162,17 +162,17 @@ namespace ZaldeLix.Host
                 plotType = ZcPlPlotReactor.PlotType.kPlot,
             };
             ZcDMMSheetReactorInfo* info = &sheetData;
-            PlotReactors.Each<ZcDMMReactorVtbl>(PlotReactors.Metadata, (r, v) => { if (v.beginSheet != null) v.beginSheet((void*)r, info); });
+            PlotReactors.Each(PlotReactors.Metadata, (r, v) => { var f = (delegate*<void*, ZcDMMSheetReactorInfo*, void>)((ZcDMMReactorVtbl*)v)->beginSheet; if (f != null) f((void*)r, info); });
             foreach (Entity e in sheet.Entities)
                 fixed (char* pId = e.ObjectId.Handle.ToString("X", CultureInfo.InvariantCulture))
                 {
                     ZcDMMEntityReactorInfo entityInfo = new ZcDMMEntityReactorInfo { entity = (ZcDbEntity*)e.UnmanagedObject, plotLogger = logger, uniqueEntityId = pId };
                     ZcDMMEntityReactorInfo* entity = &entityInfo;
-                    PlotReactors.Each<ZcDMMReactorVtbl>(PlotReactors.Metadata, (r, v) => { if (v.beginEntity != null) v.beginEntity((void*)r, entity); });
+                    PlotReactors.Each(PlotReactors.Metadata, (r, v) => { var f = (delegate*<void*, ZcDMMEntityReactorInfo*, void>)((ZcDMMReactorVtbl*)v)->beginEntity; if (f != null) f((void*)r, entity); });
                     lines.Add(PlotEngine.EntityLine(e));
-                    PlotReactors.Each<ZcDMMReactorVtbl>(PlotReactors.Metadata, (r, v) => { if (v.endEntity != null) v.endEntity((void*)r, entity); });
+                    PlotReactors.Each(PlotReactors.Metadata, (r, v) => { var f = (delegate*<void*, ZcDMMEntityReactorInfo*, void>)((ZcDMMReactorVtbl*)v)->endEntity; if (f != null) f((void*)r, entity); });
                 }
-            PlotReactors.Each<ZcDMMReactorVtbl>(PlotReactors.Metadata, (r, v) => { if (v.endSheet != null) v.endSheet((void*)r, info); });
+            PlotReactors.Each(PlotReactors.Metadata, (r, v) => { var f = (delegate*<void*, ZcDMMSheetReactorInfo*, void>)((ZcDMMReactorVtbl*)v)->endSheet; if (f != null) f((void*)r, info); });
             return lines;
         }
 
@@ -244,7 +244,7 @@ namespace ZaldeLix.Host
             IUnknown* none = null;
             IUnknown** unknown = &none;
             ZcPublishUIReactorInfo* pInfo = &info;
-            PlotReactors.Each<ZcPublishUIReactorVtbl>(PlotReactors.PublishUI, (r, v) => { if (v.initPublishOptionsDialog != null) v.initPublishOptionsDialog((void*)r, unknown, pInfo); });
+            PlotReactors.Each(PlotReactors.PublishUI, (r, v) => { var f = (delegate*<void*, IUnknown**, ZcPublishUIReactorInfo*, void>)((ZcPublishUIReactorVtbl*)v)->initPublishOptionsDialog; if (f != null) f((void*)r, unknown, pInfo); });
             CommandLine.Write((title ?? "Publish Options") + Environment.NewLine);
             string multi = CommandLine.Prompt("Multi-sheet file [Yes/No] <" + (dsd.IsMultiSheet ? "Yes" : "No") + ">: ");
             if (multi == null)

@@ -1,6 +1,8 @@
 // Stand-in for the CAD program's plot, publish, DWF-metadata, publish-UI and graphics-system reactor
 // interfaces and its sheet-list array (not rebuilt here): a reactor is a block whose first slot
-// points to its table of entry points, which the host calls with the reactor itself.
+// points to its table of entry points, which the host calls with the reactor itself. An entry is
+// held as an address (Mono 6.8 cannot lay out fields of function-pointer type) and called as the
+// function pointer its comment gives; an entry left zero is not called.
 using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
@@ -10,51 +12,51 @@ namespace ZaldeLix.Host
     /// <summary>Plot notifications, in the order a plot raises them.</summary>
     public unsafe struct ZcPlPlotReactorVtbl
     {
-        public delegate*<void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void> beginPlot;
-        public delegate*<void*, ZcPlPlotInfo*, char*, int, bool, char*, void> beginDocument;
-        public delegate*<void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void> beginPage;
-        public delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void> endPage;
-        public delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void> endDocument;
-        public delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void> endPlot;
-        public delegate*<void*, void> plotCancelled;
-        public delegate*<void*, void> pageCancelled;
+        public IntPtr beginPlot; // delegate*<void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>
+        public IntPtr beginDocument; // delegate*<void*, ZcPlPlotInfo*, char*, int, bool, char*, void>
+        public IntPtr beginPage; // delegate*<void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>
+        public IntPtr endPage; // delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void>
+        public IntPtr endDocument; // delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>
+        public IntPtr endPlot; // delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>
+        public IntPtr plotCancelled; // delegate*<void*, void>
+        public IntPtr pageCancelled; // delegate*<void*, void>
     }
 
     /// <summary>Publish-job notifications.</summary>
     public unsafe struct ZcPublishReactorVtbl
     {
-        public delegate*<void*, ZcPublishBeforeJobInfo*, void> aboutToBeginBackgroundPublishing;
-        public delegate*<void*, ZcPublishBeginJobInfo*, void> aboutToBeginPublishing;
-        public delegate*<void*, ZcPublishSheetInfo*, void> beginPublishingSheet;
-        public delegate*<void*, ZcPublishAggregationInfo*, void> beginAggregation;
-        public delegate*<void*, ZcPublishReactorInfo*, void> aboutToEndPublishing;
-        public delegate*<void*, ZcPublishReactorInfo*, void> aboutToMoveFile;
-        public delegate*<void*, ZcPublishReactorInfo*, void> endPublish;
-        public delegate*<void*, ZcPublishReactorInfo*, void> cancelledOrFailedPublishing;
+        public IntPtr aboutToBeginBackgroundPublishing; // delegate*<void*, ZcPublishBeforeJobInfo*, void>
+        public IntPtr aboutToBeginPublishing; // delegate*<void*, ZcPublishBeginJobInfo*, void>
+        public IntPtr beginPublishingSheet; // delegate*<void*, ZcPublishSheetInfo*, void>
+        public IntPtr beginAggregation; // delegate*<void*, ZcPublishAggregationInfo*, void>
+        public IntPtr aboutToEndPublishing; // delegate*<void*, ZcPublishReactorInfo*, void>
+        public IntPtr aboutToMoveFile; // delegate*<void*, ZcPublishReactorInfo*, void>
+        public IntPtr endPublish; // delegate*<void*, ZcPublishReactorInfo*, void>
+        public IntPtr cancelledOrFailedPublishing; // delegate*<void*, ZcPublishReactorInfo*, void>
     }
 
     /// <summary>DWF-metadata notifications: each sheet, and each entity on it.</summary>
     public unsafe struct ZcDMMReactorVtbl
     {
-        public delegate*<void*, ZcDMMSheetReactorInfo*, void> beginSheet;
-        public delegate*<void*, ZcDMMEntityReactorInfo*, void> beginEntity;
-        public delegate*<void*, ZcDMMEntityReactorInfo*, void> endEntity;
-        public delegate*<void*, ZcDMMSheetReactorInfo*, void> endSheet;
+        public IntPtr beginSheet; // delegate*<void*, ZcDMMSheetReactorInfo*, void>
+        public IntPtr beginEntity; // delegate*<void*, ZcDMMEntityReactorInfo*, void>
+        public IntPtr endEntity; // delegate*<void*, ZcDMMEntityReactorInfo*, void>
+        public IntPtr endSheet; // delegate*<void*, ZcDMMSheetReactorInfo*, void>
     }
 
     /// <summary>Publish-UI notifications.</summary>
     public unsafe struct ZcPublishUIReactorVtbl
     {
-        public delegate*<void*, IUnknown**, ZcPublishUIReactorInfo*, void> initPublishOptionsDialog;
+        public IntPtr initPublishOptionsDialog; // delegate*<void*, IUnknown**, ZcPublishUIReactorInfo*, void>
     }
 
     /// <summary>Graphics-system notifications.</summary>
     public unsafe struct ZcGsReactorVtbl
     {
-        public delegate*<void*, ZcGsView*, void> viewWasCreated;
-        public delegate*<void*, ZcGsView*, void> viewToBeDestroyed;
-        public delegate*<void*, ZcGsClassFactory*, void> gsToBeUnloaded;
-        public delegate*<void*, void> configWasModified;
+        public IntPtr viewWasCreated; // delegate*<void*, ZcGsView*, void>
+        public IntPtr viewToBeDestroyed; // delegate*<void*, ZcGsView*, void>
+        public IntPtr gsToBeUnloaded; // delegate*<void*, ZcGsClassFactory*, void>
+        public IntPtr configWasModified; // delegate*<void*, void>
     }
 
     /// <summary>
@@ -86,11 +88,11 @@ namespace ZaldeLix.Host
                 list.Add((IntPtr)reactor);
         }
 
-        /// <summary>Calls an entry of every reactor in a list with the reactor and its table.</summary>
-        internal static void Each<T>(List<IntPtr> list, Action<IntPtr, T> call) where T : unmanaged
+        /// <summary>Calls every reactor in a list with the reactor and its table of entry points.</summary>
+        internal static void Each(List<IntPtr> list, Action<IntPtr, IntPtr> call)
         {
             foreach (IntPtr r in list.ToArray())
-                call(r, **(T**)r);
+                call(r, *(IntPtr*)r);
         }
     }
 }
