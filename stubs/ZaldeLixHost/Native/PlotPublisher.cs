@@ -59,9 +59,10 @@ namespace ZaldeLix.Host
             foreach (DsdEntryRecord entry in dsd.Entries)
             {
                 Database db = OpenDrawing(entry.DwgName);
-                if (db == null)
+                if (db == null || !string.Equals(entry.Layout, "Model", StringComparison.OrdinalIgnoreCase))
                 {
-                    log.Add("Cannot read " + entry.DwgName);
+                    log.Add(db == null ? "Cannot read " + entry.DwgName : "No layout " + entry.Layout + " in " + entry.DwgName);
+                    CommandLine.Write(log[log.Count - 1] + "." + Environment.NewLine);
                     ok = false;
                     break;
                 }
