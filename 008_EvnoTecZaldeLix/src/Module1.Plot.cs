@@ -25,14 +25,14 @@ internal partial class Module1
         if (s_plotReactorVtbl == null)
         {
             ZcPlPlotReactorVtbl* v = (ZcPlPlotReactorVtbl*)@new((ulong)sizeof(ZcPlPlotReactorVtbl));
-            v->beginPlot = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>)&OnBeginPlot;
-            v->beginDocument = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotInfo*, char*, int, bool, char*, void>)&OnBeginDocument;
-            v->beginPage = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>)&OnBeginPage;
-            v->endPage = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.SheetCancelStatus, void>)&OnEndPage;
-            v->endDocument = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndDocument;
-            v->endPlot = (IntPtr)(delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndPlot;
-            v->plotCancelled = (IntPtr)(delegate*<UnmanagedPlotReactor*, void>)&OnPlotCancelled;
-            v->pageCancelled = (IntPtr)(delegate*<UnmanagedPlotReactor*, void>)&OnPageCancelled;
+            v->beginPlot = (delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>)&OnBeginPlot;
+            v->beginDocument = (delegate*<UnmanagedPlotReactor*, ZcPlPlotInfo*, char*, int, bool, char*, void>)&OnBeginDocument;
+            v->beginPage = (delegate*<UnmanagedPlotReactor*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>)&OnBeginPage;
+            v->endPage = (delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.SheetCancelStatus, void>)&OnEndPage;
+            v->endDocument = (delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndDocument;
+            v->endPlot = (delegate*<UnmanagedPlotReactor*, ZcPlPlotProgress.PlotCancelStatus, void>)&OnEndPlot;
+            v->plotCancelled = (delegate*<UnmanagedPlotReactor*, void>)&OnPlotCancelled;
+            v->pageCancelled = (delegate*<UnmanagedPlotReactor*, void>)&OnPageCancelled;
             s_plotReactorVtbl = v;
         }
         return s_plotReactorVtbl;
@@ -118,14 +118,14 @@ internal partial class Module1
         if (s_publishReactorVtbl == null)
         {
             ZcPublishReactorVtbl* v = (ZcPublishReactorVtbl*)@new((ulong)sizeof(ZcPublishReactorVtbl));
-            v->aboutToBeginBackgroundPublishing = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishBeforeJobInfo*, void>)&vmm;
-            v->aboutToBeginPublishing = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishBeginJobInfo*, void>)&vmn;
-            v->beginPublishingSheet = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishSheetInfo*, void>)&vmo;
-            v->beginAggregation = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishAggregationInfo*, void>)&vmp;
-            v->aboutToEndPublishing = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmq;
-            v->aboutToMoveFile = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmr;
-            v->endPublish = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vms;
-            v->cancelledOrFailedPublishing = (IntPtr)(delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmt;
+            v->aboutToBeginBackgroundPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeforeJobInfo*, void>)&vmm;
+            v->aboutToBeginPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeginJobInfo*, void>)&vmn;
+            v->beginPublishingSheet = (delegate*<ZcPublishReactor*, ZcPublishSheetInfo*, void>)&vmo;
+            v->beginAggregation = (delegate*<ZcPublishReactor*, ZcPublishAggregationInfo*, void>)&vmp;
+            v->aboutToEndPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmq;
+            v->aboutToMoveFile = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmr;
+            v->endPublish = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vms;
+            v->cancelledOrFailedPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmt;
             s_publishReactorVtbl = v;
         }
         return s_publishReactorVtbl;
@@ -136,10 +136,10 @@ internal partial class Module1
         if (s_dmmReactorVtbl == null)
         {
             ZcDMMReactorVtbl* v = (ZcDMMReactorVtbl*)@new((ulong)sizeof(ZcDMMReactorVtbl));
-            v->beginSheet = (IntPtr)(delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vmx;
-            v->beginEntity = (IntPtr)(delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmy;
-            v->endEntity = (IntPtr)(delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmz;
-            v->endSheet = (IntPtr)(delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vna;
+            v->beginSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vmx;
+            v->beginEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmy;
+            v->endEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmz;
+            v->endSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vna;
             s_dmmReactorVtbl = v;
         }
         return s_dmmReactorVtbl;
@@ -150,7 +150,7 @@ internal partial class Module1
         if (s_publishUIReactorVtbl == null)
         {
             ZcPublishUIReactorVtbl* v = (ZcPublishUIReactorVtbl*)@new((ulong)sizeof(ZcPublishUIReactorVtbl));
-            v->initPublishOptionsDialog = (IntPtr)(delegate*<ZcPublishUIReactor*, IUnknown**, ZcPublishUIReactorInfo*, void>)&vne;
+            v->initPublishOptionsDialog = (delegate*<ZcPublishUIReactor*, IUnknown**, ZcPublishUIReactorInfo*, void>)&vne;
             s_publishUIReactorVtbl = v;
         }
         return s_publishUIReactorVtbl;
@@ -218,10 +218,10 @@ internal partial class Module1
         if (s_gsReactorVtbl == null)
         {
             ZcGsReactorVtbl* v = (ZcGsReactorVtbl*)@new((ulong)sizeof(ZcGsReactorVtbl));
-            v->viewWasCreated = (IntPtr)(delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjf;
-            v->viewToBeDestroyed = (IntPtr)(delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjg;
-            v->gsToBeUnloaded = (IntPtr)(delegate*<CGsReactorImpl*, ZcGsClassFactory*, void>)&tjh;
-            v->configWasModified = (IntPtr)(delegate*<CGsReactorImpl*, void>)&tji;
+            v->viewWasCreated = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjf;
+            v->viewToBeDestroyed = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjg;
+            v->gsToBeUnloaded = (delegate*<CGsReactorImpl*, ZcGsClassFactory*, void>)&tjh;
+            v->configWasModified = (delegate*<CGsReactorImpl*, void>)&tji;
             s_gsReactorVtbl = v;
         }
         return s_gsReactorVtbl;

@@ -167,12 +167,10 @@ namespace ZaldeLix.Host
         {
             if (s_documentReactor != IntPtr.Zero)
                 return;
-            // The document manager's table (ZcApDocManagerReactorVtbl) has 13 entries, one address
-            // each; only the third, documentToBeDestroyed, is set.
-            IntPtr* vtbl = (IntPtr*)Native.Allocate(13 * (ulong)IntPtr.Size);
-            vtbl[2] = (IntPtr)(delegate*<void*, ZcApDocument*, void>)&DocumentToBeDestroyed;
+            ZcApDocManagerReactorVtbl* vtbl = (ZcApDocManagerReactorVtbl*)Native.Allocate((ulong)sizeof(ZcApDocManagerReactorVtbl));
+            vtbl->documentToBeDestroyed = (delegate*<void*, ZcApDocument*, void>)&DocumentToBeDestroyed;
             s_documentReactor = (IntPtr)Native.Allocate((ulong)IntPtr.Size);
-            *(IntPtr**)s_documentReactor = vtbl;
+            *(ZcApDocManagerReactorVtbl**)s_documentReactor = vtbl;
             Native.zcapDocManagerAddReactor((void*)s_documentReactor);
         }
 

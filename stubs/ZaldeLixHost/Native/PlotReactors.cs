@@ -1,8 +1,8 @@
 // Stand-in for the CAD program's plot, publish, DWF-metadata, publish-UI and graphics-system reactor
 // interfaces and its sheet-list array (not rebuilt here): a reactor is a block whose first slot
-// points to its table of entry points, which the host calls with the reactor itself. An entry is
-// held as an address (Mono 6.8 cannot lay out fields of function-pointer type) and called as the
-// function pointer its comment gives; an entry left zero is not called.
+// points to its table of entry points, which the host calls with the reactor itself. An entry left
+// null is not called. The entries are kept as void* (Mono 6.8 cannot lay out function-pointer
+// fields) and cast where they are called; each comment gives the entry's shape.
 using System;
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
@@ -12,51 +12,51 @@ namespace ZaldeLix.Host
     /// <summary>Plot notifications, in the order a plot raises them.</summary>
     public unsafe struct ZcPlPlotReactorVtbl
     {
-        public IntPtr beginPlot; // delegate*<void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void>
-        public IntPtr beginDocument; // delegate*<void*, ZcPlPlotInfo*, char*, int, bool, char*, void>
-        public IntPtr beginPage; // delegate*<void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void>
-        public IntPtr endPage; // delegate*<void*, ZcPlPlotProgress.SheetCancelStatus, void>
-        public IntPtr endDocument; // delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>
-        public IntPtr endPlot; // delegate*<void*, ZcPlPlotProgress.PlotCancelStatus, void>
-        public IntPtr plotCancelled; // delegate*<void*, void>
-        public IntPtr pageCancelled; // delegate*<void*, void>
+        public void* beginPlot;  // (void*, ZcPlPlotProgress*, ZcPlPlotReactor.PlotType, void)
+        public void* beginDocument;  // (void*, ZcPlPlotInfo*, char*, int, bool, char*, void)
+        public void* beginPage;  // (void*, ZcPlPlotPageInfo*, ZcPlPlotInfo*, bool, void)
+        public void* endPage;  // (void*, ZcPlPlotProgress.SheetCancelStatus, void)
+        public void* endDocument;  // (void*, ZcPlPlotProgress.PlotCancelStatus, void)
+        public void* endPlot;  // (void*, ZcPlPlotProgress.PlotCancelStatus, void)
+        public void* plotCancelled;  // (void*, void)
+        public void* pageCancelled;  // (void*, void)
     }
 
     /// <summary>Publish-job notifications.</summary>
     public unsafe struct ZcPublishReactorVtbl
     {
-        public IntPtr aboutToBeginBackgroundPublishing; // delegate*<void*, ZcPublishBeforeJobInfo*, void>
-        public IntPtr aboutToBeginPublishing; // delegate*<void*, ZcPublishBeginJobInfo*, void>
-        public IntPtr beginPublishingSheet; // delegate*<void*, ZcPublishSheetInfo*, void>
-        public IntPtr beginAggregation; // delegate*<void*, ZcPublishAggregationInfo*, void>
-        public IntPtr aboutToEndPublishing; // delegate*<void*, ZcPublishReactorInfo*, void>
-        public IntPtr aboutToMoveFile; // delegate*<void*, ZcPublishReactorInfo*, void>
-        public IntPtr endPublish; // delegate*<void*, ZcPublishReactorInfo*, void>
-        public IntPtr cancelledOrFailedPublishing; // delegate*<void*, ZcPublishReactorInfo*, void>
+        public void* aboutToBeginBackgroundPublishing;  // (void*, ZcPublishBeforeJobInfo*, void)
+        public void* aboutToBeginPublishing;  // (void*, ZcPublishBeginJobInfo*, void)
+        public void* beginPublishingSheet;  // (void*, ZcPublishSheetInfo*, void)
+        public void* beginAggregation;  // (void*, ZcPublishAggregationInfo*, void)
+        public void* aboutToEndPublishing;  // (void*, ZcPublishReactorInfo*, void)
+        public void* aboutToMoveFile;  // (void*, ZcPublishReactorInfo*, void)
+        public void* endPublish;  // (void*, ZcPublishReactorInfo*, void)
+        public void* cancelledOrFailedPublishing;  // (void*, ZcPublishReactorInfo*, void)
     }
 
     /// <summary>DWF-metadata notifications: each sheet, and each entity on it.</summary>
     public unsafe struct ZcDMMReactorVtbl
     {
-        public IntPtr beginSheet; // delegate*<void*, ZcDMMSheetReactorInfo*, void>
-        public IntPtr beginEntity; // delegate*<void*, ZcDMMEntityReactorInfo*, void>
-        public IntPtr endEntity; // delegate*<void*, ZcDMMEntityReactorInfo*, void>
-        public IntPtr endSheet; // delegate*<void*, ZcDMMSheetReactorInfo*, void>
+        public void* beginSheet;  // (void*, ZcDMMSheetReactorInfo*, void)
+        public void* beginEntity;  // (void*, ZcDMMEntityReactorInfo*, void)
+        public void* endEntity;  // (void*, ZcDMMEntityReactorInfo*, void)
+        public void* endSheet;  // (void*, ZcDMMSheetReactorInfo*, void)
     }
 
     /// <summary>Publish-UI notifications.</summary>
     public unsafe struct ZcPublishUIReactorVtbl
     {
-        public IntPtr initPublishOptionsDialog; // delegate*<void*, IUnknown**, ZcPublishUIReactorInfo*, void>
+        public void* initPublishOptionsDialog;  // (void*, IUnknown**, ZcPublishUIReactorInfo*, void)
     }
 
     /// <summary>Graphics-system notifications.</summary>
     public unsafe struct ZcGsReactorVtbl
     {
-        public IntPtr viewWasCreated; // delegate*<void*, ZcGsView*, void>
-        public IntPtr viewToBeDestroyed; // delegate*<void*, ZcGsView*, void>
-        public IntPtr gsToBeUnloaded; // delegate*<void*, ZcGsClassFactory*, void>
-        public IntPtr configWasModified; // delegate*<void*, void>
+        public void* viewWasCreated;  // (void*, ZcGsView*, void)
+        public void* viewToBeDestroyed;  // (void*, ZcGsView*, void)
+        public void* gsToBeUnloaded;  // (void*, ZcGsClassFactory*, void)
+        public void* configWasModified;  // (void*, void)
     }
 
     /// <summary>
