@@ -94,4 +94,82 @@ internal partial class Module1
 
     // ---- windows: palettes, status bar, dialogs, window wrappers ----
 
+    internal static unsafe HDC__* GetWindowDC(HWND__* h) => Host.GetWindowDC(h);
+    internal static unsafe int GetDeviceCaps(HDC__* dc, int index) => Host.GetDeviceCaps(dc, index);
+    internal static unsafe int ReleaseDC(HWND__* h, HDC__* dc) => Host.ReleaseDC(h, dc);
+    internal static unsafe int PostMessageW(HWND__* h, uint msg, ulong wParam, long lParam) => Host.PostMessageW(h, msg, wParam, lParam);
+    internal static unsafe HICON__* SendMessageW(HWND__* h, uint msg, ulong wParam, long lParam) => Host.SendMessageW(h, msg, wParam, lParam);
+    internal static unsafe int IsWindowVisible(HWND__* h) => Host.IsWindowVisible(h);
+    internal static unsafe int IsIconic(HWND__* h) => Host.IsIconic(h);
+    internal static unsafe int IsZoomed(HWND__* h) => Host.IsZoomed(h);
+    internal static unsafe int GetWindowRect(HWND__* h, tagRECT* rect) => Host.GetWindowRect(h, rect);
+    internal static unsafe HWND__* GetDesktopWindow() => Host.GetDesktopWindow();
+    internal static unsafe HWND__* GetParent(HWND__* h) => Host.GetParent(h);
+    internal static unsafe HWND__* SetParent(HWND__* child, HWND__* parent) => Host.SetParent(child, parent);
+    internal static unsafe CWnd* ycn(HWND__* h) => Host.CWnd_FromHandle(h);
+    internal static unsafe CWnd* CWnd_FromHandle(HWND__* h) => Host.CWnd_FromHandle(h);
+    internal static unsafe HICON__* xzs(CWnd* wnd, HICON__* icon, int big) => Host.CWnd_SetIcon(wnd, icon, big);
+    internal static unsafe int ykm(CWnd* wnd, CWnd* insertAfter, int x, int y, int cx, int cy, uint flags) => Host.CWnd_SetWindowPos(wnd, insertAfter, x, y, cx, cy, flags);
+    internal static unsafe int CWnd_SetWindowPos(CWnd* wnd, CWnd* insertAfter, int x, int y, int cx, int cy, uint flags) => Host.CWnd_SetWindowPos(wnd, insertAfter, x, y, cx, cy, flags);
+    internal static unsafe int ymf(CWnd* wnd, int command) => Host.CWnd_ShowWindow(wnd, command);
+    internal static unsafe int CObject_IsKindOf(void* obj, CRuntimeClass* runtimeClass) => Host.CObject_IsKindOf(obj, runtimeClass);
+    internal static unsafe CObject* AfxDynamicDownCast(CRuntimeClass* runtimeClass, CObject* obj) => Host.AfxDynamicDownCast(runtimeClass, obj);
+    internal static unsafe CRuntimeClass* GetFloatingFrameRuntimeClass() => Host.GetFloatingFrameRuntimeClass();
+    internal static unsafe void CFrameWnd_ShowControlBar(void* frame, MgPaletteSetImp* bar, int show, int delay) => Host.CFrameWnd_ShowControlBar(frame, (CZdUiPaletteSet*)bar, show, delay);
+
+    internal static unsafe void CZdUiPaletteSet_Construct(CZdUiPaletteSet* set, char* name, char* toolId) => Host.CZdUiPaletteSet_Construct(set, name, toolId);
+    internal static unsafe int CZdUiPaletteSet_AddPalette(MgPaletteSetImp* set, CZdUiPalette* palette) => Host.CZdUiPaletteSet_AddPalette((CZdUiPaletteSet*)set, palette);
+    internal static unsafe int ykg(CZdUiPaletteSet* set) => Host.CZdUiPaletteSet_ItemCount(set);
+    internal static unsafe int CZdUiPaletteSet_ItemCount(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_ItemCount((CZdUiPaletteSet*)set);
+    internal static unsafe CZdUiPalette* ykh(CZdUiPaletteSet* set, int index) => Host.CZdUiPaletteSet_GetPalette(set, index);
+    internal static unsafe bool CZdUiPaletteSet_SetActivePalette(MgPaletteSetImp* set, int index) => Host.CZdUiPaletteSet_SetActivePalette((CZdUiPaletteSet*)set, index);
+    internal static unsafe bool CZdUiPaletteSet_RemoveByIndex(MgPaletteSetImp* set, int index) => Host.CZdUiPaletteSet_RemoveByIndex((CZdUiPaletteSet*)set, index);
+    internal static unsafe int CZdUiPaletteSet_AutoRollUp(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_AutoRollUp((CZdUiPaletteSet*)set);
+    internal static unsafe bool CZdUiPaletteSet_SetAutoRollUp(MgPaletteSetImp* set, int value) => Host.CZdUiPaletteSet_SetAutoRollUp((CZdUiPaletteSet*)set, value);
+    internal static unsafe void CZdUiPaletteSet_EnableDocking(MgPaletteSetImp* set, uint sides) => Host.CZdUiPaletteSet_EnableDocking((CZdUiPaletteSet*)set, sides);
+    internal static unsafe int CZdUiPaletteSet_Opacity(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_Opacity((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiPaletteSet_SetOpacity(MgPaletteSetImp* set, int percent) => Host.CZdUiPaletteSet_SetOpacity((CZdUiPaletteSet*)set, percent);
+    internal static unsafe int CZdUiPaletteSet_IsRolledUp(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_IsRolledUp((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiPaletteSet_RollUp(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_RollUp((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiPaletteSet_RollDown(MgPaletteSetImp* set, bool animate) => Host.CZdUiPaletteSet_RollDown((CZdUiPaletteSet*)set, animate);
+    internal static unsafe uint CZdUiPaletteSet_Style(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_Style((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiPaletteSet_SetStyle(MgPaletteSetImp* set, uint style) => Host.CZdUiPaletteSet_SetStyle((CZdUiPaletteSet*)set, style);
+    internal static unsafe int CZdUiPaletteSet_TitleBarLocation(MgPaletteSetImp* set) => Host.CZdUiPaletteSet_TitleBarLocation((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiPaletteSet_SetTitleBarLocation(MgPaletteSetImp* set, CZdUiPaletteSet.ZdUiTitleBarLocation location) => Host.CZdUiPaletteSet_SetTitleBarLocation((CZdUiPaletteSet*)set, location);
+    internal static unsafe int CZdUiDockControlBar_IsFloating(MgPaletteSetImp* set) => Host.CZdUiDockControlBar_IsFloating((CZdUiPaletteSet*)set);
+    internal static unsafe void CZdUiDockControlBar_DockControlBar(MgPaletteSetImp* set, uint dockBarId, tagRECT* rect) => Host.CZdUiDockControlBar_DockControlBar((CZdUiPaletteSet*)set, dockBarId, rect);
+    internal static unsafe void CZdUiPalette_Construct(CZdUiPalette* palette, char* name) => Host.CZdUiPalette_Construct(palette, name);
+
+    internal static unsafe ZcApStatusBar* zcedGetApplicationStatusBar() => Host.zcedGetApplicationStatusBar();
+    internal static unsafe HWND__* ZcApStatusBar_Window(ZcApStatusBar* bar) => Host.ZcApStatusBar_Window(bar);
+    internal static unsafe int ZcApStatusBar_Count(ZcApStatusBar* bar, bool tray) => Host.ZcApStatusBar_Count(bar, tray);
+    internal static unsafe ZcStatusBarItem* ZcApStatusBar_Item(ZcApStatusBar* bar, bool tray, int index) => Host.ZcApStatusBar_Item(bar, tray, index);
+    internal static unsafe int ZcApStatusBar_IndexOf(ZcApStatusBar* bar, bool tray, ZcStatusBarItem* item) => Host.ZcApStatusBar_IndexOf(bar, tray, item);
+    internal static unsafe int ZcApStatusBar_Insert(ZcApStatusBar* bar, bool tray, int index, ZcStatusBarItem* item) => Host.ZcApStatusBar_Insert(bar, tray, index, item);
+    internal static unsafe bool ZcApStatusBar_RemoveAt(ZcApStatusBar* bar, bool tray, int index) => Host.ZcApStatusBar_RemoveAt(bar, tray, index);
+    internal static unsafe void ZcStatusBarItem_Construct(ZcStatusBarItem* item, bool tray) => Host.ZcStatusBarItem_Construct(item, tray);
+    internal static unsafe char* ZcStatusBarItem_Text(ZcStatusBarItem* item) => Host.ZcStatusBarItem_Text(item);
+    internal static unsafe void ZcStatusBarItem_SetText(ZcStatusBarItem* item, char* text) => Host.ZcStatusBarItem_SetText(item, text);
+    internal static unsafe char* ZcStatusBarItem_ToolTipText(ZcStatusBarItem* item) => Host.ZcStatusBarItem_ToolTipText(item);
+    internal static unsafe void ZcStatusBarItem_SetToolTipText(ZcStatusBarItem* item, char* text) => Host.ZcStatusBarItem_SetToolTipText(item, text);
+    internal static unsafe HICON__* ZcStatusBarItem_Icon(ZcStatusBarItem* item) => Host.ZcStatusBarItem_Icon(item);
+    internal static unsafe void ZcStatusBarItem_SetIcon(ZcStatusBarItem* item, HICON__* icon) => Host.ZcStatusBarItem_SetIcon(item, icon);
+    internal static unsafe bool ZcStatusBarItem_IsEnabled(ZcStatusBarItem* item) => Host.ZcStatusBarItem_IsEnabled(item);
+    internal static unsafe void ZcStatusBarItem_Enable(ZcStatusBarItem* item, bool enable) => Host.ZcStatusBarItem_Enable(item, enable);
+    internal static unsafe bool ZcStatusBarItem_IsVisible(ZcStatusBarItem* item) => Host.ZcStatusBarItem_IsVisible(item);
+    internal static unsafe void ZcStatusBarItem_SetVisible(ZcStatusBarItem* item, bool visible) => Host.ZcStatusBarItem_SetVisible(item, visible);
+
+    internal static unsafe HMENU__* CreatePopupMenu() => Host.CreatePopupMenu();
+    internal static unsafe int AppendMenuW(HMENU__* menu, uint flags, ulong idOrSubMenu, char* text) => Host.AppendMenuW(menu, flags, idOrSubMenu, text);
+    internal static unsafe int DestroyMenu(HMENU__* menu) => Host.DestroyMenu(menu);
+    internal static unsafe int TrackPopupMenu(HMENU__* menu, uint flags, int x, int y, int reserved, HWND__* owner, tagRECT* rect) => Host.TrackPopupMenu(menu, flags, x, y, reserved, owner, rect);
+    internal static unsafe bool zcedAddDefaultContextMenu(ContextMenuExtImpl* context, char* title) => Host.zcedAddDefaultContextMenu(context, title);
+    internal static unsafe bool zcedRemoveDefaultContextMenu(ContextMenuExtImpl* context) => Host.zcedRemoveDefaultContextMenu(context);
+
+    internal static unsafe int zcedGetFileNavDialog(char* title, char* defaultName, char* extension, char* dialogName, int flags, resbuf** result) => Host.zcedGetFileNavDialog(title, defaultName, extension, dialogName, flags, result);
+    internal static unsafe bool zcedSetColorDialogTrueColor(ZcCmColor* color, bool allowMetaColor, int tabs) => Host.zcedSetColorDialogTrueColor(color, allowMetaColor, tabs);
+    internal static unsafe bool zcedLinetypeDialog(ZcDbObjectId* linetype, bool includeByBlockByLayer) => Host.zcedLinetypeDialog(linetype, includeByBlockByLayer);
+    internal static unsafe bool zcedLineWeightDialog(int* lineWeight, bool includeByBlockByLayer) => Host.zcedLineWeightDialog(lineWeight, includeByBlockByLayer);
+    internal static unsafe bool zcedPlotStyleDialog(char* current, bool includeByBlockByLayer, char* result, int size) => Host.zcedPlotStyleDialog(current, includeByBlockByLayer, result, size);
+
 }

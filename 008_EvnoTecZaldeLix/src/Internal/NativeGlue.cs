@@ -20,12 +20,17 @@ internal unsafe struct StringToWchar { private fixed byte data[32]; }
 internal unsafe struct JigPromptWrapper { private fixed byte data[32]; }
 internal unsafe struct MgInputContextReactorImp { private fixed byte data[32]; }
 internal unsafe struct MgUserInteractionContext { private fixed byte data[32]; }
-internal unsafe struct MgPaletteSetImp { private fixed byte data[32]; }
-internal unsafe struct MgPaletteImp { private fixed byte data[32]; }
+/// <summary>The API's palette set: the CAD's palette set (CZdUiPaletteSet) with the events asked for and its PaletteSet.</summary>
+internal unsafe struct MgPaletteSetImp { internal void* vtbl; internal HWND__* m_hWnd; internal uint m_dwStyle; private System.IntPtr state; internal int m_flags; internal System.IntPtr m_set; }
+/// <summary>The API's palette: the CAD's palette (CZdUiPalette) with what it shows.</summary>
+internal unsafe struct MgPaletteImp { internal void* vtbl; internal HWND__* m_hWnd; private System.IntPtr state; internal System.IntPtr m_content; }
+/// <summary>A pane or tray item of the API: the CAD's item (ZcStatusBarItem) with its wrapper.</summary>
+internal unsafe struct MgStatusBarItemImp { internal void* vtbl; private System.IntPtr state; internal System.IntPtr m_wrapper; }
 internal unsafe struct MgPublishReactor { private fixed byte data[32]; }
 internal unsafe struct MgPublishUIReactor { private fixed byte data[32]; }
 internal unsafe struct MgDwfMetadataManagerReactor { private fixed byte data[32]; }
-internal unsafe struct ContextMenuExtImpl { private fixed byte data[32]; }
+/// <summary>A context-menu extension as the CAD's shortcut-menu context: its extension and the menu last built.</summary>
+internal unsafe struct ContextMenuExtImpl { internal void* vtbl; internal System.IntPtr m_ext; internal HMENU__* m_menu; }
 internal unsafe struct CApplicationReactorImpl { private fixed byte data[32]; }
 internal unsafe struct coq { private fixed byte data[32]; }
 internal unsafe struct uo { private fixed byte data[32]; }

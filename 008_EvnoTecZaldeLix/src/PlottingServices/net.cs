@@ -1424,7 +1424,7 @@ namespace EvnoTec.ZaldeLix.Windows
     private bool m_Bchecked;
     private bool m_Benabled;
     private System.Drawing.Icon m_Iicon;
-    private uint m_Uid;
+    internal uint m_Uid;
     private EventHandler m_EHpClickEvent;
     private string m_Stext;
     private string m_Svalue;

@@ -34,14 +34,31 @@ namespace EvnoTec.ZaldeLix.Windows
 		}
 
 		/// <summary>
-		/// Raises the handlers stored in m_EHpPopupEvent. Nothing happens when none are attached.
+		/// Raises the Popup handlers. Nothing happens when none are attached.
 		/// </summary>
 		internal void ZwFirePopup(EventArgs e)
 		{
-			if (this.m_EHpPopupEvent != null)
-			{
-				this.m_EHpPopupEvent(this, e);
-			}
+			this.raise_Popup(this, e);
+		}
+
+		/// <summary>
+		/// Hands the extension to the CAD as a default shortcut-menu context under its title; the
+		/// CAD asks it for its menu each time the menu shows.
+		/// </summary>
+		internal unsafe void doRegister()
+		{
+			this.m_CMEimp = Module1.ContextMenuExtImplCreate(this);
+			fixed (char* title = this.m_Stitle)
+				Module1.zcedAddDefaultContextMenu(this.m_CMEimp, title);
+		}
+
+		internal unsafe void unRegister()
+		{
+			if (this.m_CMEimp == null)
+				return;
+			Module1.zcedRemoveDefaultContextMenu(this.m_CMEimp);
+			Module1.ContextMenuExtImplDestroy(this.m_CMEimp);
+			this.m_CMEimp = null;
 		}
 
 		/// <summary>
@@ -104,8 +121,6 @@ namespace EvnoTec.ZaldeLix.Windows
 		}
 
 		private unsafe ContextMenuExtImpl* m_CMEimp;
-
-		private EventHandler m_EHpPopupEvent;
 
 		/// <summary>
 		/// Add and remove are synchronized on the instance, so concurrent subscribers do not lose

@@ -7,6 +7,7 @@ using EvnoTec.ZaldeLix.Runtime;
 using System.Windows.Forms;
 using System.Windows;
 using System.Runtime.InteropServices;
+using static Module1;
 
 
 
@@ -395,8 +396,8 @@ namespace EvnoTec.ZaldeLix.Windows
 
 		internal unsafe void ZwFireLoad(IUnknown* pUnk)
 		{
-			// The persistence argument is always null here; pUnk is not passed on to handlers.
-			PalettePersistEventArgs e = new PalettePersistEventArgs(null);
+			using ApplicationServices.IConfigurationSection section = PaletteSetSection(pUnk);
+			PalettePersistEventArgs e = new PalettePersistEventArgs(section);
 
 			if ((m_PPEHpLoadEvent!=null))
 				m_PPEHpLoadEvent(this, e);
@@ -404,7 +405,8 @@ namespace EvnoTec.ZaldeLix.Windows
 
 		internal unsafe void ZwFireSave(IUnknown* pUnk)
 		{
-			PalettePersistEventArgs e = new PalettePersistEventArgs(null);
+			using ApplicationServices.IConfigurationSection section = PaletteSetSection(pUnk);
+			PalettePersistEventArgs e = new PalettePersistEventArgs(section);
 
 			if ((m_PPEHpSaveEvent!=null))
 				m_PPEHpSaveEvent(this, e);
@@ -475,7 +477,8 @@ namespace EvnoTec.ZaldeLix.Windows
 
 		internal unsafe void ZwFireSaving(IUnknown* pUnk)
 		{
-			PalettePersistEventArgs e = new PalettePersistEventArgs(null);
+			using ApplicationServices.IConfigurationSection section = PaletteSetSection(pUnk);
+			PalettePersistEventArgs e = new PalettePersistEventArgs(section);
 			if ((m_PPEHpSavingEvent!=null))
 				m_PPEHpSavingEvent(this, e);
 		}

@@ -36,9 +36,15 @@ namespace EvnoTec.ZaldeLix.Windows
         }
 		
         [return: MarshalAs(UnmanagedType.U1)]
-		public bool ShowModal()
+		public unsafe bool ShowModal()
         {
-            bool result = false;
+            // The CAD's plot style dialog starts at the current style; on OK the style chosen is kept.
+            char* name = stackalloc char[256];
+            bool result;
+            fixed (char* current = this.m_Splotstyle)
+                result = Module1.zcedPlotStyleDialog(current, this.m_BIncludeByBlockByLayer, name, 256);
+            if (result)
+                this.m_Splotstyle = new string(name);
             return result;
         }
 

@@ -164,9 +164,48 @@ namespace EvnoTec.ZaldeLix.Windows
 
 		#endregion
 
+		/// <summary>
+		/// Shows the menu over the status bar, at p in screen coordinates, and clicks the item that
+		/// is chosen.
+		/// </summary>
 		public void DisplayContextMenu(ContextMenu menu, Point p)
 		{
+			Module1.StatusBarItemDisplayContextMenu(menu, p);
+		}
 
+		public unsafe bool Enabled
+		{
+			get { return Module1.ZcStatusBarItem_IsEnabled(GetImpObj()); }
+			set { Module1.ZcStatusBarItem_Enable(GetImpObj(), value); }
+		}
+
+		public unsafe bool Visible
+		{
+			get { return Module1.ZcStatusBarItem_IsVisible(GetImpObj()); }
+			set { Module1.ZcStatusBarItem_SetVisible(GetImpObj(), value); }
+		}
+
+		public unsafe string ToolTipText
+		{
+			get { return new string(Module1.ZcStatusBarItem_ToolTipText(GetImpObj())); }
+			set
+			{
+				fixed (char* text = value)
+					Module1.ZcStatusBarItem_SetToolTipText(GetImpObj(), text);
+			}
+		}
+
+		/// <summary>
+		/// The item keeps the icon's handle, so the icon must live as long as it is shown.
+		/// </summary>
+		public unsafe Icon Icon
+		{
+			get
+			{
+				HICON__* icon = Module1.ZcStatusBarItem_Icon(GetImpObj());
+				return icon == null ? null : Icon.FromHandle(new IntPtr(icon));
+			}
+			set { Module1.ZcStatusBarItem_SetIcon(GetImpObj(), value == null ? null : (HICON__*)value.Handle); }
 		}
 
 
@@ -197,6 +236,21 @@ namespace EvnoTec.ZaldeLix.Windows
 		protected Pane(IntPtr unmanagedPointer, [MarshalAs(UnmanagedType.U1)] bool autoDelete)
 			: base(unmanagedPointer, autoDelete)
 		{
+		}
+
+		public unsafe Pane() : base(new IntPtr(Module1.StatusBarItemCreate(false)), true)
+		{
+			Module1.StatusBarItemAttach(base.GetImpObj(), this);
+		}
+
+		public unsafe string Text
+		{
+			get { return new string(Module1.ZcStatusBarItem_Text(base.GetImpObj())); }
+			set
+			{
+				fixed (char* text = value)
+					Module1.ZcStatusBarItem_SetText(base.GetImpObj(), text);
+			}
 		}
 
 

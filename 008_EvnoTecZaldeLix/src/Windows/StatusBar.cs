@@ -56,7 +56,7 @@ namespace EvnoTec.ZaldeLix.Windows
 		/// <summary>
 		/// Gets the status bar window.
 		/// </summary>
-		public Window Window => null;
+		public unsafe Window Window => new WindowOnHandle(Module1.ZcApStatusBar_Window(this.m_ZcApImpObj));
 
 		private unsafe ZcApStatusBar* m_ZcApImpObj;
 	}

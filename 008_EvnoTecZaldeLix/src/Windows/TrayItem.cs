@@ -22,6 +22,11 @@ namespace EvnoTec.ZaldeLix.Windows
             
         }
 
+        public unsafe TrayItem() : base(new IntPtr(Module1.StatusBarItemCreate(true)), true)
+        {
+            Module1.StatusBarItemAttach(base.GetImpObj(), this);
+        }
+
         /// <summary>
         /// Factory used by the wrapper layer because the constructor is protected; autoDelete
         /// decides who frees the native object.

@@ -10,8 +10,19 @@ namespace EvnoTec.ZaldeLix.Windows
     /// <summary>
     /// Provides an interface for defining a window.
     /// </summary>
-    public partial class Window : DisposableWrapper, System.Windows.Interop.IWin32Window
+    public partial class Window : DisposableWrapper, System.Windows.Forms.IWin32Window
     {
+        internal Window(IntPtr unmanagedPointer, bool autoDelete) : base(unmanagedPointer, autoDelete)
+        {
+        }
+
+        /// <summary>
+        /// Wraps a window handle; only WindowOnHandle, whose GetWnd reads a handle, wraps one.
+        /// </summary>
+        internal unsafe Window(HWND__* hWnd, bool autoDelete) : base(new IntPtr(hWnd), autoDelete)
+        {
+        }
+
         /// <summary>
         /// Gets a default scale factor for a window.
         /// </summary>
@@ -47,7 +58,7 @@ namespace EvnoTec.ZaldeLix.Windows
             // scale falls back to (1, 1).
             if (this.GetWnd() != null)
             {
-                IntPtr hWnd = new IntPtr((void*)(*(int*)((IntPtr)this.GetWnd() + 32)));
+                IntPtr hWnd = new IntPtr((void*)(this.GetWnd()->m_hWnd));
                 return Window.GetDeviceIndependentScale(hWnd);
             }
             return new System.Windows.Vector(1.0, 1.0);
@@ -60,7 +71,7 @@ namespace EvnoTec.ZaldeLix.Windows
         {
             // Posts the message rather than sending it, so the window closes later on its own
             // thread and this call returns at once. It needs a CWnd; a null one is not checked.
-            Module1.PostMessageW(*(int*)((IntPtr)this.GetWnd() + 32), 16U, 0UL, 0L);
+            Module1.PostMessageW(this.GetWnd()->m_hWnd, 16U, 0UL, 0L);
         }
 
         /// <summary>
@@ -125,7 +136,7 @@ namespace EvnoTec.ZaldeLix.Windows
         /// <summary>
         /// Gets the window handle.
         /// </summary>
-        public virtual unsafe IntPtr Handle => new IntPtr(((this.GetWnd() != null) ? (*(int*)((IntPtr)this.GetWnd() + 32)) : 0));
+        public virtual unsafe IntPtr Handle => new IntPtr(((this.GetWnd() != null) ? (this.GetWnd()->m_hWnd) : null));
 
         /// <summary>
         /// Gets and sets the icon of the floating window.
@@ -136,10 +147,10 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                 // Queries twice, first with 1 and then with 0 when the first returns null. Null is
                 // returned only if both queries come back empty.
-                HICON__* ptr = Module1.SendMessageW(*(int*)((IntPtr)this.GetWnd() + 32), 127U, 1UL, 0L);
+                HICON__* ptr = Module1.SendMessageW(this.GetWnd()->m_hWnd, 127U, 1UL, 0L);
                 if (ptr == null)
                 {
-                    ptr = Module1.SendMessageW(*(int*)((IntPtr)this.GetWnd() + 32), 127U, 0UL, 0L);
+                    ptr = Module1.SendMessageW(this.GetWnd()->m_hWnd, 127U, 0UL, 0L);
                     if (ptr == null)
                     {
                         return null;
@@ -200,11 +211,17 @@ namespace EvnoTec.ZaldeLix.Windows
         /// </summary>
         public virtual unsafe System.Drawing.Point Location
         {
+            get
+            {
+                tagRECT rect;
+                Module1.GetWindowRect(this.GetWnd()->m_hWnd, &rect);
+                return new System.Drawing.Point(rect.left, rect.top);
+            }
             set
             {
                 // Location and Size pass different flag values, 21 and 22, to the same call. Each
                 // one changes only its own value.
-                Module1.ykm(this.GetWnd(), 0, value.X, value.Y, 0, 0, 21U);
+                Module1.ykm(this.GetWnd(), null, value.X, value.Y, 0, 0, 21U);
             }
         }
 
@@ -214,9 +231,15 @@ namespace EvnoTec.ZaldeLix.Windows
         /// </summary>
         public virtual unsafe System.Drawing.Size Size
         {
+            get
+            {
+                tagRECT rect;
+                Module1.GetWindowRect(this.GetWnd()->m_hWnd, &rect);
+                return new System.Drawing.Size(rect.right - rect.left, rect.bottom - rect.top);
+            }
             set
             {
-                Module1.ykm(this.GetWnd(), 0, 0, 0, value.Width, value.Height, 22U);
+                Module1.ykm(this.GetWnd(), null, 0, 0, value.Width, value.Height, 22U);
             }
         }
 
@@ -228,7 +251,7 @@ namespace EvnoTec.ZaldeLix.Windows
             get
             {
                 // This getter needs a CWnd, since it reads the handle from it with no null check.
-                return Module1.IsWindowVisible(*(int*)((IntPtr)this.GetWnd() + 32)) != 0;
+                return Module1.IsWindowVisible(this.GetWnd()->m_hWnd) != 0;
             }
             set
             {
@@ -252,11 +275,11 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                 this.GetWnd();
                 // Minimized is tested before maximized, and any other state reads as Normal.
-                if (Module1.IsIconic(*(int*)((IntPtr)this.GetWnd() + 32)) != 0)
+                if (Module1.IsIconic(this.GetWnd()->m_hWnd) != 0)
                 {
                     return Window.State.Minimized;
                 }
-                if (Module1.IsZoomed(*(int*)((IntPtr)this.GetWnd() + 32)) != 0)
+                if (Module1.IsZoomed(this.GetWnd()->m_hWnd) != 0)
                 {
                     return Window.State.Maximized;
                 }

@@ -60,7 +60,12 @@ namespace EvnoTec.ZaldeLix.Windows
 	}
 	internal class PaletteHwndSource : HwndSource
 	{
-		private unsafe HwndSourceParameters PHSCreateParams(HWND__* hParent)
+		internal unsafe PaletteHwndSource(HWND__* hParent) : base(PHSCreateParams(hParent))
+		{
+			AddHook(PHSHwndHook);
+		}
+
+		private static unsafe HwndSourceParameters PHSCreateParams(HWND__* hParent)
 		{
 			// Setting ParentWindow makes the hosted WPF content a child of the native window.
 			IntPtr pHwnd = new IntPtr(hParent);

@@ -34,6 +34,7 @@ namespace ZaldeLix.Host
         /// </summary>
         public static string Prompt(string prompt)
         {
+            Native.Idle();
             if (!string.IsNullOrEmpty(prompt))
                 Write(prompt);
             string line = In.ReadLine();

@@ -72,11 +72,11 @@ public unsafe struct ZcMgJigEntity { private IntPtr vtbl; }
 public unsafe struct ZcMgEntityJig { private IntPtr vtbl; }
 public unsafe struct ZcMgDrawJig { private IntPtr vtbl; }
 public unsafe struct ZcApStatusBar { private IntPtr state; }
-public unsafe struct ZcStatusBarItem { private IntPtr state; }
-public unsafe struct ZcPane { private IntPtr state; }
-public unsafe struct ZcTrayItem { private IntPtr state; }
+public unsafe struct ZcStatusBarItem { public void* vtbl; internal IntPtr state; }
+public unsafe struct ZcPane { public void* vtbl; internal IntPtr state; }
+public unsafe struct ZcTrayItem { public void* vtbl; internal IntPtr state; }
 public unsafe struct CZdUiTabExtensionManager { private IntPtr state; }
-public unsafe struct CZdUiPalette { private IntPtr vtbl; public HWND__* m_hWnd; }
+public unsafe struct CZdUiPalette { public void* vtbl; public HWND__* m_hWnd; internal IntPtr state; }
 public unsafe struct ZcString { private IntPtr state; }
 public unsafe struct ZcGsView { private IntPtr state; }
 public unsafe struct ZcGsManager { private IntPtr state; }
