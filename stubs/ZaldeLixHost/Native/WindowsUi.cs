@@ -329,7 +329,11 @@ namespace ZaldeLix.Host
             return (char*)buffer;
         }
 
-        internal void Press(MouseButtons button, bool doubleClick) { OnMouseDown(new MouseEventArgs(button, doubleClick ? 2 : 1, 0, 0, 0)); }
+        internal void Press(MouseButtons button, bool doubleClick)
+        {
+            if (Enabled)
+                OnMouseDown(new MouseEventArgs(button, doubleClick ? 2 : 1, 0, 0, 0));
+        }
 
         internal void Deleted()
         {
