@@ -8,7 +8,7 @@ using ApiLoader = EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
 
 namespace ZaldeLix.Host
 {
-    public static class Program
+    public static unsafe class Program
     {
         private static bool s_started;
 
@@ -19,14 +19,13 @@ namespace ZaldeLix.Host
         [STAThread]
         public static int Main(string[] args)
         {
-            int code = Run(args, Console.In, Console.Out);
-            ApiLoader.Terminate();
-            return code;
+            return Run(args, Console.In, Console.Out);
         }
 
         /// <summary>
         /// Runs one session. The API is started once per process, as the CAD starts it once; a
-        /// session ends with its drawings closed. Tests start the program in-process through here.
+        /// session ends with its drawings closed and its plug-ins' commands unloaded. Tests start
+        /// the program in-process through here.
         /// </summary>
         public static int Run(string[] args, TextReader input, TextWriter output)
         {
@@ -54,14 +53,17 @@ namespace ZaldeLix.Host
                 DocManager.Open(null);
             }
             string line;
-            while ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) != null)
+            while (true)
             {
-                if (line.Length == 0)
-                    continue;
-                if (!Execute(line))
+                Native.Idle();
+                if ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) == null)
+                    break;
+                if (line.Length > 0 && !Execute(line))
                     break;
             }
             DocManager.CloseAll();
+            // The program's end unloads the plug-ins' commands.
+            ApiLoader.Terminate();
             return 0;
         }
 
@@ -88,7 +90,7 @@ namespace ZaldeLix.Host
             string[] words = line.Split((char[])null, StringSplitOptions.RemoveEmptyEntries);
             string name = words[0];
             if (string.Equals(name, "QUIT", StringComparison.OrdinalIgnoreCase))
-                return false;
+                return !Quit();
             string[] rest = new string[words.Length - 1];
             Array.Copy(words, 1, rest, 0, rest.Length);
             Action<string[]> hostCommand;
@@ -96,12 +98,32 @@ namespace ZaldeLix.Host
             if (command != null)
                 CommandTable.Run(command);
             else if (HostCommands.Table.TryGetValue(name, out hostCommand))
-                hostCommand(rest);
+                CommandTable.RunBuiltIn(name, () => hostCommand(rest));
             else
             {
                 CommandTable.Unknown(name);
                 CommandLine.Write("Unknown command \"" + name.ToUpperInvariant() + "\".  Press F1 for help." + Environment.NewLine);
             }
+            return true;
+        }
+
+        /// <summary>
+        /// Quits: the reactors hear that the quit begins, each drawing is closed (a vetoed close
+        /// aborts the quit), then that the quit will go on. Returns false when the quit was aborted.
+        /// </summary>
+        private static unsafe bool Quit()
+        {
+            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->beginQuit; if (f != null) f(r.ToPointer()); });
+            foreach (HostDocument d in new List<HostDocument>(DocManager.Documents))
+            {
+                if (!DocManager.Close(d, null))
+                {
+                    Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitAborted; if (f != null) f(r.ToPointer()); });
+                    CommandLine.Write("Quit cancelled." + Environment.NewLine);
+                    return false;
+                }
+            }
+            Reactors.EachEditor(null, (r, v) => { var f = ((ZcEditorReactorVtbl*)v)->quitWillStart; if (f != null) f(r.ToPointer()); });
             return true;
         }
 
@@ -138,16 +160,8 @@ namespace ZaldeLix.Host
             table["OPEN"] = args =>
             {
                 string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("Drawing file name: ");
-                if (string.IsNullOrEmpty(path))
-                    return;
-                try
-                {
+                if (!string.IsNullOrEmpty(path))
                     DocManager.Open(path);
-                }
-                catch (EvnoTec.ZaldeLix.Runtime.Exception e)
-                {
-                    CommandLine.Write("Cannot open " + path + ": " + e.Message + Environment.NewLine);
-                }
             };
             table["CLOSE"] = args =>
             {
@@ -204,6 +218,9 @@ namespace ZaldeLix.Host
                 if (!SysVars.SetText(name, value))
                     CommandLine.Write("Cannot set " + name.ToUpperInvariant() + " to that value." + Environment.NewLine);
             };
+            table["OPTIONS"] = args => Native.ShowTabbedDialog(0, "Options", "Files");
+            table["CUI"] = args => Native.ShowTabbedDialog(1, "Customize User Interface", "Customize");
+            table["DSETTINGS"] = args => Native.ShowTabbedDialog(2, "Drafting Settings", "Snap and Grid");
             table["GETVAR"] = args =>
             {
                 string name = args.Length > 0 ? args[0] : CommandLine.Prompt("Enter variable name: ");
