@@ -43,15 +43,15 @@ internal partial class Module1
         {
             ZcUiPaletteSetVtbl* v = (ZcUiPaletteSetVtbl*)@new((ulong)sizeof(ZcUiPaletteSetVtbl));
             v->runtimeClass = NewRuntimeClass("MgPaletteSetImp", sizeof(MgPaletteSetImp));
-            v->load = &PaletteSetLoad;
-            v->saving = &PaletteSetSaving;
-            v->save = &PaletteSetSave;
-            v->stateChanged = &PaletteSetStateChanged;
-            v->paletteActivated = &PaletteSetPaletteActivated;
-            v->sizeChanged = &PaletteSetSizeChanged;
-            v->moved = &PaletteSetMoved;
-            v->titleBarLocationChanged = &PaletteSetTitleBarLocationChanged;
-            v->destroyed = &PaletteSetDestroyed;
+            v->load = (delegate*<void*, IUnknown*, void>)&PaletteSetLoad;
+            v->saving = (delegate*<void*, IUnknown*, void>)&PaletteSetSaving;
+            v->save = (delegate*<void*, IUnknown*, void>)&PaletteSetSave;
+            v->stateChanged = (delegate*<void*, int, void>)&PaletteSetStateChanged;
+            v->paletteActivated = (delegate*<void*, CZdUiPalette*, CZdUiPalette*, void>)&PaletteSetPaletteActivated;
+            v->sizeChanged = (delegate*<void*, int, int, void>)&PaletteSetSizeChanged;
+            v->moved = (delegate*<void*, int, int, void>)&PaletteSetMoved;
+            v->titleBarLocationChanged = (delegate*<void*, void>)&PaletteSetTitleBarLocationChanged;
+            v->destroyed = (delegate*<void*, void>)&PaletteSetDestroyed;
             s_paletteSetVtbl = v;
         }
         return s_paletteSetVtbl;
@@ -118,7 +118,7 @@ internal partial class Module1
         {
             s_paletteVtbl = (ZcUiPaletteVtbl*)@new((ulong)sizeof(ZcUiPaletteVtbl));
             s_paletteVtbl->runtimeClass = wyc();
-            s_paletteVtbl->destroyed = &PaletteDestroyed;
+            s_paletteVtbl->destroyed = (delegate*<void*, void>)&PaletteDestroyed;
         }
         MgPaletteImp* palette = (MgPaletteImp*)@new((ulong)sizeof(MgPaletteImp));
         fixed (char* n = name)
@@ -145,8 +145,8 @@ internal partial class Module1
         if (s_statusBarItemVtbl == null)
         {
             s_statusBarItemVtbl = (ZcStatusBarItemVtbl*)@new((ulong)sizeof(ZcStatusBarItemVtbl));
-            s_statusBarItemVtbl->mouseDown = &StatusBarItemMouseDown;
-            s_statusBarItemVtbl->deleted = &StatusBarItemDeleted;
+            s_statusBarItemVtbl->mouseDown = (delegate*<void*, int, int, int, bool, void>)&StatusBarItemMouseDown;
+            s_statusBarItemVtbl->deleted = (delegate*<void*, void>)&StatusBarItemDeleted;
         }
         MgStatusBarItemImp* item = (MgStatusBarItemImp*)@new((ulong)sizeof(MgStatusBarItemImp));
         ZcStatusBarItem_Construct((ZcStatusBarItem*)item, tray);
@@ -220,8 +220,8 @@ internal partial class Module1
         if (s_uiContextVtbl == null)
         {
             s_uiContextVtbl = (ZcEdUIContextVtbl*)@new((ulong)sizeof(ZcEdUIContextVtbl));
-            s_uiContextVtbl->getMenuContext = &ContextMenuGetMenu;
-            s_uiContextVtbl->onCommand = &ContextMenuOnCommand;
+            s_uiContextVtbl->getMenuContext = (delegate*<void*, HMENU__*>)&ContextMenuGetMenu;
+            s_uiContextVtbl->onCommand = (delegate*<void*, uint, void>)&ContextMenuOnCommand;
         }
         ContextMenuExtImpl* imp = (ContextMenuExtImpl*)@new((ulong)sizeof(ContextMenuExtImpl));
         imp->vtbl = s_uiContextVtbl;

@@ -34,7 +34,6 @@ namespace ZaldeLix.Host
         /// </summary>
         public static string Prompt(string prompt)
         {
-            Native.Idle();
             if (!string.IsNullOrEmpty(prompt))
                 Write(prompt);
             string line = In.ReadLine();

@@ -325,6 +325,7 @@ namespace ZaldeLix.Host
 
         public static void Idle()
         {
+            DispatchPostedMessages();
             if (s_onIdle != IntPtr.Zero)
                 ((delegate*<void>)s_onIdle)();
         }

@@ -39,48 +39,51 @@ public unsafe struct ZcCmColor { public int method; public short index; public b
 
 namespace ZaldeLix.Host
 {
+    // The tables' entries are function pointers, of the signatures written beside them. They are
+    // kept as void*: Mono 6.8 cannot lay out a struct with fields of function-pointer type.
+
     /// <summary>What a palette set tells the class derived from it. An entry left null is not called.</summary>
     public unsafe struct ZcUiPaletteSetVtbl
     {
         public CRuntimeClass* runtimeClass;
-        public delegate*<void*, IUnknown*, void> load;
-        public delegate*<void*, IUnknown*, void> saving;
-        public delegate*<void*, IUnknown*, void> save;
-        public delegate*<void*, int, void> stateChanged;
-        public delegate*<void*, CZdUiPalette*, CZdUiPalette*, void> paletteActivated;
-        public delegate*<void*, int, int, void> sizeChanged;
-        public delegate*<void*, int, int, void> moved;
-        public delegate*<void*, void> titleBarLocationChanged;
-        public delegate*<void*, void> destroyed;
+        public void* load;                    // (void* set, IUnknown* section)
+        public void* saving;                  // (void* set, IUnknown* section)
+        public void* save;                    // (void* set, IUnknown* section)
+        public void* stateChanged;            // (void* set, int state)
+        public void* paletteActivated;        // (void* set, CZdUiPalette* activated, CZdUiPalette* deactivated)
+        public void* sizeChanged;             // (void* set, int cx, int cy)
+        public void* moved;                   // (void* set, int x, int y)
+        public void* titleBarLocationChanged; // (void* set)
+        public void* destroyed;               // (void* set)
     }
 
     public unsafe struct ZcUiPaletteVtbl
     {
         public CRuntimeClass* runtimeClass;
-        public delegate*<void*, void> destroyed;
+        public void* destroyed;               // (void* palette)
     }
 
     /// <summary>What the status bar tells an item: a mouse button pressed on it, and its removal.</summary>
     public unsafe struct ZcStatusBarItemVtbl
     {
-        public delegate*<void*, int, int, int, bool, void> mouseDown;
-        public delegate*<void*, void> deleted;
+        public void* mouseDown;               // (void* item, int x, int y, int button, bool doubleClick)
+        public void* deleted;                 // (void* item)
     }
 
     /// <summary>A shortcut-menu context: it gives its menu before it is shown and runs the chosen item.</summary>
     public unsafe struct ZcEdUIContextVtbl
     {
-        public delegate*<void*, HMENU__*> getMenuContext;
-        public delegate*<void*, uint, void> onCommand;
+        public void* getMenuContext;          // HMENU__* (void* context)
+        public void* onCommand;               // (void* context, uint id)
     }
 
     public static unsafe partial class Native
     {
-        // ---- posted messages: run when the program is idle at the command prompt ----
+        // ---- posted messages: run when the program waits for the next command ----
 
         private static readonly List<Action> s_posted = new List<Action>();
 
-        public static void Idle()
+        public static void DispatchPostedMessages()
         {
             while (s_posted.Count > 0)
             {
@@ -511,7 +514,7 @@ namespace ZaldeLix.Host
             foreach (KeyValuePair<IntPtr, string> c in s_contextMenus.ToArray())
             {
                 ZcEdUIContextVtbl* vtbl = *(ZcEdUIContextVtbl**)c.Key;
-                HostMenu items = NativeBlock.Target((IntPtr)vtbl->getMenuContext((void*)c.Key)) as HostMenu;
+                HostMenu items = NativeBlock.Target((IntPtr)((delegate*<void*, HMENU__*>)vtbl->getMenuContext)((void*)c.Key)) as HostMenu;
                 if (items == null)
                     continue;
                 owners[items] = c.Key;
@@ -526,7 +529,7 @@ namespace ZaldeLix.Host
             foreach (KeyValuePair<HostMenu, IntPtr> o in owners)
                 if (o.Key.Contains(id))
                 {
-                    (*(ZcEdUIContextVtbl**)o.Value)->onCommand((void*)o.Value, id);
+                    ((delegate*<void*, uint, void>)(*(ZcEdUIContextVtbl**)o.Value)->onCommand)((void*)o.Value, id);
                     return;
                 }
         }

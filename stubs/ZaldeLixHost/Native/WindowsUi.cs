@@ -25,6 +25,7 @@ namespace ZaldeLix.Host
         private IntPtr m_set;
         private PaletteFloatingFrame m_frame;
         private IntPtr m_active;
+        private Point m_framePlace;
         private bool m_loaded, m_rolledUp;
         private int m_fullWidth, m_opacity = 100;
 
@@ -38,7 +39,7 @@ namespace ZaldeLix.Host
             Controls.Add(m_tabs);
             Controls.Add(m_title);
             m_tabs.SelectedIndexChanged += (s, e) => Activated();
-            SizeChanged += (s, e) => { ZcUiPaletteSetVtbl* v = Vtbl; if (v != null && v->sizeChanged != null) v->sizeChanged((void*)m_set, Width, Height); };
+            SizeChanged += (s, e) => { ZcUiPaletteSetVtbl* v = Vtbl; if (v != null && v->sizeChanged != null) ((delegate*<void*, int, int, void>)v->sizeChanged)((void*)m_set, Width, Height); };
             All.Add(this);
         }
 
@@ -74,7 +75,7 @@ namespace ZaldeLix.Host
             m_active = now;
             ZcUiPaletteSetVtbl* v = Vtbl;
             if (v != null && v->paletteActivated != null)
-                v->paletteActivated((void*)m_set, (CZdUiPalette*)now, (CZdUiPalette*)old);
+                ((delegate*<void*, CZdUiPalette*, CZdUiPalette*, void>)v->paletteActivated)((void*)m_set, (CZdUiPalette*)now, (CZdUiPalette*)old);
         }
 
         internal bool Remove(int index)
@@ -97,7 +98,7 @@ namespace ZaldeLix.Host
             Native.UnmapWindow(p->m_hWnd);
             page.Dispose();
             if (v != null && v->destroyed != null)
-                v->destroyed(p);
+                ((delegate*<void*, void>)v->destroyed)(p);
         }
 
         /// <summary>Docks to a side of the main window, or (None) floats in a frame of its own.</summary>
@@ -137,24 +138,28 @@ namespace ZaldeLix.Host
         {
             ZcUiPaletteSetVtbl* v = Vtbl;
             if (v != null && v->stateChanged != null)
-                v->stateChanged((void*)m_set, state);
+                ((delegate*<void*, int, void>)v->stateChanged)((void*)m_set, state);
         }
 
+        /// <summary>Tells the set where its floating frame went, when it did go somewhere else.</summary>
         internal void Moved()
         {
             ZcUiPaletteSetVtbl* v = Vtbl;
+            if (m_frame.Location == m_framePlace)
+                return;
+            m_framePlace = m_frame.Location;
             if (v != null && v->moved != null)
-                v->moved((void*)m_set, m_frame.Left, m_frame.Top);
+                ((delegate*<void*, int, int, void>)v->moved)((void*)m_set, m_frame.Left, m_frame.Top);
         }
 
         /// <summary>Hands the set its section of the workspace; without a tool id it keeps none.</summary>
-        private void Persist(delegate*<void*, IUnknown*, void> entry)
+        private void Persist(void* entry)
         {
             if (m_toolId == null)
                 return;
             IUnknown* section = Native.PaletteSection(m_toolId);
             if (entry != null)
-                entry((void*)m_set, section);
+                ((delegate*<void*, IUnknown*, void>)entry)((void*)m_set, section);
             else
                 Native.RegCloseKey((HKEY__*)section);
         }
@@ -200,7 +205,7 @@ namespace ZaldeLix.Host
                 m_title.Dock = value == CZdUiPaletteSet.ZdUiTitleBarLocation.kRight ? DockStyle.Right : DockStyle.Left;
                 ZcUiPaletteSetVtbl* v = Vtbl;
                 if (v != null && v->titleBarLocationChanged != null)
-                    v->titleBarLocationChanged((void*)m_set);
+                    ((delegate*<void*, void>)v->titleBarLocationChanged)((void*)m_set);
             }
         }
 
@@ -228,7 +233,7 @@ namespace ZaldeLix.Host
             m_frame?.Dispose();
             Dispose();
             if (v != null && v->destroyed != null)
-                v->destroyed((void*)set);
+                ((delegate*<void*, void>)v->destroyed)((void*)set);
         }
     }
 
@@ -303,7 +308,7 @@ namespace ZaldeLix.Host
             {
                 ZcStatusBarItemVtbl* v = Vtbl;
                 if (v != null && v->mouseDown != null)
-                    v->mouseDown((void*)Item, e.X, e.Y, (int)e.Button, e.Clicks > 1);
+                    ((delegate*<void*, int, int, int, bool, void>)v->mouseDown)((void*)Item, e.X, e.Y, (int)e.Button, e.Clicks > 1);
             };
         }
 
@@ -339,7 +344,7 @@ namespace ZaldeLix.Host
         {
             ZcStatusBarItemVtbl* v = Vtbl;
             if (v != null && v->deleted != null)
-                v->deleted((void*)Item);
+                ((delegate*<void*, void>)v->deleted)((void*)Item);
         }
     }
 
