@@ -553,9 +553,12 @@ namespace ZaldeLix.Host
                 bool ok = HostDialogs.Run(dialog, "Enter file name" + (defaultFile.Length > 0 ? " <" + defaultFile + ">" : "") + ": ", line =>
                 {
                     List<string> names = new List<string>();
-                    foreach (string typed in (line.Length > 0 ? line : defaultFile).Split(multiple ? new[] { ';' } : new char[0], StringSplitOptions.RemoveEmptyEntries))
+                    string answer = line.Length > 0 ? line : defaultFile;
+                    foreach (string typed in multiple ? answer.Split(';') : new[] { answer })
                     {
                         string name = typed.Trim();
+                        if (name.Length == 0)
+                            continue;
                         if (extensions.Length > 0 && Path.GetExtension(name).Length == 0)
                             name += "." + extensions[0];
                         if (!anyExtension && extensions.Length > 0 && !extensions.Contains(Path.GetExtension(name).TrimStart('.'), StringComparer.OrdinalIgnoreCase))
