@@ -103,16 +103,14 @@ unsafe internal partial class Module1
 
     internal static unsafe void ReactorPromptForEntityEnding(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcDbObjectId* pickedEntity, ZcGePoint3d* pickedPoint, ZcEdSelectionSetService* service)
     {
-        // The keyword argument is passed as 0, so the result carries no keyword for this ending
-        // event.
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptForEntityEnding(new PromptForEntityEndingEventArgs(new PromptEntityResult(returnStatus, pickedEntity, pickedPoint, 0), service));
+        // No keyword is passed, so the result carries none for this ending event.
+        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptForEntityEnding(new PromptForEntityEndingEventArgs(new PromptEntityResult(returnStatus, pickedEntity, pickedPoint, (char*)null), service));
     }
 
     internal static unsafe void AddPointMonitorHandler(MgPointMonitorImp* a, PointMonitorEventHandler b)
     {
-        // The point monitor keeps its handler handle 4 bytes past its start, not 8 as the reactor
-        // does.
-        ye* root = (ye*)((byte*)a + 4L);
+        // The point monitor keeps its handler handle 8 bytes past its start, after its table.
+        ye* root = (ye*)((byte*)a + 8L);
         PointMonitorEventHandler handler = PointMonitorRootGet(root);
         // Delegate.Combine returns a new multicast delegate, so the combined value must be written
         // back into the handle for it to take effect.
@@ -123,7 +121,7 @@ unsafe internal partial class Module1
     [return: global::System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool RemovePointMonitorHandler(MgPointMonitorImp* a, PointMonitorEventHandler b)
     {
-        ye* root = (ye*)((byte*)a + 4L);
+        ye* root = (ye*)((byte*)a + 8L);
         PointMonitorEventHandler handler = PointMonitorRootGet(root);
         handler = (PointMonitorEventHandler)Delegate.Remove(handler, b);
         PointMonitorRootAssign(root, handler);
@@ -217,12 +215,12 @@ unsafe internal partial class Module1
 
     internal static unsafe PointMonitorEventHandler GetPointMonitorHandler(yb* a)
     {
-        return Module1.PointMonitorRootGet((ye*)((byte*)a + 4L));
+        return Module1.PointMonitorRootGet((ye*)((byte*)a + 8L));
     }
 
     internal static unsafe void SetPointMonitorHandler(yb* a, PointMonitorEventHandler pRCW)
     {
-        Module1.PointMonitorRootAssign((ye*)((byte*)a + 4L), pRCW);
+        Module1.PointMonitorRootAssign((ye*)((byte*)a + 8L), pRCW);
     }
 
     internal static unsafe void DestroyInputPointMonitor(ZcEdInputPointMonitor* a)
@@ -505,7 +503,7 @@ unsafe internal partial class Module1
 
     internal static unsafe ZcDbObjectId* ObjectIdArrayAt(gj* a, int b)
     {
-        return (ZcDbObjectId*)(b * 4 + *(int*)a);
+        return (ZcDbObjectId*)(b * 4 + *(nint*)a);
     }
 
     internal static unsafe int ObjectIdArrayLength(gj* a)
@@ -624,18 +622,18 @@ unsafe internal partial class Module1
                 case SamplerStatus.OK:
                     return JigRootGet(root).Prompts.DragStatus;
                 case SamplerStatus.NoChange:
-                    return ZcEdJig.DragStatus.kNoChange;
+                    return ZcEdJig.DragStatus.NoChange;
                 case SamplerStatus.Cancel:
-                    return ZcEdJig.DragStatus.kCancel;
+                    return ZcEdJig.DragStatus.Cancel;
             }
             // Reached only if SamplerStatus gains a member not handled above; release builds fall
-            // back to kNormal.
+            // back to Normal.
             Debug.Assert(false, "New MGD SamplerStatus?");
-            return ZcEdJig.DragStatus.kNormal;
+            return ZcEdJig.DragStatus.Normal;
         }
         catch (System.Exception)
         {
-            return ZcEdJig.DragStatus.kCancel;
+            return ZcEdJig.DragStatus.Cancel;
         }
     }
 
@@ -681,12 +679,12 @@ unsafe internal partial class Module1
     {
         // The entity pointer at offset 16 has its own DrawJig handle 8 bytes in; it is bound to
         // this jig lazily on first request.
-        if (DrawJigRootGet((avr*)(*(int*)((byte*)a + 16L) + 8)) == null)
+        if (DrawJigRootGet((avr*)(*(nint*)((byte*)a + 16L) + 8)) == null)
         {
             Jig jig = JigRootGet((avq*)((byte*)a + 8L));
-            DrawJigRootAssign((avr*)(*(int*)((byte*)a + 16L) + 8), (DrawJig)jig);
+            DrawJigRootAssign((avr*)(*(nint*)((byte*)a + 16L) + 8), (DrawJig)jig);
         }
-        return (ZcDbEntity*)(*(int*)((byte*)a + 16L));
+        return (ZcDbEntity*)(*(nint*)((byte*)a + 16L));
     }
 
     internal static unsafe int DrawJigUpdate(ZcMgDrawJig* a)

@@ -87,6 +87,47 @@ internal partial class Module1
     internal static unsafe int RegCloseKey(HKEY__* key) => Host.RegCloseKey(key);
 
     // ---- editor input: prompts, selection, jigs ----
+    internal static unsafe int zcedInitGet(int flags, char* keywords) => Host.zcedInitGet(flags, keywords);
+    internal static unsafe int zcedGetInput(char* result, int size) => Host.zcedGetInput(result, size);
+    internal static unsafe int zcedGetPoint(ZcGePoint3d* basePoint, char* prompt, double* result) => Host.zcedGetPoint(basePoint, prompt, result);
+    internal static unsafe int zcedGetCorner(ZcGePoint3d* basePoint, char* prompt, double* result) => Host.zcedGetCorner(basePoint, prompt, result);
+    internal static unsafe int zcedGetDist(ZcGePoint3d* basePoint, char* prompt, double* result) => Host.zcedGetDist(basePoint, prompt, result);
+    internal static unsafe int zcedGetAngle(ZcGePoint3d* basePoint, char* prompt, double* result) => Host.zcedGetAngle(basePoint, prompt, result);
+    internal static unsafe int zcedGetOrient(ZcGePoint3d* basePoint, char* prompt, double* result) => Host.zcedGetOrient(basePoint, prompt, result);
+    internal static unsafe int zcedGetReal(char* prompt, double* result) => Host.zcedGetReal(prompt, result);
+    internal static unsafe int zcedGetInt(char* prompt, int* result) => Host.zcedGetInt(prompt, result);
+    internal static unsafe int zcedGetKword(char* prompt, char* result, int size) => Host.zcedGetKword(prompt, result, size);
+    internal static unsafe int zcedGetString(int allowSpaces, char* prompt, char* result, int size) => Host.zcedGetString(allowSpaces, prompt, result, size);
+    internal static unsafe int zcedEntSel(char* prompt, ZcDbObjectId* entity, ZcGePoint3d* pickPoint) => Host.zcedEntSel(prompt, entity, pickPoint);
+    internal static unsafe int zcedNEntSelP(char* prompt, ZcDbObjectId* entity, double* point, int pickFlag, ZcGeMatrix3d* xform, resbuf** containers) => Host.zcedNEntSelP(prompt, entity, point, pickFlag, xform, containers);
+    internal static unsafe int zcedGetFileNavDialog(char* prompt, char* caption, char* defaultName, char* descriptions, char* extensions, char* dialogName, int flags, resbuf** result) => Host.zcedGetFileNavDialog(prompt, caption, defaultName, descriptions, extensions, dialogName, flags, result);
+    internal static unsafe int zcedGetCurrentUCS(ZcGeMatrix3d* ucs) => Host.zcedGetCurrentUCS(ucs);
+    internal static unsafe int zcedSetCurrentUCS(ZcGeMatrix3d* ucs) => Host.zcedSetCurrentUCS(ucs);
+    internal static unsafe void** zcedTraceBoundary(ZcGePoint3d* seed, bool detectIslands, int* count) => Host.zcedTraceBoundary(seed, detectIslands, count);
+
+    internal static unsafe int zcedSSGet(char* mode, void* pt1, void* pt2, resbuf* filter, ZdsName* ss) => Host.zcedSSGet(mode, pt1, pt2, filter, (long*)ss);
+    internal static unsafe int zcedSSLength(ZdsName* ss, int* length) => Host.zcedSSLength((long*)ss, length);
+    internal static unsafe int zcedSSName(ZdsName* ss, int index, ZcDbObjectId* id) => Host.zcedSSName((long*)ss, index, id);
+    internal static unsafe int zcedSSNameX(resbuf** result, ZdsName* ss, int index) => Host.zcedSSNameX(result, (long*)ss, index);
+    internal static unsafe int zcedSSAdd(ZcDbObjectId* id, ZdsName* ss, ZdsName* result) => Host.zcedSSAdd(id, (long*)ss, (long*)result);
+    internal static unsafe int zcedSSFree(ZdsName* ss) => Host.zcedSSFree((long*)ss);
+    internal static unsafe int zcedSSSetFirst(ZdsName* ss) => Host.zcedSSSetFirst((long*)ss);
+
+    internal static unsafe int zcedDragGen(ZdsName* ss, char* prompt, int cursor, IntPtr sampler, double* result) => Host.zcedDragGen((long*)ss, prompt, cursor, sampler, result);
+    internal static unsafe int zcedJigDrag(ZcEdJig* jig) => Host.zcedJigDrag(jig);
+    internal static unsafe int zcedJigAcquirePoint(char* prompt, int controls, char* keywords, ZcGePoint3d* basePoint, double* result) => Host.zcedJigAcquirePoint(prompt, controls, keywords, basePoint, result);
+    internal static unsafe int zcedJigAcquireDist(char* prompt, int controls, char* keywords, ZcGePoint3d* basePoint, double* result) => Host.zcedJigAcquireDist(prompt, controls, keywords, basePoint, result);
+    internal static unsafe int zcedJigAcquireAngle(char* prompt, int controls, char* keywords, ZcGePoint3d* basePoint, double* result) => Host.zcedJigAcquireAngle(prompt, controls, keywords, basePoint, result);
+    internal static unsafe int zcedJigAcquireString(char* prompt, int controls, char* keywords, char* result, int size) => Host.zcedJigAcquireString(prompt, controls, keywords, result, size);
+
+    internal static unsafe void zcedAddInputContextReactor(ZcApDocument* doc, void* reactor, ulong events) => Host.zcedAddInputContextReactor(doc, reactor, events);
+    internal static unsafe ulong zcedRemoveInputContextReactor(ZcApDocument* doc, void* reactor, ulong events) => Host.zcedRemoveInputContextReactor(doc, reactor, events);
+    internal static unsafe void zcedAddPointMonitor(ZcApDocument* doc, void* monitor) => Host.zcedAddPointMonitor(doc, monitor);
+    internal static unsafe void zcedRemovePointMonitor(ZcApDocument* doc, void* monitor) => Host.zcedRemovePointMonitor(doc, monitor);
+    internal static unsafe void zcedAddPointFilter(ZcApDocument* doc, void* filter) => Host.zcedAddPointFilter(doc, filter);
+    internal static unsafe void zcedRemovePointFilter(ZcApDocument* doc, void* filter) => Host.zcedRemovePointFilter(doc, filter);
+    internal static unsafe void zcedBeginUserInteraction(ZcApDocument* doc, HWND__* window) => Host.zcedBeginUserInteraction(doc, window);
+    internal static unsafe void zcedEndUserInteraction(ZcApDocument* doc, HWND__* window) => Host.zcedEndUserInteraction(doc, window);
 
 
     // ---- plotting, publishing, graphics system ----

@@ -58,6 +58,10 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
     /// <summary>Dynamic dimensions a jig shows while dragging (the stand-in shows none).</summary>
     public sealed class DynamicDimensionDataCollection : Collection<object>
     {
+        private IntPtr m_native;
+
+        /// <summary>The collection's native object in the stand-in: a block that leads back to it.</summary>
+        public IntPtr UnmanagedObject => m_native != IntPtr.Zero ? m_native : (m_native = NativeBlock.Alloc(this));
     }
 
     public sealed class DynamicDimensionChangedEventArgs : EventArgs

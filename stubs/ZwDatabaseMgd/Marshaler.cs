@@ -43,6 +43,7 @@ namespace EvnoTec.ZaldeLix.Runtime
                 case 5010: case 5007: return Kind.Long;
                 case 5005: return Kind.String;
                 case 5006: case -1: case -2: return Kind.Id;
+                case -4: return Kind.String;
             }
             if (code >= 5000)
                 return Kind.None;
@@ -110,6 +111,22 @@ namespace EvnoTec.ZaldeLix.Runtime
                 values.Add(new TypedValue(rb->restype, v));
             }
             return values.ToArray();
+        }
+
+        /// <summary>
+        /// Reads a native full sub-entity path: its object id array (data pointer, length at 8),
+        /// then at 16 the sub-entity id (type, index).
+        /// </summary>
+        public static FullSubentityPath CopyToManagedFullSubentityPath(IntPtr path)
+        {
+            if (path == IntPtr.Zero)
+                return FullSubentityPath.Null;
+            byte* p = (byte*)path;
+            int* data = *(int**)p;
+            ObjectId[] ids = new ObjectId[*(int*)(p + 8)];
+            for (int i = 0; i < ids.Length; i++)
+                ids[i] = new ObjectId(new IntPtr(data[i]));
+            return new FullSubentityPath(ids, new SubentityId((SubentityType)(*(int*)(p + 16)), *(int*)(p + 20)));
         }
 
         public static void FreeResbuf(IntPtr buffer)

@@ -138,6 +138,10 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             mRetString = result;
         }
 
+        internal PromptResult( int retcode, string result ) : this( (PromptStatus)retcode, result )
+        {
+        }
+
         /// <summary>
         /// The native status code is cast straight to PromptStatus, so the two enums must share the
         /// same numeric values. The native string is copied into a managed string.
@@ -217,6 +221,11 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             mIntValue = retValue;
         }
 
+        internal override void SetValue( object value )
+        {
+            mIntValue = (int)value;
+        }
+
 
         public string ToString( IFormatProvider provider )
         {
@@ -259,6 +268,11 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             mDblValue = value;
         }
 
+        internal override void SetValue( object value )
+        {
+            mDblValue = (double)value;
+        }
+
         public string ToString( IFormatProvider provider )
         {
             return (String.Format( provider, "({0},{1})", base.ToString( provider ), mDblValue ));
@@ -286,6 +300,12 @@ namespace EvnoTec.ZaldeLix.EditorInput {
         {
             mObjectId = value;
             mPickPoint = pickPoint;
+        }
+
+        internal unsafe PromptEntityResult( Zcad.PromptStatus status, ZcDbObjectId* entPicked, ZcGePoint3d* pickPoint, char* keyword ) : base( status, keyword )
+        {
+            mObjectId = new ObjectId( new IntPtr( entPicked->m_id ) );
+            mPickPoint = new Geometry.Point3d( pickPoint->x, pickPoint->y, pickPoint->z );
         }
 
         public string ToString( IFormatProvider provider )
@@ -326,6 +346,22 @@ namespace EvnoTec.ZaldeLix.EditorInput {
         {
             mMatrix = mat;
             mContainers = containers;
+        }
+
+        /// <summary>
+        /// The containers come as a list of object ids; the transform is the native row-major matrix.
+        /// </summary>
+        internal unsafe PromptNestedEntityResult( Zcad.PromptStatus status, ZcDbObjectId entPicked, ZcGePoint3d* pickPoint, ZcGeMatrix3d* xform, resbuf* referenceStack, char* keyword )
+            : base( status, &entPicked, pickPoint, keyword )
+        {
+            double[] entries = new double[16];
+            for( int i = 0; i < 16; i++ )
+                entries[i] = xform->entry[i];
+            mMatrix = new Geometry.Matrix3d( entries );
+            TypedValue[] path = referenceStack == null ? new TypedValue[0] : ResultBuffer.Create( new IntPtr( referenceStack ), false ).AsArray();
+            mContainers = new ObjectId[path.Length];
+            for( int i = 0; i < path.Length; i++ )
+                mContainers[i] = (ObjectId)path[i].Value;
         }
 
         /// <summary>

@@ -124,16 +124,16 @@ namespace EvnoTec.ZaldeLix.EditorInput
            	// is selection obj for nested entities
 
             EvnoTec.ZaldeLix.DatabaseServices.TypedValue nestedEntityBegin  = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)
-                                            EvnoTec.ZaldeLix.DatabaseServices.LispDataType.ListBegin, null );
+                                            EvnoTec.ZaldeLix.Runtime.LispDataType.ListBegin, null );
             tpValList.Add(nestedEntityBegin);
 
             // selection method
-            EvnoTec.ZaldeLix.DatabaseServices.TypedValue typeEnum = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)EvnoTec.ZaldeLix.DatabaseServices.LispDataType.Int16, 
+            EvnoTec.ZaldeLix.DatabaseServices.TypedValue typeEnum = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)EvnoTec.ZaldeLix.Runtime.LispDataType.Int16, 
                                         (System.Int16)mSelMethod );
             tpValList.Add(typeEnum);
     	
             // objid
-            EvnoTec.ZaldeLix.DatabaseServices.TypedValue objId = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)EvnoTec.ZaldeLix.DatabaseServices.LispDataType.ObjectId, 
+            EvnoTec.ZaldeLix.DatabaseServices.TypedValue objId = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)EvnoTec.ZaldeLix.Runtime.LispDataType.ObjectId, 
                                         mObjId );
 
             tpValList.Add(objId);
@@ -146,19 +146,19 @@ namespace EvnoTec.ZaldeLix.EditorInput
             // Negative markers also take the Int16 branch, so one below -32768 would wrap.
             if (gsMarkedValue < 32767) {
                 EvnoTec.ZaldeLix.DatabaseServices.TypedValue gsIntValue = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue((int)
-                                            EvnoTec.ZaldeLix.DatabaseServices.LispDataType.Int16, (System.Int16) 
+                                            EvnoTec.ZaldeLix.Runtime.LispDataType.Int16, (System.Int16) 
                                             gsMarkedValue);
                 tpValList.Add(gsIntValue);
             }
             else {
                 EvnoTec.ZaldeLix.DatabaseServices.TypedValue gsEntValue= new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)
-                                            EvnoTec.ZaldeLix.DatabaseServices.LispDataType.Int32, (System.Int32) gsMarkedValue);
+                                            EvnoTec.ZaldeLix.Runtime.LispDataType.Int32, (System.Int32) gsMarkedValue);
                 tpValList.Add(gsEntValue);
             }
 
             // is selection obj for nested entities
             EvnoTec.ZaldeLix.DatabaseServices.TypedValue nestedEntityEnd    = new EvnoTec.ZaldeLix.DatabaseServices.TypedValue( (int)
-                                            EvnoTec.ZaldeLix.DatabaseServices.LispDataType.ListEnd, null );
+                                            EvnoTec.ZaldeLix.Runtime.LispDataType.ListEnd, null );
             tpValList.Add(nestedEntityEnd);
 
             return tpValList;

@@ -353,7 +353,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
         /// </summary>
         public PromptPointResult Drag(PromptDragOptions options)
         {
-            return options.DoIt();
+            return (PromptPointResult)this.DoPrompt(options);
         }
 
         public PromptDoubleResult GetAngle(string message)
@@ -696,13 +696,23 @@ namespace EvnoTec.ZaldeLix.EditorInput
             }
         }
 
-        public event PointFilterEventHandler PointFilter
+        unsafe public event PointFilterEventHandler PointFilter
         {
             add
             {
+                if (this.mPointFilter == null)
+                {
+                    this.mPointFilter = ManagedHeapTools.ConstructPointFilter((MgPointFilterImp*)ManagedHeapTools.@new(0x10), this);
+                }
+                Module1.AddPointFilterHandler(this.mPointFilter, value);
             }
             remove
             {
+                if (this.mPointFilter != null && Module1.RemovePointFilterHandler(this.mPointFilter, value))
+                {
+                    ManagedHeapTools.DestroyPointFilter(this.mPointFilter);
+                    this.mPointFilter = null;
+                }
             }
         }
 
@@ -749,6 +759,12 @@ namespace EvnoTec.ZaldeLix.EditorInput
             }
             remove
             {
+                // The monitor goes when its last handler does.
+                if (this.mPointMonitor != null && Module1.RemovePointMonitorHandler(this.mPointMonitor, value))
+                {
+                    ManagedHeapTools.DestroyPointMonitor(this.mPointMonitor);
+                    this.mPointMonitor = null;
+                }
             }
         }
 

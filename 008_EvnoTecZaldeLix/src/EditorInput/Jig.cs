@@ -19,7 +19,13 @@ namespace EvnoTec.ZaldeLix.EditorInput {
 		private protected Jig() {
 		}
 
+		/// <summary>
+		/// The native jig is made on first use, by the kind of jig this is.
+		/// </summary>
 		unsafe internal ZcEdJig* GetImpObj() {
+			if ((this.mpJigImp == null)) {
+				this.mpJigImp = (ZcEdJig*) this.CreateImpJig();
+			}
 			return this.mpJigImp;
 		}
 
@@ -56,6 +62,10 @@ namespace EvnoTec.ZaldeLix.EditorInput {
 
 		virtual internal protected void ViewportDraw(ViewportDraw draw) {
 		}
+
+		unsafe private protected override ZcMgJig* CreateImpJig() {
+			return Module1.ConstructDrawJig(this);
+		}
 	}
 
 	/// <summary>
@@ -64,6 +74,14 @@ namespace EvnoTec.ZaldeLix.EditorInput {
 	abstract public class EntityJig : Jig {
 		// Fields
 		private Entity mEnt;
+
+		protected EntityJig(Entity entity) {
+			this.mEnt = entity;
+		}
+
+		unsafe private protected override ZcMgJig* CreateImpJig() {
+			return Module1.ConstructEntityJig(this);
+		}
 
 		// Properties
 		internal protected Entity Entity {

@@ -54,7 +54,7 @@ namespace EvnoTec.ZaldeLix.EditorInput {
         					// local name for all three names.
         					if (num2 < strArray2.Length) {
         						str = strArray2[num2];
-        						this.Add(strArray[num2], str, str);
+        						this.Add(str, strArray[num2], strArray[num2]);
         					}
         					else {
         						str = strArray[num2];
@@ -126,32 +126,28 @@ namespace EvnoTec.ZaldeLix.EditorInput {
         }
 
         /// <summary>
-        /// Copies as many items as the target array holds, starting at list position 0, whatever
-        /// the value of index.
+        /// Copies every keyword into the array, the first one at index.
         /// </summary>
         public void CopyTo(Keyword[] arr, int index) {
             int num = 0;
-            if (0 < arr.Length) {
+            if (0 < this.Count) {
                 do {
                     Keyword keyword = (Keyword) this.mArrayList[num];
                     arr[num + index] = keyword;
                     num++;
                 }
-                while (num < arr.Length);
+                while (num < this.Count);
             }
         }
 
-        /// <summary>
-        /// The count comes from the target array's length, not from Count.
-        /// </summary>
         public void CopyTo(Array array, int index) {
             int num = 0;
-            if (0 < array.Length) {
+            if (0 < this.Count) {
                 do {
                     array.SetValue(this[num], num + index);
                     num++;
                 }
-                while (num < array.Length);
+                while (num < this.Count);
             }
         }
 

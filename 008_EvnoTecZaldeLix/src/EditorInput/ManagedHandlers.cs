@@ -198,47 +198,51 @@ namespace EvnoTec.ZaldeLix.EditorInput
 		/// <summary> Indicate whether the graphics should display an objectSnap glyph.
 		/// </summary>
 		/// <remarks>The point filtered needs to be from an objectSnap to work.</remarks>
-		public bool DisplayObjectSnapGlyph
+		public unsafe bool DisplayObjectSnapGlyph
 		{
 			[return: MarshalAs(UnmanagedType.U1)]
 			get
 			{
-				return false;
+				return this.mpInputPointFltrRt->displayObjectSnapGlyph != 0;
 			}
 			[param: MarshalAs(UnmanagedType.U1)]
 			set
 			{
+				this.mpInputPointFltrRt->displayObjectSnapGlyph = value ? 1 : 0;
 			}
 		}
 
 		/// <summary> Get or set the new point value
 		/// </summary>
 		/// <remarks>Any modifications here will replace the point as it has been input by the user</remarks>
-		public Point3d NewPoint
+		public unsafe Point3d NewPoint
 		{
 			get
 			{
-				Point3d point3d = new Point3d(0.0, 0.0, 0.0);
-				return point3d;
+				ZcGePoint3d p = this.mpInputPointFltrRt->newPoint;
+				return new Point3d(p.x, p.y, p.z);
 			}
 			set
 			{
+				this.mpInputPointFltrRt->newPoint = new ZcGePoint3d { x = value.X, y = value.Y, z = value.Z };
+				this.mpInputPointFltrRt->newPointSet = 1;
 			}
 		}
 
 		/// <summary> Get or set whether the input point request should be redone.
 		/// </summary>
 		/// <remarks> Calling this has no effect if CallNext == false.</remarks>
-		public bool Retry
+		public unsafe bool Retry
 		{
 			[return: MarshalAs(UnmanagedType.U1)]
 			get
 			{
-				return false;
+				return this.mpInputPointFltrRt->retry != 0;
 			}
 			[param: MarshalAs(UnmanagedType.U1)]
 			set
 			{
+				this.mpInputPointFltrRt->retry = value ? 1 : 0;
 			}
 		}
 
@@ -806,13 +810,13 @@ namespace EvnoTec.ZaldeLix.EditorInput
 			// Every constructor resets to a crosshair cursor with no input controls, so the
 			// options start in the same state whichever overload is used.
 			this.mCursType = CursorType.Crosshair;
-			this.mUserInputCtrl = UserInputControls.None;
+			this.mUserInputCtrl = (UserInputControls)0;
 		}
 
 		protected internal JigPromptOptions(string message) : base(message)
 		{
 			this.mCursType = CursorType.Crosshair;
-			this.mUserInputCtrl = UserInputControls.None;
+			this.mUserInputCtrl = (UserInputControls)0;
 		}
 
 		/// <summary>
@@ -821,7 +825,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
 		protected internal JigPromptOptions() : base("")
 		{
 			this.mCursType = CursorType.Crosshair;
-			this.mUserInputCtrl = UserInputControls.None;
+			this.mUserInputCtrl = (UserInputControls)0;
 		}
 
 		/// <summary>
@@ -888,7 +892,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
 		{
 			CursorType cursorType = CursorType.Crosshair;
 			this.mCursType = cursorType;
-			UserInputControls userInputControls = UserInputControls.None;
+			UserInputControls userInputControls = (UserInputControls)0;
 			this.mUserInputCtrl = userInputControls;
 		}
 	}
@@ -1322,7 +1326,17 @@ namespace EvnoTec.ZaldeLix.EditorInput
 			}
 		}
 
-		public override SelectedObject this[int index] => null;
+		internal unsafe SelectionSetEventContextMarshalled(NativeObjectIdArray* objIds, ZcEdSelectionSetService* ssetService, [MarshalAs(UnmanagedType.U1)] bool subSSet)
+		{
+			this.mObjectIds = Module1.ObjectIdArrayToManaged(objIds);
+			this.mSSetService = ssetService;
+			this.mbSubSSet = subSSet;
+		}
+
+		/// <summary>
+		/// The event reports only ids, so how each object was selected is not known here.
+		/// </summary>
+		public override SelectedObject this[int index] => new SelectedObject(this.mObjectIds[index], SelectionMethod.Unavailable, IntPtr.Zero);
 	}
 }
 

@@ -9,7 +9,7 @@ using EvnoTec.ZaldeLix.Runtime;
 /// Options for picking one entity. It can also be limited to certain classes, with a message shown
 /// when a pick is rejected.
 /// </summary>
-public sealed class PromptEntityOptions : PromptEditorOptions
+public sealed partial class PromptEntityOptions : PromptEditorOptions
 {
     private ArrayList mAllowClasses;
     private bool m_allowObjectOnLockedLayer;

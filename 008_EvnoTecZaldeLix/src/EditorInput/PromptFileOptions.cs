@@ -8,7 +8,7 @@ using System.Text;
 /// <summary>
 /// Shared settings for file dialogs. The dialog flags are packed as bits in one int.
 /// </summary>
-public abstract class PromptFileOptions
+public abstract partial class PromptFileOptions
 {
   private string m_caption;
   private string m_dialogName;
@@ -50,9 +50,10 @@ public abstract class PromptFileOptions
         if (stringBuilder.Length != 0)
           stringBuilder.Append('|');
         stringBuilder.Append(strArray[index1]);
+        // The description stands once for each of its patterns, so it lines up with GetExtensions.
         string[] source = strArray[index1 + 1].Split(chArray);
-        for (int index2 = 0; index2 < source.Length; ++index2)
-          stringBuilder.Append('|');
+        for (int index2 = 1; index2 < source.Length; ++index2)
+          stringBuilder.Append('|').Append(strArray[index1]);
       }
     }
     return stringBuilder.ToString();

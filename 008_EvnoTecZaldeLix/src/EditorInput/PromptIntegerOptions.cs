@@ -4,7 +4,7 @@ namespace EvnoTec.ZaldeLix.EditorInput;
 /// <summary>
 /// Options for entering a whole number, with optional lower and upper limits.
 /// </summary>
-public sealed class PromptIntegerOptions : PromptNumericalOptions
+public sealed partial class PromptIntegerOptions : PromptNumericalOptions
 {
   private int mIntLower;
   private int mIntUpper;

@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 /// Options for a prompt that offers only keywords. Arbitrary input and an empty reply must be
 /// turned on explicitly.
 /// </summary>
-public sealed class PromptKeywordOptions : PromptEditorOptions
+public sealed partial class PromptKeywordOptions : PromptEditorOptions
 {
   public PromptKeywordOptions(string messageAndKeywords, string globalKeywords)
     : base(messageAndKeywords, globalKeywords)

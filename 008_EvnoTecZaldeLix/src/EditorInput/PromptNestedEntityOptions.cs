@@ -7,7 +7,7 @@ using EvnoTec.ZaldeLix.Geometry;
 /// Options for picking an entity nested inside another. The pick can come from a stored point
 /// instead of the user.
 /// </summary>
-public sealed class PromptNestedEntityOptions : PromptEditorOptions
+public sealed partial class PromptNestedEntityOptions : PromptEditorOptions
 {
     private Point3d mNonIteractivePickPoint;
     private bool m_useNonInteractivePickPoint;

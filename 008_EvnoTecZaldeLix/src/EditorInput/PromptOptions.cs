@@ -320,7 +320,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
     /// AllowNegative and LimitsChecked false. Bits 32, 64 and 128 set make UseDashedLine, Only2d
     /// and AllowArbitraryInput true. Bit 16 is never touched here.
     /// </summary>
-    public abstract class PromptEditorOptions : PromptOptions
+    public abstract partial class PromptEditorOptions : PromptOptions
     {
         internal unsafe PromptEditorOptions(char* promptString, int initGetFlags, char* pKeywords, object defVal)
             : base(promptString, pKeywords, defVal)
@@ -679,7 +679,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
   /// Built only from strings, so it is never read-only. UseAngleBase starts true and UseBasePoint
   /// false, and BasePoint is the default Point3d until set.
   /// </summary>
-  public sealed class PromptAngleOptions : PromptEditorOptions
+  public sealed partial class PromptAngleOptions : PromptEditorOptions
   {
     public PromptAngleOptions( string messageAndKeywords, string globalKeywords )
       :base(messageAndKeywords, globalKeywords)
@@ -825,7 +825,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
     private bool m_useBasePoint;
   }
 
-  public class PromptCornerOptions : PromptEditorOptions
+  public partial class PromptCornerOptions : PromptEditorOptions
   {
     public PromptCornerOptions( string messageAndKeywords, string globalKeywords, Geometry.Point3d basePoint )
       :base(messageAndKeywords, globalKeywords)
@@ -910,7 +910,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
     private Geometry.Point3d mBasePoint;
   }
 
-  public sealed class PromptDistanceOptions : PromptNumericalOptions
+  public sealed partial class PromptDistanceOptions : PromptNumericalOptions
   {
     public PromptDistanceOptions( string messageAndKeywords, string globalKeywords )
       :base(messageAndKeywords, globalKeywords)
@@ -986,10 +986,10 @@ namespace EvnoTec.ZaldeLix.EditorInput
     private bool mWithBasePoint;
   }
 
-  public sealed unsafe class PromptDoubleOptions : PromptNumericalOptions
+  public sealed unsafe partial class PromptDoubleOptions : PromptNumericalOptions
   {
     internal PromptDoubleOptions( double* dfault, char* promptString, int initGetFlags, char* pKeywords )
-      : base( promptString, initGetFlags, pKeywords )
+      : base( promptString, initGetFlags, pKeywords, dfault != null ? (object)*dfault : null )
     {
     }
       
@@ -1010,7 +1010,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
     }
   }
 
-  public sealed class PromptDragOptions : PromptEditorOptions
+  public sealed partial class PromptDragOptions : PromptEditorOptions
   {
     public PromptDragOptions( SelectionSet selection, string messageAndKeywords, string globalKeywords, DragCallback callback )
       : base( messageAndKeywords, globalKeywords )

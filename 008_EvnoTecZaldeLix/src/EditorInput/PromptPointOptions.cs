@@ -6,7 +6,7 @@ using System.Runtime.InteropServices;
 /// <summary>
 /// Point prompt options. They can draw from a base point passed in from unmanaged code.
 /// </summary>
-public class PromptPointOptions : PromptCornerOptions
+public partial class PromptPointOptions : PromptCornerOptions
 {
   private bool m_useBasePoint;
 

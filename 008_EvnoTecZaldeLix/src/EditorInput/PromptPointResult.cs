@@ -25,6 +25,11 @@ namespace EvnoTec.ZaldeLix.EditorInput
       mRetPoint = value;
     }
 
+    internal override void SetValue( object value )
+    {
+      mRetPoint = (Point3d)value;
+    }
+
     public string ToString( IFormatProvider provider )
     {
       return string.Format( provider, "({0},{1})", base.ToString( provider ), mRetPoint );

@@ -6,7 +6,7 @@ namespace EvnoTec.ZaldeLix.EditorInput {
 	/// <summary>
 	/// Settings for a selection prompt; each flag matches one code in the selection mode string.
 	/// </summary>
-	public sealed class PromptSelectionOptions {
+	public sealed partial class PromptSelectionOptions {
 		// Fields
 		private bool mbAllowDuplic;
 		private bool mbAllowSubSel;

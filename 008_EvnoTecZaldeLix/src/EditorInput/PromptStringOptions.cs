@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 /// <summary>
 /// Options for entering text. Spaces are not allowed unless AllowSpaces is set.
 /// </summary>
-public sealed class PromptStringOptions : PromptEditorOptions
+public sealed partial class PromptStringOptions : PromptEditorOptions
 {
   private bool mAllowSpaces;
 

@@ -6,15 +6,11 @@
 internal unsafe struct UnmanagedPlotReactor { private fixed byte data[32]; }
 internal unsafe struct DocumentGcRoot { private fixed byte data[32]; }
 internal unsafe struct DocumentCollectionGcRoot { private fixed byte data[32]; }
-internal unsafe struct NativeObjectIdArray { private fixed byte data[32]; }
 internal unsafe struct MgPointMonitorImp { private fixed byte data[32]; }
 internal unsafe struct MgPointFilterImp { private fixed byte data[32]; }
 internal unsafe struct Resbuf { private fixed byte data[32]; }
 internal unsafe struct ObjectIdArray { private fixed byte data[32]; }
 internal unsafe struct VoidPtrArray { private fixed byte data[32]; }
-internal unsafe struct NativePoint3dArray { private fixed byte data[32]; }
-internal unsafe struct NativeSubIntArray { private fixed byte data[32]; }
-internal unsafe struct NativeIntArray { private fixed byte data[32]; }
 internal unsafe struct SSet { private fixed byte data[32]; }
 internal unsafe struct StringToWchar { private fixed byte data[32]; }
 internal unsafe struct JigPromptWrapper { private fixed byte data[32]; }

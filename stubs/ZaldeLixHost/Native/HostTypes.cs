@@ -62,10 +62,35 @@ public unsafe struct ZcEdJig
     private IntPtr vtbl;
     public enum DragStatus { Modeless = -17, NoChange = -6, Cancel = -4, Other = -3, Null = -5, Normal = 0, KW1 = 1, KW2 = 2, KW3 = 3, KW4 = 4, KW5 = 5, KW6 = 6, KW7 = 7, KW8 = 8, KW9 = 9 }
 }
-public unsafe struct ZcEdInputPoint_Zrx { private IntPtr state; }
+/// <summary>
+/// An input point as the host hands it to point monitors and filters. The managed API reads the
+/// first fields at fixed offsets: draw context 0, computed flag 8, history bits 12, osnap mask 36,
+/// osnap overrides 44, tooltip text 84.
+/// </summary>
+[StructLayout(LayoutKind.Explicit, Size = 144)]
+public unsafe struct ZcEdInputPoint_Zrx
+{
+    [FieldOffset(0)] public IntPtr drawContext;
+    [FieldOffset(8)] public byte pointComputed;
+    [FieldOffset(12)] public int history;
+    [FieldOffset(36)] public int osnapMask;
+    [FieldOffset(44)] public int osnapOverrides;
+    [FieldOffset(48)] public ZcGePoint3d computedPoint;
+    [FieldOffset(84)] public char* toolTipText;
+    [FieldOffset(96)] public ZcGePoint3d rawPoint;
+    [FieldOffset(120)] public ZcGePoint3d lastPoint;
+}
 public unsafe struct ZcEdInputPointMonitor { private IntPtr vtbl; }
 public unsafe struct ZcEdInputPointMonitorResult_Zrx { private IntPtr state; }
-public unsafe struct ZcEdInputPointFilterResult { private IntPtr state; }
+/// <summary>What a point filter hands back: a new point, whether to ask again, a glyph and a tooltip.</summary>
+public unsafe struct ZcEdInputPointFilterResult
+{
+    public ZcGePoint3d newPoint;
+    public int newPointSet;
+    public int displayObjectSnapGlyph;
+    public int retry;
+    public char* toolTipText;
+}
 public unsafe struct ZcEdSelectionSetService { private IntPtr state; }
 public unsafe struct ZcMgJig { private IntPtr vtbl; }
 public unsafe struct ZcMgJigEntity { private IntPtr vtbl; }
