@@ -125,7 +125,7 @@ namespace ZaldeLix.Host
                 if (CommandLine.Cancelled)
                     outcome = "cancelled";
             }
-            catch (Exception e) when (!(e is OutOfMemoryException))
+            catch (System.Exception e) when (!(e is OutOfMemoryException))
             {
                 outcome = "failed";
                 CommandLine.Write(name + " failed: " + e.Message + Environment.NewLine);
