@@ -1,1 +1,0 @@
-namespace EvnoTec.ZaldeLix.EditorInput { public abstract partial class SelectionSet { internal virtual ZdsName GetZdsName()=>default; } public sealed partial class SelectionSetDelayMarshalled { public override EvnoTec.ZaldeLix.DatabaseServices.ObjectId[] GetObjectIds()=>null; public override SelectedObject this[int i]=>null; } }
