@@ -168,7 +168,7 @@ namespace ZaldeLix.Host
             if (s_documentReactor != IntPtr.Zero)
                 return;
             ZcApDocManagerReactorVtbl* vtbl = (ZcApDocManagerReactorVtbl*)Native.Allocate((ulong)sizeof(ZcApDocManagerReactorVtbl));
-            vtbl->documentToBeDestroyed = &DocumentToBeDestroyed;
+            vtbl->documentToBeDestroyed = (delegate*<void*, ZcApDocument*, void>)&DocumentToBeDestroyed;
             s_documentReactor = (IntPtr)Native.Allocate((ulong)IntPtr.Size);
             *(ZcApDocManagerReactorVtbl**)s_documentReactor = vtbl;
             Native.zcapDocManagerAddReactor((void*)s_documentReactor);
