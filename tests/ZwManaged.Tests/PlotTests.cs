@@ -61,7 +61,7 @@ namespace ZwManaged.Tests
             Add("State " + PlotFactory.ProcessPlotState);
         }
 
-        private static string Titles(IEnumerable entries) => string.Join(",", entries.Cast<DsdEntry>().Select(e => e.Title));
+        private static string Titles(System.Collections.IEnumerable entries) => string.Join(",", entries.Cast<DsdEntry>().Select(e => e.Title));
 
         /// <summary>Publishes the sheet list and keeps a copy of the job's description.</summary>
         [CommandMethod("PL_CAPTURE")]
@@ -79,9 +79,9 @@ namespace ZwManaged.Tests
         {
             DsdData d = Captured;
             DsdEntryCollection c = d.GetDsdEntryCollection();
-            Add(Path.GetFileName(d.DestinationName) + " " + d.SheetType + " " + d.NoOfCopies + " " + Titles(c) + " " + Path.GetFileName(c[0].DwgName) + " " + c[0].Layout);
+            Add(Path.GetFileName(d.DestinationName) + " " + d.SheetType + " " + d.NoOfCopies + " " + Titles(c) + " " + Path.GetFileName(((DsdEntry)c[0]).DwgName) + " " + ((DsdEntry)c[0]).Layout);
             c.RemoveAt(0);
-            c.Insert(1, c[0].Copy());
+            c.Insert(1, ((DsdEntry)c[0]).Copy());
             DsdEntry[] copies = new DsdEntry[c.Count];
             c.CopyTo(copies, 0);
             Add(Titles(c) + " " + Titles(copies));
