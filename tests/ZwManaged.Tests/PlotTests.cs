@@ -15,16 +15,6 @@ using Xunit;
 
 namespace ZwManaged.Tests
 {
-    /// <summary>A plug-in's entity, a marked point: "ENTITY PLMARK layer x,y,z" in a drawing file.</summary>
-    public sealed class PlMark : Entity, IFileEntity
-    {
-        public Point3d Position;
-        public string FileType => "PLMARK";
-        public IEnumerable<string> FileData() { yield return DrawingFile.FormatPoint(Position); }
-        public override Extents3d? Bounds => new Extents3d(Position, Position);
-        internal static void Register() => DrawingFile.Register("PLMARK", w => new PlMark { Position = DrawingFile.ParsePoint(w[0]) });
-    }
-
     /// <summary>The plug-in's commands: they subscribe to the API's notifications and log what they hear.</summary>
     public static class PlotCommands
     {
@@ -131,8 +121,8 @@ namespace ZwManaged.Tests
         private static readonly CancelledOrFailedPublishingEventHandler Failed = (s, e) => Add("CancelledOrFailedPublishing " + Name(e.DwfFileName));
         private static readonly BeginSheetEventHandler BeginSheet = (s, e) => Add("BeginSheet " + e.Database.CurrentSpaceEntities().Count());
         private static readonly EndSheetEventHandler EndSheet = (s, e) => Add("EndSheet " + (e.PlotLayoutId == e.Database.CurrentSpaceId));
-        private static readonly BeginEntityEventHandler BeginEntity = (s, e) => Add("BeginEntity " + ((PlMark)e.Entity).Position.X + " " + (e.UniqueEntityId.Length > 0));
-        private static readonly EndEntityEventHandler EndEntity = (s, e) => Add("EndEntity " + ((PlMark)e.Entity).Position.X);
+        private static readonly BeginEntityEventHandler BeginEntity = (s, e) => Add("BeginEntity " + ((Line)e.Entity).StartPoint.X + " " + (e.UniqueEntityId.Length > 0));
+        private static readonly EndEntityEventHandler EndEntity = (s, e) => Add("EndEntity " + ((Line)e.Entity).StartPoint.X);
         private static readonly InitPublishOptionsDialogEventHandler OptionsDialog = (s, e) => Add("InitPublishOptionsDialog " + e.DsdData.GetDsdEntryCollection().Count);
 
         [CommandMethod("PL_WATCHPUB")]
@@ -238,15 +228,15 @@ namespace ZwManaged.Tests
             return folder;
         }
 
-        /// <summary>Writes a drawing file holding a mark at each x (on the x axis).</summary>
-        private static string Drawing(string folder, string name, params int[] marks)
+        /// <summary>Writes a drawing file holding a line from (x,0) to (x,1) at each x.</summary>
+        private static string Drawing(string folder, string name, params int[] lines)
         {
             string file = Path.Combine(folder, name);
-            File.WriteAllLines(file, new[] { DrawingFile.Magic + " 1" }.Concat(marks.Select(x => "ENTITY PLMARK 0 " + x + ",0,0")));
+            File.WriteAllLines(file, new[] { DrawingFile.Magic + " 1" }.Concat(lines.Select(x => "ENTITY LINE 0 " + x + ",0,0 " + x + ",1,0")));
             return file;
         }
 
-        /// <summary>A sheet list of a.dwg (mark at 1), b.dwg (marks at 2 and 3) and c.dwg (none).</summary>
+        /// <summary>A sheet list of a.dwg (a line at 1), b.dwg (lines at 2 and 3) and c.dwg (none).</summary>
         private static string SheetList(string folder, string destination, int type)
         {
             Drawing(folder, "a.dwg", 1);
@@ -261,7 +251,6 @@ namespace ZwManaged.Tests
         /// <summary>Runs a session (on a drawing file, or a new drawing) and gives its transcript; the log is the plug-in's.</summary>
         private static string Run(string drawing, params string[] lines)
         {
-            PlMark.Register();
             PlotCommands.Log.Clear();
             return HostSession.RunWith(drawing == null ? new string[0] : new[] { drawing }, lines);
         }
@@ -279,7 +268,7 @@ namespace ZwManaged.Tests
                 "PlotCancelled", "EndDocument CanceledByCaller", "EndPlot CanceledByCaller", "State NotPlotting",
             }, PlotCommands.Log);
             string[] page = File.ReadAllLines(plot);
-            Assert.Equal(new[] { "EXTENTS 1,0,0 5,0,0", "ENTITY PLMARK 0 1,0,0", "ENTITY PLMARK 0 5,0,0" }, page.Skip(4));
+            Assert.Equal(new[] { "EXTENTS 1,0,0 5,1,0", "ENTITY LINE 0 1,0,0 1,1,0", "ENTITY LINE 0 5,0,0 5,1,0" }, page.Skip(4));
             Assert.True(File.Exists(plot + "2"));
         }
 
@@ -345,7 +334,7 @@ namespace ZwManaged.Tests
                 "PL_OPTIONS", "*Cancel*", "PL_PUBLISHLAYOUTS", "PL_PUBLISHDIALOG", "");
             Assert.Contains("Page setups: A3", transcript);
             Assert.Contains("Options Cancel -", PlotCommands.Log);
-            Assert.Equal("ENTITY PLMARK 0 4,0,0", File.ReadAllLines(Path.Combine(folder, "plan-Model.dwf")).Last());
+            Assert.Equal("ENTITY LINE 0 4,0,0 4,1,0", File.ReadAllLines(Path.Combine(folder, "plan-Model.dwf")).Last());
             Assert.Single(transcript.Split('\n'), l => l.StartsWith("Published 3 sheet(s) to " + again));
         }
 
