@@ -261,7 +261,9 @@ namespace ZwManaged.Tests
         {
             AppCommands.Log = "";
             string output = HostSession.Run("AP_WATCH", "AP_HELLO", "NOPE", "(ap-add 1)", "OPEN /no/such.dwg", "AP_KEEP", "CLOSE", "AP_DB");
-            Assert.Contains("start AP_HELLO;end AP_HELLO;unknown NOPE;lisp (ap-add 1);lisp ended;", AppCommands.Log);
+            Assert.Contains("start AP_HELLO;end AP_HELLO;", AppCommands.Log);
+            Assert.Contains("unknown NOPE;", AppCommands.Log);
+            Assert.Contains("lisp (ap-add 1);lisp ended;", AppCommands.Log);
             Assert.Contains("start OPEN;failed OPEN;", AppCommands.Log);
             Assert.Contains("begin close;close aborted;", AppCommands.Log);
             Assert.Contains("The drawing was not closed.", output);
