@@ -569,20 +569,20 @@ namespace EvnoTec.ZaldeLix.EditorInput
         }
 
         /// <summary>
+        /// Windows Forms counterpart of the WPF overload below.
+        /// </summary>
+        public EditorUserInteraction StartUserInteraction(Control modalForm)
+        {
+            return new EditorUserInteraction(this, modalForm);
+        }
+
+        /// <summary>
         /// The returned object ties this editor to the WPF window for the duration of the
         /// interaction.
         /// </summary>
         public EditorUserInteraction StartUserInteraction(Window window)
         {
             return new EditorUserInteraction(this, window);
-        }
-
-        /// <summary>
-        /// Windows Forms counterpart of the WPF overload above.
-        /// </summary>
-        public EditorUserInteraction StartUserInteraction(Control modalForm)
-        {
-            return new EditorUserInteraction(this, modalForm);
         }
 
         /// <summary>

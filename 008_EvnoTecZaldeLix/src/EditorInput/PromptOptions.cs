@@ -1101,7 +1101,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
         }
     }
 
-    private unsafe delegate int DragSamplerType( Geometry.Point3d* pt, [In, Out] Geometry.Matrix3d* mat );
+    private unsafe delegate int DragSamplerType( Geometry.Point3d* pt, Geometry.Matrix3d* mat );
 
     private DragCallback mSamplerCB;
     private DragCursor m_cursor;

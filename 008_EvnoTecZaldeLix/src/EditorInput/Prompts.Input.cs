@@ -14,10 +14,12 @@ namespace EvnoTec.ZaldeLix.EditorInput
 
     public abstract partial class PromptEditorOptions
     {
+        /// <summary>With a default value or keyword, Enter is an answer, so the no-null flag is not passed on.</summary>
         private protected unsafe void InitGet()
         {
+            int flags = this.UseDefaultValue || this.HasDefaultKeyword ? this.m_initGetFlags & ~1 : this.m_initGetFlags;
             fixed (char* keywords = this.Keywords.GetInterop())
-                Module1.zcedInitGet(this.m_initGetFlags, keywords);
+                Module1.zcedInitGet(flags, keywords);
         }
 
         /// <summary>The keyword (global name) or arbitrary text of a keyword answer; null otherwise.</summary>

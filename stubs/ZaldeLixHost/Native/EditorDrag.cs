@@ -14,17 +14,23 @@ namespace ZaldeLix.Host
     /// <summary>A jig's entry points: sample the input, update, its entity, or the drawable of a drawing jig.</summary>
     public unsafe struct ZcEdJigVtbl
     {
-        public delegate*<void*, ZcEdJig.DragStatus> sampler;
-        public delegate*<void*, int> update;
-        public delegate*<void*, ZcDbEntity*> entity;
-        public delegate*<void*, ZcDbEntity*> drawable;
+        private void* m_sampler;
+        public delegate*<void*, ZcEdJig.DragStatus> sampler { get => (delegate*<void*, ZcEdJig.DragStatus>)m_sampler; set => m_sampler = value; }
+        private void* m_update;
+        public delegate*<void*, int> update { get => (delegate*<void*, int>)m_update; set => m_update = value; }
+        private void* m_entity;
+        public delegate*<void*, ZcDbEntity*> entity { get => (delegate*<void*, ZcDbEntity*>)m_entity; set => m_entity = value; }
+        private void* m_drawable;
+        public delegate*<void*, ZcDbEntity*> drawable { get => (delegate*<void*, ZcDbEntity*>)m_drawable; set => m_drawable = value; }
     }
 
     /// <summary>A drawable's entry points.</summary>
     public unsafe struct ZcGiDrawableVtbl
     {
-        public delegate*<void*, ZcGiWorldDraw*, int> worldDraw;
-        public delegate*<void*, ZcGiViewportDraw*, void> viewportDraw;
+        private void* m_worldDraw;
+        public delegate*<void*, ZcGiWorldDraw*, int> worldDraw { get => (delegate*<void*, ZcGiWorldDraw*, int>)m_worldDraw; set => m_worldDraw = value; }
+        private void* m_viewportDraw;
+        public delegate*<void*, ZcGiViewportDraw*, void> viewportDraw { get => (delegate*<void*, ZcGiViewportDraw*, void>)m_viewportDraw; set => m_viewportDraw = value; }
     }
 
     /// <summary>The draw context a drawable is drawn into; the stand-in shows nothing.</summary>
@@ -32,9 +38,6 @@ namespace ZaldeLix.Host
     {
         public HostWorldDraw() : base(IntPtr.Zero, true) { SetUnmanagedObject(NativeBlock.Alloc(this)); }
     }
-
-    [UnmanagedFunctionPointer(CallingConvention.Cdecl)]
-    public unsafe delegate int DragSampler(Point3d* point, Matrix3d* transform);
 
     public static unsafe partial class Native
     {
@@ -66,7 +69,7 @@ namespace ZaldeLix.Host
         public static int zcedDragGen(long* ss, char* prompt, int cursor, IntPtr sampler, double* result)
         {
             TakeInitGet(out int flags, out Keywords keywords);
-            DragSampler callback = Marshal.GetDelegateForFunctionPointer<DragSampler>(sampler);
+            var callback = (delegate* unmanaged[Cdecl]<Point3d*, Matrix3d*, int>)sampler;
             Matrix3d* xform = (Matrix3d*)Allocate((ulong)sizeof(Matrix3d));
             Point3d* at = (Point3d*)Allocate((ulong)sizeof(Point3d));
             *xform = Matrix3d.Identity;

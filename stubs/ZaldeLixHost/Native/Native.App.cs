@@ -167,9 +167,14 @@ namespace ZaldeLix.Host
             return h;
         }
 
+        /// <summary>The active form; with no window manager to report one (Xvfb), the form that has the focus.</summary>
         public static HWND__* GetActiveWindow()
         {
             Form f = Form.ActiveForm;
+            if (f == null)
+                foreach (Form open in Application.OpenForms)
+                    if (open.ContainsFocus)
+                        f = open;
             return f == null ? null : (HWND__*)f.Handle;
         }
 
