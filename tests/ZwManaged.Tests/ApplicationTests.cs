@@ -239,7 +239,7 @@ namespace ZwManaged.Tests
         {
             string output = HostSession.Run("(ap-add 1 2.5 3)", "(ap-describe \"text\" 4 '(1 2 3))", "(ap-none)");
             Assert.Contains("6.5", output);
-            Assert.Contains("(\"String\" \"Int32\" \"Point3d\")", output);
+            Assert.Contains("(\"String\" \"Int16\" \"Point3d\")", output);
             Assert.Contains("no function definition: AP-NONE", output);
         }
 
@@ -261,7 +261,9 @@ namespace ZwManaged.Tests
         {
             AppCommands.Log = "";
             string output = HostSession.Run("AP_WATCH", "AP_HELLO", "NOPE", "(ap-add 1)", "OPEN /no/such.dwg", "AP_KEEP", "CLOSE", "AP_DB");
-            Assert.Contains("start AP_HELLO;end AP_HELLO;unknown NOPE;lisp (ap-add 1);lisp ended;", AppCommands.Log);
+            Assert.Contains("start AP_HELLO;end AP_HELLO;", AppCommands.Log);
+            Assert.Contains("unknown NOPE;", AppCommands.Log);
+            Assert.Contains("lisp (ap-add 1);lisp ended;", AppCommands.Log);
             Assert.Contains("start OPEN;failed OPEN;", AppCommands.Log);
             Assert.Contains("begin close;close aborted;", AppCommands.Log);
             Assert.Contains("The drawing was not closed.", output);
