@@ -65,21 +65,46 @@ public unsafe struct ZcEdJig
     private IntPtr vtbl;
     public enum DragStatus { Modeless = -17, NoChange = -6, Cancel = -4, Other = -3, Null = -5, Normal = 0, KW1 = 1, KW2 = 2, KW3 = 3, KW4 = 4, KW5 = 5, KW6 = 6, KW7 = 7, KW8 = 8, KW9 = 9 }
 }
-public unsafe struct ZcEdInputPoint_Zrx { private IntPtr state; }
+/// <summary>
+/// An input point as the host hands it to point monitors and filters. The managed API reads the
+/// first fields at fixed offsets: draw context 0, computed flag 8, history bits 12, osnap mask 36,
+/// osnap overrides 44, tooltip text 84.
+/// </summary>
+[StructLayout(LayoutKind.Explicit, Size = 144)]
+public unsafe struct ZcEdInputPoint_Zrx
+{
+    [FieldOffset(0)] public IntPtr drawContext;
+    [FieldOffset(8)] public byte pointComputed;
+    [FieldOffset(12)] public int history;
+    [FieldOffset(36)] public int osnapMask;
+    [FieldOffset(44)] public int osnapOverrides;
+    [FieldOffset(48)] public ZcGePoint3d computedPoint;
+    [FieldOffset(84)] public char* toolTipText;
+    [FieldOffset(96)] public ZcGePoint3d rawPoint;
+    [FieldOffset(120)] public ZcGePoint3d lastPoint;
+}
 public unsafe struct ZcEdInputPointMonitor { private IntPtr vtbl; }
 public unsafe struct ZcEdInputPointMonitorResult_Zrx { private IntPtr state; }
-public unsafe struct ZcEdInputPointFilterResult { private IntPtr state; }
+/// <summary>What a point filter hands back: a new point, whether to ask again, a glyph and a tooltip.</summary>
+public unsafe struct ZcEdInputPointFilterResult
+{
+    public ZcGePoint3d newPoint;
+    public int newPointSet;
+    public int displayObjectSnapGlyph;
+    public int retry;
+    public char* toolTipText;
+}
 public unsafe struct ZcEdSelectionSetService { private IntPtr state; }
 public unsafe struct ZcMgJig { private IntPtr vtbl; }
 public unsafe struct ZcMgJigEntity { private IntPtr vtbl; }
 public unsafe struct ZcMgEntityJig { private IntPtr vtbl; }
 public unsafe struct ZcMgDrawJig { private IntPtr vtbl; }
 public unsafe struct ZcApStatusBar { private IntPtr state; }
-public unsafe struct ZcStatusBarItem { private IntPtr state; }
-public unsafe struct ZcPane { private IntPtr state; }
-public unsafe struct ZcTrayItem { private IntPtr state; }
+public unsafe struct ZcStatusBarItem { public void* vtbl; internal IntPtr state; }
+public unsafe struct ZcPane { public void* vtbl; internal IntPtr state; }
+public unsafe struct ZcTrayItem { public void* vtbl; internal IntPtr state; }
 public unsafe struct CZdUiTabExtensionManager { private IntPtr state; }
-public unsafe struct CZdUiPalette { private IntPtr vtbl; public HWND__* m_hWnd; }
+public unsafe struct CZdUiPalette { public void* vtbl; public HWND__* m_hWnd; internal IntPtr state; }
 public unsafe struct ZcString { private IntPtr state; }
 public unsafe struct ZcGsView { private IntPtr state; }
 public unsafe struct ZcGsManager { private IntPtr state; }
@@ -94,7 +119,7 @@ public unsafe struct ZcPlDSDEntry
 }
 public unsafe struct ZcPlPlotEngine { private IntPtr vtbl; }
 public unsafe struct ZcPlPlotInfo { private IntPtr state; }
-public unsafe struct ZcPlPlotPageInfo { private IntPtr state; }
+public unsafe struct ZcPlPlotPageInfo { public int entityCount, rasterCount, oleObjectCount, gradientCount, shadedViewportType; }
 public unsafe struct ZcPlPlotConfig { private IntPtr state; }
 public unsafe struct ZcPlPlotLogger { private IntPtr vtbl; }
 public unsafe struct ZcPlPlotProgressDialog { private IntPtr vtbl; }
@@ -112,12 +137,12 @@ public unsafe struct ZcPlPlotReactor
 public unsafe struct ZCPL_PREVIEWENDPLOT { public int nStatus; }
 public unsafe struct ZcPublishReactor { private IntPtr vtbl; }
 public unsafe struct ZcPublishUIReactor { private IntPtr vtbl; }
-public unsafe struct ZcPublishReactorInfo { private IntPtr state; }
-public unsafe struct ZcPublishUIReactorInfo { private IntPtr state; }
-public unsafe struct ZcPublishBeginJobInfo { private IntPtr state; }
-public unsafe struct ZcPublishBeforeJobInfo { private IntPtr state; }
-public unsafe struct ZcPublishAggregationInfo { private IntPtr state; }
-public unsafe struct ZcPublishSheetInfo { private IntPtr state; }
+public unsafe struct ZcPublishReactorInfo { public char* dwfFileName; public char* dwfPassword; public char* tempDwfFileName; public bool isMultiSheetDwf; }
+public unsafe struct ZcPublishUIReactorInfo { public ZcPlDSDData* dsdData; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishBeginJobInfo { public ZcPlDSDData* dsdData; public ZcPlPlotLogger* plotLogger; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishBeforeJobInfo { public ZcPlDSDData* dsdData; public bool jobWillPublishInBackground; }
+public unsafe struct ZcPublishAggregationInfo { public ZcPlPlotLogger* plotLogger; public char* dwfFileName; public char* dwfPassword; }
+public unsafe struct ZcPublishSheetInfo { public ZcPlDSDEntry* dsdEntry; public ZcPlPlotLogger* plotLogger; public char* uniqueId; }
 public unsafe struct ZcDMMReactor { private IntPtr vtbl; }
 public unsafe struct ZcDMMNode { private IntPtr state; }
 public unsafe struct ZcDMMWideString { private IntPtr state; }
@@ -125,8 +150,8 @@ public unsafe struct ZcDMMXMLAttribute { private IntPtr state; }
 public unsafe struct ZcDMMResourceInfo { private IntPtr state; }
 public unsafe struct ZcDMMEPlotProperty { private IntPtr state; }
 public unsafe struct ZcDMMEPlotProperties { private IntPtr state; }
-public unsafe struct ZcDMMSheetReactorInfo { private IntPtr state; }
-public unsafe struct ZcDMMEntityReactorInfo { private IntPtr state; }
+public unsafe struct ZcDMMSheetReactorInfo { public ZcDbDatabase* database; public ZcPlPlotLogger* plotLogger; public ZcDbObjectId plotLayoutId; public int plotRotation, plotPaperUnit; public ZcPlPlotReactor.PlotType plotType; }
+public unsafe struct ZcDMMEntityReactorInfo { public ZcDbEntity* entity; public ZcPlPlotLogger* plotLogger; public char* uniqueEntityId; public ZcDbObjectId effectiveBlockLayerId; public bool isCancelled; }
 public unsafe struct ZcMg3dDwfNavigationTreeNode { private IntPtr state; }
 public unsafe struct Zc3dDwfNavTreeNode { private IntPtr state; }
 public unsafe struct ZcNameValuePair { private IntPtr name; private IntPtr value; }
