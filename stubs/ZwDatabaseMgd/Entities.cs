@@ -50,6 +50,32 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
 
         public abstract Point3d GetPointAtParameter(double value);
 
+        /// <summary>The length along the curve from its start to the parameter.</summary>
+        public abstract double GetDistanceAtParameter(double value);
+
+        /// <summary>The parameter at a length along the curve from its start.</summary>
+        public abstract double GetParameterAtDistance(double dist);
+
+        /// <summary>The curve as a new spline; a curve that has no spline form throws.</summary>
+        public Spline Spline => SplineForm();
+
+        protected virtual Spline SplineForm() => throw new Runtime.Exception(Runtime.ErrorStatus.NotApplicable, "no spline form");
+
+        /// <summary>Throws unless the parameter lies on the curve.</summary>
+        internal void CheckParameter(double value)
+        {
+            if (value < StartParam - 1e-9 || value > EndParam + 1e-9)
+                throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput);
+        }
+
+        /// <summary>Throws unless the length lies on the curve.</summary>
+        internal double CheckDistance(double dist, double length)
+        {
+            if (dist < -1e-9 || dist > length + 1e-9)
+                throw new Runtime.Exception(Runtime.ErrorStatus.InvalidInput);
+            return Math.Max(0, Math.Min(length, dist));
+        }
+
         /// <summary>The point of the curve nearest to the given one (the curve is not extended).</summary>
         public abstract Point3d GetClosestPointTo(Point3d givenPoint, bool extend);
 
@@ -89,6 +115,15 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
         }
 
         public override Point3d GetClosestPointTo(Point3d givenPoint, bool extend) => ClosestOnSegment(m_start, m_end, givenPoint);
+
+        /// <summary>A line's parameter is the length from its start.</summary>
+        public override double GetDistanceAtParameter(double value)
+        {
+            CheckParameter(value);
+            return value;
+        }
+
+        public override double GetParameterAtDistance(double dist) => CheckDistance(dist, Length);
 
         public override Extents3d? Bounds
         {
@@ -143,6 +178,15 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
             Vector3d d = new Vector3d(givenPoint.X - Center.X, givenPoint.Y - Center.Y, 0);
             return d.Length == 0 ? GetPointAtParameter(0) : Center + d * (Radius / d.Length);
         }
+
+        /// <summary>A circle's parameter is the angle from its X axis.</summary>
+        public override double GetDistanceAtParameter(double value)
+        {
+            CheckParameter(value);
+            return Radius * value;
+        }
+
+        public override double GetParameterAtDistance(double dist) => CheckDistance(dist, 2 * Math.PI * Radius) / Radius;
 
         public override Extents3d? Bounds =>
             new Extents3d(new Point3d(Center.X - Radius, Center.Y - Radius, Center.Z), new Point3d(Center.X + Radius, Center.Y + Radius, Center.Z));
@@ -251,6 +295,66 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
 
         private int Segments => m_vertices.Count < 2 ? 0 : (m_closed ? m_vertices.Count : m_vertices.Count - 1);
 
+        private double SegmentLength(int segment)
+        {
+            Point2d a = m_vertices[segment].Point, b = m_vertices[(segment + 1) % m_vertices.Count].Point;
+            if (m_vertices[segment].Bulge == 0 || a.GetDistanceTo(b) == 0)
+                return a.GetDistanceTo(b);
+            Arc(segment, out Point2d c, out double r, out double start, out double sweep);
+            return r * Math.Abs(sweep);
+        }
+
+        /// <summary>Parameter i + t is the point t of the way along segment i (by angle on an arc, so by length).</summary>
+        public override double GetDistanceAtParameter(double value)
+        {
+            CheckParameter(value);
+            double dist = 0;
+            for (int i = 0; i < Segments && i < value; i++)
+                dist += SegmentLength(i) * Math.Min(1, value - i);
+            return dist;
+        }
+
+        public override double GetParameterAtDistance(double dist)
+        {
+            double left = CheckDistance(dist, Enumerable.Range(0, Segments).Sum(SegmentLength));
+            for (int i = 0; i < Segments; i++)
+            {
+                double len = SegmentLength(i);
+                if (left <= len)
+                    return i + (len == 0 ? 0 : left / len);
+                left -= len;
+            }
+            return EndParam;
+        }
+
+        /// <summary>A polyline of straight segments is a spline of degree 1 through its vertices.</summary>
+        protected override Spline SplineForm()
+        {
+            if (Enumerable.Range(0, Segments).Any(i => m_vertices[i].Bulge != 0))
+                return base.SplineForm();
+            IEnumerable<Point3d> points = m_vertices.Select(v => To3d(v.Point));
+            return new Spline(m_closed && m_vertices.Count > 0 ? points.Concat(new[] { GetPoint3dAt(0) }) : points);
+        }
+
+        /// <summary>Each segment as a new line, or a new arc (counter-clockwise) where it bulges.</summary>
+        public override void Explode(DBObjectCollection entitySet)
+        {
+            for (int i = 0; i < Segments; i++)
+            {
+                Point3d a = GetPoint3dAt(i), b = GetPoint3dAt((i + 1) % m_vertices.Count);
+                Curve piece;
+                if (m_vertices[i].Bulge == 0 || a.DistanceTo(b) == 0)
+                    piece = new Line(a, b);
+                else
+                {
+                    Arc(i, out Point2d c, out double r, out double start, out double sweep);
+                    piece = sweep > 0 ? new Arc(To3d(c), r, start, start + sweep) : new Arc(To3d(c), r, start + sweep, start);
+                }
+                piece.Layer = Layer;
+                entitySet.Add(piece);
+            }
+        }
+
         /// <summary>Whether an angle lies within the sweep that starts at start (either direction).</summary>
         private static bool OnSweep(double angle, double start, double sweep)
         {
@@ -354,6 +458,183 @@ namespace EvnoTec.ZaldeLix.DatabaseServices
                 pl.AddVertexAt(pl.NumberOfVertices, new Point2d(EntityFileTypes.Number(v[0]), EntityFileTypes.Number(v[1])), EntityFileTypes.Number(v[2]), 0, 0);
             }
             return pl;
+        }
+    }
+
+    /// <summary>A counter-clockwise arc in the XY plane; its parameter is the angle from the X axis.</summary>
+    public sealed class Arc : Curve
+    {
+        public Arc() { }
+
+        public Arc(Point3d center, double radius, double startAngle, double endAngle)
+        {
+            Center = center;
+            Radius = radius;
+            StartAngle = startAngle;
+            EndAngle = endAngle;
+        }
+
+        public Point3d Center { get; set; }
+        public double Radius { get; set; }
+        public double StartAngle { get; set; }
+        /// <summary>The end angle, taken above the start angle.</summary>
+        public double EndAngle { get; set; }
+        public override double StartParam => StartAngle;
+        public override double EndParam => StartAngle + Sweep;
+
+        private double Sweep
+        {
+            get
+            {
+                double sweep = (EndAngle - StartAngle) % (2 * Math.PI);
+                return sweep <= 0 ? sweep + 2 * Math.PI : sweep;
+            }
+        }
+
+        public override Point3d GetPointAtParameter(double value) =>
+            new Point3d(Center.X + Radius * Math.Cos(value), Center.Y + Radius * Math.Sin(value), Center.Z);
+
+        public override Point3d GetClosestPointTo(Point3d givenPoint, bool extend)
+        {
+            double ang = Math.Atan2(givenPoint.Y - Center.Y, givenPoint.X - Center.X);
+            double d = (ang - StartAngle) % (2 * Math.PI);
+            if (d < 0)
+                d += 2 * Math.PI;
+            if (d <= Sweep)
+                return GetPointAtParameter(StartAngle + d);
+            return givenPoint.DistanceTo(StartPoint) < givenPoint.DistanceTo(EndPoint) ? StartPoint : EndPoint;
+        }
+
+        public override double GetDistanceAtParameter(double value)
+        {
+            CheckParameter(value);
+            return Radius * (value - StartParam);
+        }
+
+        public override double GetParameterAtDistance(double dist) => StartParam + CheckDistance(dist, Radius * Sweep) / Radius;
+
+        public override Extents3d? Bounds
+        {
+            get
+            {
+                Extents3d e = new Extents3d(StartPoint, StartPoint);
+                e.AddPoint(EndPoint);
+                // The points where the arc crosses the axes through its center widen the box.
+                for (int k = 1; k <= 4; k++)
+                {
+                    double ang = StartAngle + ((k * Math.PI / 2 - StartAngle) % (2 * Math.PI) + 2 * Math.PI) % (2 * Math.PI);
+                    if (ang - StartAngle <= Sweep)
+                        e.AddPoint(GetPointAtParameter(ang));
+                }
+                return e;
+            }
+        }
+
+        public override void TransformBy(Matrix3d transform)
+        {
+            bool mirrored = Vector3d.XAxis.TransformBy(transform).CrossProduct(Vector3d.YAxis.TransformBy(transform)).Z < 0;
+            Point3d start = StartPoint.TransformBy(transform), end = EndPoint.TransformBy(transform);
+            Center = Center.TransformBy(transform);
+            Radius = Center.DistanceTo(start);
+            double a = Math.Atan2(start.Y - Center.Y, start.X - Center.X), b = Math.Atan2(end.Y - Center.Y, end.X - Center.X);
+            // A mirror turns the arc clockwise, so its ends trade places.
+            StartAngle = mirrored ? b : a;
+            EndAngle = mirrored ? a : b;
+        }
+
+        protected override void CopyStateFrom(DBObject snapshot)
+        {
+            base.CopyStateFrom(snapshot);
+            Arc s = (Arc)snapshot;
+            Center = s.Center;
+            Radius = s.Radius;
+            StartAngle = s.StartAngle;
+            EndAngle = s.EndAngle;
+        }
+    }
+
+    /// <summary>A spline of degree 1 through its control points: the spline form of straight curves.</summary>
+    public sealed class Spline : Curve
+    {
+        private List<Point3d> m_points;
+
+        internal Spline(IEnumerable<Point3d> controlPoints) { m_points = controlPoints.ToList(); }
+
+        public override double StartParam => 0;
+        public override double EndParam => Math.Max(0, m_points.Count - 1);
+        protected override Spline SplineForm() => (Spline)Clone();
+
+        public override Point3d GetPointAtParameter(double value)
+        {
+            CheckParameter(value);
+            int i = Math.Max(0, Math.Min((int)Math.Floor(value), m_points.Count - 2));
+            return m_points.Count == 1 ? m_points[0] : m_points[i] + m_points[i].GetVectorTo(m_points[i + 1]) * (value - i);
+        }
+
+        public override Point3d GetClosestPointTo(Point3d givenPoint, bool extend)
+        {
+            Point3d best = m_points[0];
+            for (int i = 0; i + 1 < m_points.Count; i++)
+            {
+                Point3d q = ClosestOnSegment(m_points[i], m_points[i + 1], givenPoint);
+                if (q.DistanceTo(givenPoint) < best.DistanceTo(givenPoint))
+                    best = q;
+            }
+            return best;
+        }
+
+        public override double GetDistanceAtParameter(double value)
+        {
+            CheckParameter(value);
+            double dist = 0;
+            for (int i = 0; i + 1 < m_points.Count && i < value; i++)
+                dist += m_points[i].DistanceTo(m_points[i + 1]) * Math.Min(1, value - i);
+            return dist;
+        }
+
+        public override double GetParameterAtDistance(double dist)
+        {
+            double left = CheckDistance(dist, Enumerable.Range(0, m_points.Count - 1).Sum(i => m_points[i].DistanceTo(m_points[i + 1])));
+            for (int i = 0; i + 1 < m_points.Count; i++)
+            {
+                double len = m_points[i].DistanceTo(m_points[i + 1]);
+                if (left <= len)
+                    return i + (len == 0 ? 0 : left / len);
+                left -= len;
+            }
+            return EndParam;
+        }
+
+        public override Extents3d? Bounds
+        {
+            get
+            {
+                if (m_points.Count == 0)
+                    return null;
+                Extents3d e = new Extents3d(m_points[0], m_points[0]);
+                foreach (Point3d p in m_points)
+                    e.AddPoint(p);
+                return e;
+            }
+        }
+
+        public override void TransformBy(Matrix3d transform) { m_points = m_points.Select(p => p.TransformBy(transform)).ToList(); }
+
+        /// <summary>The spline as a new polyline through its control points, at the first one's elevation.</summary>
+        public Curve ToPolyline()
+        {
+            Polyline pl = new Polyline(m_points.Count) { Elevation = m_points.Count > 0 ? m_points[0].Z : 0 };
+            foreach (Point3d p in m_points)
+                pl.AddVertexAt(pl.NumberOfVertices, new Point2d(p.X, p.Y), 0, 0, 0);
+            return pl;
+        }
+
+        protected override void CopyFrom(DBObject source) { m_points = new List<Point3d>(((Spline)source).m_points); }
+
+        protected override void CopyStateFrom(DBObject snapshot)
+        {
+            base.CopyStateFrom(snapshot);
+            m_points = new List<Point3d>(((Spline)snapshot).m_points);
         }
     }
 }

@@ -1,8 +1,11 @@
 Imports System.IO
 Imports System.Text
+Imports System.Text.RegularExpressions
 Imports System.Xml.Linq
 Imports System.Xml.XPath
 Imports EvnoTec.ZaldeLix.ApplicationServices
+Imports EvnoTec.ZaldeLix.DatabaseServices
+Imports EvnoTec.ZaldeLix.Geometry
 Imports EvnoTec.ZaldeLix.Runtime
 Imports Xunit
 
@@ -43,5 +46,45 @@ Public Class ExpressTests
         Dim text As String = Session.Run(Nothing, "GETUCSTRANSFORM", dwg, "GETUCSTRANSFORM", dwg & ".none")
         Assert.Contains("Transform: ((1,0,0,5),(0,1,0,7),(0,0,1,0),(0,0,0,1))", text)
         Assert.Contains("Transform: ((1,0,0,0),(0,1,0,0),(0,0,1,0),(0,0,0,1))", text)
+    End Sub
+    ''' <summary>The value of a variable in a saved drawing file.</summary>
+    Private Shared Function SavedVar(ByVal file As String, ByVal name As String) As Point3d
+        Return DrawingFile.ParsePoint(System.IO.File.ReadAllLines(file).First(Function(l) l.StartsWith("VAR " & name & " ")).Split(" "c)(2))
+    End Function
+
+    <Fact>
+    Public Sub ArrayObjectAddsTheCopiesOfEachColumnAndRowToTheCurrentSpace()
+        Dim dwg As String = Session.Drawing("a.dwg", "ENTITY LINE 0 0,0,0 2,0,0")
+        Dim text As String = Session.Run(dwg, "ARRAYOBJECT", "1,0", "0", "10", "5", "1", "1", "LIST")
+        ' Columns 0 and 1 along 0 degrees, then rows 0 and 1 of each at 90 degrees.
+        Assert.Contains("6 copies added.", text)
+        Assert.Equal(7, Regex.Matches(text, "\nLINE ").Count)
+        Assert.Contains("LINE 10,5,0 12,5,0", text)
+    End Sub
+
+    <Fact>
+    Public Sub BoundaryObjectTracesTheOutlineMeasuresItInTheTurnedUcsThenSetsWorld()
+        Dim dwg As String = Session.Drawing("b.dwg", "VAR UCSXDIR 0,1,0", "VAR UCSYDIR -1,0,0",
+                                            "ENTITY LWPOLYLINE 0 closed 0 0,0,0 10,0,0 10,10,0 0,10,0")
+        Dim saved As String = dwg & ".out"
+        Dim text As String = Session.Run(dwg, "BOUNDARYOBJECT", "30", "100,100", "5,5", "BOUNDARYOBJECT", "0", "", "SAVEAS " & saved)
+        Assert.Contains("Valid hatch boundary not found.", text)
+        ' The outline's box, turned 30 degrees past the drawing's own UCS at 90 degrees.
+        Dim m As Match = Regex.Match(text, "Boundary \(\d+\), extents \((.+?),(.+?),0\) \((.+?),(.+?),0\)")
+        Dim v As Double() = Enumerable.Range(1, 4).Select(Function(i) Double.Parse(m.Groups(i).Value, Globalization.CultureInfo.InvariantCulture)).ToArray()
+        Assert.Equal({-5, -13.66, 8.66, 0}, v.Select(Function(x) Math.Round(x, 2)).ToArray())
+        Assert.Equal(1, Regex.Matches(text, "Boundary \(").Count)
+        Assert.Equal(2, System.IO.File.ReadAllLines(saved).Count(Function(l) l.StartsWith("ENTITY LWPOLYLINE 0 closed 0 0,0,0 10,0,0")))
+        Assert.True(SavedVar(saved, "UCSXDIR") = New Point3d(1, 0, 0))
+    End Sub
+
+    <Fact>
+    Public Sub RotateUcsTurnsBothAxesOfATurnedUcsAndKeepsItsOrigin()
+        Dim dwg As String = Session.Drawing("r.dwg", "VAR UCSORG 5,5,0", "VAR UCSXDIR 0,1,0", "VAR UCSYDIR -1,0,0")
+        Dim saved As String = dwg & ".out"
+        Session.Run(dwg, "ROTATEUCS", "90", "SAVEAS " & saved)
+        Assert.True(SavedVar(saved, "UCSXDIR") = New Point3d(-1, 0, 0))
+        Assert.True(SavedVar(saved, "UCSYDIR") = New Point3d(0, -1, 0))
+        Assert.True(SavedVar(saved, "UCSORG") = New Point3d(5, 5, 0))
     End Sub
 End Class
