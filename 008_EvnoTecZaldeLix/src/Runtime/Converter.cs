@@ -127,17 +127,18 @@ namespace EvnoTec.ZaldeLix.Runtime {
             return a < 0 ? a + 2 * Math.PI : a;
         }
 
-        private static double FromRaw(double raw) {
+        private static double AngBase() {
             object b = EvnoTec.ZaldeLix.ApplicationServices.Application.GetSystemVariable("ANGBASE");
-            double angBase = b == null ? 0 : Convert.ToDouble(b, CultureInfo.InvariantCulture);
-            double a = raw - angBase;
+            return b == null ? 0 : Convert.ToDouble(b, CultureInfo.InvariantCulture);
+        }
+
+        private static double FromRaw(double raw) {
+            double a = raw - AngBase();
             return Normalize(Variable("ANGDIR", 0) == 1 ? -a : a);
         }
 
         private static double ToRaw(double angle) {
-            object b = EvnoTec.ZaldeLix.ApplicationServices.Application.GetSystemVariable("ANGBASE");
-            double angBase = b == null ? 0 : Convert.ToDouble(b, CultureInfo.InvariantCulture);
-            return Normalize(angBase + (Variable("ANGDIR", 0) == 1 ? -angle : angle));
+            return Normalize(AngBase() + (Variable("ANGDIR", 0) == 1 ? -angle : angle));
         }
 
         private static string FormatAngle(double radians, AngularUnitFormat format, int precision) {
