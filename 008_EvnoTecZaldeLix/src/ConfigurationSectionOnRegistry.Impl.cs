@@ -100,7 +100,9 @@ internal sealed partial class ConfigurationSectionOnRegistry
                 value = BitConverter.ToInt32(data, 0);
             else
                 value = new BinaryFormatter().Deserialize(new MemoryStream(data, 0, size));
-            if (defaultValue != null && !(defaultValue.GetType().IsInstanceOfType(value)) && value is IConvertible)
+            if (defaultValue is Enum && value is int)
+                value = Enum.ToObject(defaultValue.GetType(), value);
+            else if (defaultValue != null && !(defaultValue.GetType().IsInstanceOfType(value)) && value is IConvertible)
                 value = Convert.ChangeType(value, defaultValue.GetType(), System.Globalization.CultureInfo.InvariantCulture);
             return value;
         }

@@ -58,6 +58,7 @@ internal partial class Module1
     internal static unsafe void zcapDocumentActivate(ZcApDocument* doc) => Host.zcapDocumentActivate(doc);
     internal static unsafe bool zcapDocumentClose(ZcApDocument* doc, bool discard, char* fileName) => Host.zcapDocumentClose(doc, discard, fileName);
     internal static unsafe ZcApDocument* zcapDocumentOpen(char* fileName) => Host.zcapDocumentOpen(fileName);
+    internal static unsafe ZcApDocument* zcapDocumentNew(char* templateName) => Host.zcapDocumentNew(templateName);
     internal static unsafe ZcApDocumentIterator* zcapDocumentIteratorCreate() => Host.zcapDocumentIteratorCreate();
     internal static unsafe bool zcapDocumentIteratorDone(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorDone(it);
     internal static unsafe void zcapDocumentIteratorStep(ZcApDocumentIterator* it) => Host.zcapDocumentIteratorStep(it);

@@ -54,9 +54,17 @@ namespace ZaldeLix.Host
                 DocManager.Open(null);
             }
             string line;
+            Native.QuitRequested = false;
             while (true)
             {
                 Native.Idle();
+                // The main window was closed (Application.Quit): the program quits as a typed QUIT does.
+                if (Native.QuitRequested)
+                {
+                    Native.QuitRequested = false;
+                    if (Quit())
+                        break;
+                }
                 if ((line = CommandLine.Prompt(Environment.NewLine + "Command: ")) == null)
                     break;
                 if (line.Length > 0 && !Execute(line))
@@ -173,7 +181,11 @@ namespace ZaldeLix.Host
             {
                 string path = args.Length > 0 ? string.Join(" ", args) : CommandLine.Prompt("File name: ");
                 if (!string.IsNullOrEmpty(path) && DocManager.Current != null)
+                {
+                    // A drawing saved under a new name becomes that drawing.
                     DocManager.Current.Database.SaveAs(path, DwgVersion.Current);
+                    DocManager.Current.SetName(DocManager.Current.Database.Filename);
+                }
             };
             table["DOCUMENTS"] = args =>
             {

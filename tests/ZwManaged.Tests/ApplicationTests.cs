@@ -80,6 +80,12 @@ namespace ZwManaged.Tests
             doc.CloseAborted += (s, e) => Log += "close aborted;";
         }
 
+        [CommandMethod("AP_FROM_CURRENT", CommandFlags.Session)]
+        public static void FromCurrent() => Say("new " + Path.GetFileName(Application.DocumentManager.Add(Application.DocumentManager.MdiActiveDocument.Name).Name));
+
+        [CommandMethod("AP_QUIT")]
+        public static void Quit() => Application.Quit();
+
         [CommandMethod("AP_KEEP")]
         public static void Keep() => Application.DocumentManager.MdiActiveDocument.UserData["keep"] = true;
 
@@ -152,10 +158,11 @@ namespace ZwManaged.Tests
             sub.WriteProperty("Name", "value");
             sub.WriteProperty("Size", 42);
             sub.WriteProperty("Bounds", new Rectangle(1, 2, 3, 4));
+            sub.WriteProperty("Style", FormBorderStyle.Fixed3D);
             sub.Close();
             IConfigurationSection again = profile.OpenSubsection("ApTest");
             Say("read " + again.ReadProperty("Name", "") + " " + again.ReadProperty("Size", 0) + " " + again.ReadProperty("Bounds", Rectangle.Empty)
-                + " " + again.ReadProperty("Missing", "default") + " " + again.Contains("Size"));
+                + " " + again.ReadProperty("Missing", "default") + " " + again.Contains("Size") + " " + again.ReadProperty("Style", FormBorderStyle.None));
             again.Delete("Size");
             Say("after delete " + again.Contains("Size"));
             again.Close();
@@ -203,7 +210,8 @@ namespace ZwManaged.Tests
                 + Converter.DistanceToString(15.5, DistanceUnitFormat.Architectural, 2) + " | "
                 + Converter.DistanceToString(15.25, DistanceUnitFormat.Fractional, 3));
             Say("read " + Converter.StringToDistance("1'-3 1/2\"", DistanceUnitFormat.Architectural) + " "
-                + Converter.StringToDistance("3 1/4", DistanceUnitFormat.Fractional) + " " + Converter.StringToDistance("-2.5", DistanceUnitFormat.Current));
+                + Converter.StringToDistance("3 1/4", DistanceUnitFormat.Fractional) + " " + Converter.StringToDistance("-2.5", DistanceUnitFormat.Current) + " "
+                + Converter.StringToDistance(Converter.DistanceToString(-0.0123, DistanceUnitFormat.Scientific, 4), DistanceUnitFormat.Scientific));
         }
     }
 
@@ -247,13 +255,14 @@ namespace ZwManaged.Tests
         public void DocumentManagerFollowsTheOpenDrawings()
         {
             string file = Path.Combine(Path.GetTempPath(), "ap_docs.dwg");
-            File.WriteAllLines(file, new[] { "ZALDELIX-DRAWING 1" });
+            File.WriteAllLines(file, new[] { "ZALDELIX-DRAWING 1", "ENTITY LINE 0 1,0,0 1,1,0" });
             AppCommands.Log = "";
-            string output = HostSession.Run("AP_WATCH", "OPEN " + file, "AP_DOCS", "SWITCH ap_docs.dwg", "CLOSE", "AP_DOCS");
+            string output = HostSession.Run("AP_WATCH", "OPEN " + file, "AP_DOCS", "SWITCH ap_docs.dwg", "CLOSE", "AP_DOCS", "OPEN " + file, "AP_FROM_CURRENT", "LIST");
             Assert.Contains("created ap_docs.dwg;activated ap_docs.dwg;", AppCommands.Log);
             Assert.Contains("destroying ap_docs.dwg;destroyed ap_docs.dwg;", AppCommands.Log);
             Assert.Matches(@"count 2: Drawing\d+\.dwg;ap_docs\.dwg;", output);
             Assert.Matches(@"count 1: Drawing\d+\.dwg;", output);
+            Assert.Matches(@"new Drawing\d+\.dwg\s+[\s\S]*LINE 1,0,0 1,1,0", output.Substring(output.LastIndexOf("new Drawing")));
         }
 
         [Fact]
@@ -302,19 +311,25 @@ namespace ZwManaged.Tests
         public void ApplicationEventsFollowQuitIdleAndTheOptionsDialog()
         {
             AppCommands.Log = "";
-            string output = HostSession.Run("AP_APPEVENTS", "OPTIONS", "OK", "AP_WATCH", "AP_KEEP", "QUIT");
+            string output = HostSession.Run("AP_APPEVENTS", "OPTIONS", "OK", "AP_WATCH", "AP_KEEP", "AP_QUIT", "AP_HELLO");
             Assert.Contains("Options tabs: Files, Plug-in", output);
             Assert.Contains("tab ok;", AppCommands.Log);
             Assert.Contains("idle;", AppCommands.Log);
             Assert.Contains("begin quit;begin close;close aborted;quit aborted;", AppCommands.Log);
             Assert.Contains("Quit cancelled.", output);
+            Assert.Contains("Hello from a plug-in", output);
+            AppCommands.Log = "";
+            output = HostSession.Run("AP_APPEVENTS", "AP_QUIT", "AP_HELLO");
+            Assert.Contains("begin quit;", AppCommands.Log);
+            Assert.Contains("quit will start;", AppCommands.Log);
+            Assert.DoesNotContain("Hello from a plug-in", output);
         }
 
         [Fact]
         public void ConfigurationSectionsKeepPropertiesAndSubsections()
         {
             string output = HostSession.Run("AP_CONFIG");
-            Assert.Contains("read value 42 {X=1,Y=2,Width=3,Height=4} default True", output);
+            Assert.Contains("read value 42 {X=1,Y=2,Width=3,Height=4} default True Fixed3D", output);
             Assert.Contains("after delete False", output);
             Assert.Contains("subsection False", output);
             Assert.Contains("global read-only False", output);
@@ -335,7 +350,7 @@ namespace ZwManaged.Tests
             Assert.Contains("angles 45.50 | 45d30' | 100.0g | 1.000r | N 30d E", output);
             Assert.Contains("parsed 45.5 60 90", output);
             Assert.Contains("distances 15.50 | 1.55E+03 | 1'-3.5\" | 1'-3 1/2\" | 15 1/4", output);
-            Assert.Contains("read 15.5 3.25 -2.5", output);
+            Assert.Contains("read 15.5 3.25 -2.5 -0.0123", output);
         }
 
         private static int Count(string text, string part)

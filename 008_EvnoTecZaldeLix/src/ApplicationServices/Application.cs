@@ -59,7 +59,8 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
 
       /// <summary>
       /// Shows the form modally, owned by the given window or else by the main window; its bounds
-      /// are restored from and saved to its dialog section when asked.
+      /// are restored from and saved to its dialog section when asked. The program's floating windows
+      /// are hidden while it is open.
       /// </summary>
       public static unsafe DialogResult ShowModalDialog(IWin32Window owner, Form formToShow, bool persistSizeAndPosition)
       {
@@ -74,7 +75,8 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
          }
          try
          {
-            return formToShow.ShowDialog(owner);
+            using (new FloatingWindowsHookWinForm(formToShow))
+               return formToShow.ShowDialog(owner);
          }
          finally
          {
@@ -105,7 +107,8 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
             formToShow.Closed += new System.EventHandler(OnWpfFormClosedPosition);
          }
          new WindowInteropHelper(formToShow).Owner = (IntPtr)GetSafeOwner((HWND__*)owner);
-         return formToShow.ShowDialog();
+         using (new FloatingWindowsHookWPF(formToShow))
+            return formToShow.ShowDialog();
       }
    }
 }

@@ -45,10 +45,11 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
 
         public IEnumerator GetEnumerator() => new DocumentIterator(Module1.zcapDocumentIteratorCreate());
 
-        /// <summary>Opens a new drawing and makes it current.</summary>
+        /// <summary>Opens a new drawing, with the template's contents when one is named, and makes it current.</summary>
         public Document Add(string templateFileName)
         {
-            return Document.Create(Module1.zcapDocumentOpen(null));
+            fixed (char* template = templateFileName)
+                return Document.Create(Module1.zcapDocumentNew(template));
         }
 
         /// <summary>Opens a drawing file and makes it current.</summary>

@@ -767,9 +767,8 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
       static TabbedDialogEventHandler mCustomizeDialogHandlers;
 
       /// <summary>
-      /// These handler fields are separate from mEDisplayingCustomizeDialog, which
-      /// FireDisplayingCustomizeDialog raises. Subscribers here are reached only through
-      /// raise_DisplayingCustomizeDialog.
+      /// Subscribers are kept in mCustomizeDialogHandlers; FireDisplayingCustomizeDialog
+      /// reaches them through raise_DisplayingCustomizeDialog.
       /// </summary>
       public static event TabbedDialogEventHandler DisplayingCustomizeDialog
       {

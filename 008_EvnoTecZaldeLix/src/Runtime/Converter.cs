@@ -230,10 +230,11 @@ namespace EvnoTec.ZaldeLix.Runtime {
 
         /// <summary>"3", "3.5", "1/2" or "3 1/2" (also "3-1/2").</summary>
         private static double ParseFraction(string text) {
-            text = text.Trim().Replace('-', ' ');
+            text = text.Trim();
             int slash = text.IndexOf('/');
             if (slash < 0)
                 return ParseNumber(text);
+            text = text.Replace('-', ' ');
             string[] parts = text.Substring(0, slash).Trim().Split(new[] { ' ' }, StringSplitOptions.RemoveEmptyEntries);
             double whole = parts.Length > 1 ? ParseNumber(parts[0]) : 0;
             double numerator = ParseNumber(parts[parts.Length - 1]);

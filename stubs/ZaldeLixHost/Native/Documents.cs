@@ -57,8 +57,8 @@ namespace ZaldeLix.Host
         public static IReadOnlyList<HostDocument> Documents => s_documents;
         public static HostDocument Current { get; private set; }
 
-        /// <summary>Opens a drawing file, or a new drawing when the path is null.</summary>
-        public static HostDocument Open(string path)
+        /// <summary>Opens a drawing file, or a new drawing when the path is null (read from the template when one is named).</summary>
+        public static HostDocument Open(string path, string template = null)
         {
             string name = path == null ? "Drawing" + (++s_untitled) + ".dwg" : Path.GetFullPath(path);
             Database db = new Database(path == null, false);
@@ -66,11 +66,11 @@ namespace ZaldeLix.Host
             Reactors.EachDocManager((r, v) => Call(((ZcApDocManagerReactorVtbl*)v)->documentCreateStarted, r, doc.Pointer));
             HostDocument opener = Current;
             Reactors.EachEditor(opener, (r, v) => CallString(((ZcEditorReactorVtbl*)v)->beginDwgOpen, r, name));
-            if (path != null)
+            if (!string.IsNullOrEmpty(path ?? template))
             {
                 try
                 {
-                    db.ReadDwgFile(path, FileShare.Read, true, null);
+                    db.ReadDwgFile(path ?? template, FileShare.Read, true, null);
                 }
                 catch (EvnoTec.ZaldeLix.Runtime.Exception)
                 {

@@ -189,7 +189,10 @@ namespace ZaldeLix.Host
             return old;
         }
 
-        /// <summary>WM_CLOSE closes the window; WM_SETICON sets its icon; WM_GETICON reads it.</summary>
+        /// <summary>Set when the main window is asked to close: the program quits once the current command ends.</summary>
+        public static bool QuitRequested;
+
+        /// <summary>WM_CLOSE closes the window (the main window's ends the session); WM_SETICON sets its icon; WM_GETICON reads it.</summary>
         public static IntPtr SendMessage(HWND__* h, uint msg, ulong wParam, IntPtr lParam)
         {
             Control c = ControlOf(h);
@@ -197,7 +200,7 @@ namespace ZaldeLix.Host
             switch (msg)
             {
                 case 0x0010:
-                    if (f != null) f.Close(); else c?.Dispose();
+                    if (f != null && f == s_mainForm) QuitRequested = true; else if (f != null) f.Close(); else c?.Dispose();
                     return IntPtr.Zero;
                 case 0x0080:
                     if (f != null && lParam != IntPtr.Zero) f.Icon = Icon.FromHandle(lParam);
@@ -249,6 +252,10 @@ namespace ZaldeLix.Host
         /// <summary>Opens a drawing (a new one for a null name) and makes it current.</summary>
         public static ZcApDocument* zcapDocumentOpen(char* fileName) =>
             DocManager.Open(fileName == null ? null : new string(fileName)).Pointer;
+
+        /// <summary>Opens a new drawing that starts with the template's contents (none for a null or empty name).</summary>
+        public static ZcApDocument* zcapDocumentNew(char* templateName) =>
+            DocManager.Open(null, templateName == null ? null : new string(templateName)).Pointer;
 
         /// <summary>An iterator over the open documents: the index of the one it is at.</summary>
         private sealed class DocumentIteratorState { public int Index; }

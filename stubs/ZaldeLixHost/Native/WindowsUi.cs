@@ -249,6 +249,9 @@ namespace ZaldeLix.Host
             AutoSizeMode = AutoSizeMode.GrowAndShrink;
             Text = bar.Name;
             LocationChanged += (s, e) => bar.Moved();
+            // Hidden with the program's other floating windows while a dialog is up.
+            Native.FloatingWindows.Add(this);
+            Disposed += (s, e) => Native.FloatingWindows.Remove(this);
         }
     }
 
