@@ -123,6 +123,8 @@ internal partial class Module1
     internal static unsafe int zcedSSAdd(ZcDbObjectId* id, ZdsName* ss, ZdsName* result) => Host.zcedSSAdd(id, (long*)ss, (long*)result);
     internal static unsafe int zcedSSFree(ZdsName* ss) => Host.zcedSSFree((long*)ss);
     internal static unsafe int zcedSSSetFirst(ZdsName* ss) => Host.zcedSSSetFirst((long*)ss);
+    internal static unsafe int zcedSSSetKwordCallbackPtr(delegate*<char*, resbuf*> callback) => Host.zcedSSSetKwordCallbackPtr(callback);
+    internal static unsafe int zcedSSSetOtherCallbackPtr(delegate*<char*, resbuf*> callback) => Host.zcedSSSetOtherCallbackPtr(callback);
 
     internal static unsafe int zcedDragGen(ZdsName* ss, char* prompt, int cursor, IntPtr sampler, double* result) => Host.zcedDragGen((long*)ss, prompt, cursor, sampler, result);
     internal static unsafe int zcedJigDrag(ZcEdJig* jig) => Host.zcedJigDrag(jig);

@@ -152,6 +152,12 @@ namespace ZwManaged.Tests
         public static void Select()
         {
             PromptSelectionOptions o = new PromptSelectionOptions { MessageForAdding = "Add things", MessageForRemoval = "Drop things" };
+            o.Keywords.Add("Layer");
+            o.KeywordInput += (s, e) =>
+            {
+                Say("keyword " + e.Input);
+                e.AddObjects(Ed.SelectAll(new SelectionFilter(new[] { new TypedValue(8, "L1") })).Value.GetObjectIds());
+            };
             PromptSelectionResult r = Ed.GetSelection(o, new SelectionFilter(new[] { new TypedValue(0, "LINE,CIRCLE") }));
             Say("selected " + Describe(r) + " " + P(((PickPointSelectedObject)r.Value[0]).PickPoint.PointOnLine));
             Say("single " + Describe(Ed.GetSelection(new PromptSelectionOptions { SingleOnly = true })));
@@ -470,11 +476,12 @@ namespace ZwManaged.Tests
         [Fact]
         public void SelectionTakesPicksWindowsAndRemovals()
         {
-            string output = HostSession.Run("ED_DRAW", "ED_SELECT", "25,0", "W", "-1,-1", "11,11", "R", "7,5", "", "20,21", "2,2", "");
+            string output = HostSession.Run("ED_DRAW", "ED_SELECT", "25,0", "la", "W", "-1,-1", "11,11", "R", "7,5", "", "20,21", "2,2", "");
             Assert.Contains("Add things: ", output);
             Assert.Contains("Drop things: ", output);
-            Assert.Contains("1 removed, 1 total", output);
-            Assert.Contains("selected OK 1/1/1 PickPoint:Line (25,0,0)", output);
+            Assert.Contains("keyword Layer\n1 found", output);
+            Assert.Contains("1 removed, 2 total", output);
+            Assert.Contains("selected OK 2/2/2 PickPoint:Line,NonGraphical:Circle (25,0,0)", output);
             Assert.Contains("single OK 1/1/1 PickPoint:Circle", output);
             Assert.Contains("empty Error", output);
         }

@@ -46,19 +46,44 @@ namespace EvnoTec.ZaldeLix.EditorInput
             return this.GetSelection(new PromptSelectionOptions(), filter);
         }
 
-        /// <summary>The user selects; the options' messages replace the host's add and remove prompts.</summary>
+        /// <summary>The options of the selection prompt under way, whose text events the host's callbacks raise.</summary>
+        private static PromptSelectionOptions s_selecting;
+
+        /// <summary>
+        /// The user selects; the options' messages replace the host's add and remove prompts, and
+        /// their keywords are armed for it.
+        /// </summary>
         public unsafe PromptSelectionResult GetSelection(PromptSelectionOptions options, SelectionFilter filter)
         {
             string add = PromptSelectionOptions.NormalizeMessage(options.MessageForAdding);
             string remove = PromptSelectionOptions.NormalizeMessage(options.MessageForRemoval);
             string controls = options.GetControls() + (add != null || remove != null ? ":$" : "");
-            fixed (char* addText = add, removeText = remove)
+            s_selecting = options;
+            Module1.zcedSSSetKwordCallbackPtr(&SelectionKeyword);
+            Module1.zcedSSSetOtherCallbackPtr(&SelectionOther);
+            fixed (char* addText = add, removeText = remove, keywords = options.Keywords.GetInterop())
             {
+                Module1.zcedInitGet(0, keywords);
                 char** prompts = stackalloc char*[2];
                 prompts[0] = addText;
                 prompts[1] = removeText;
                 return this.Select(controls, prompts, null, filter);
             }
+        }
+
+        /// <summary>
+        /// A typed keyword raises KeywordInput, other text UnknownInput; the objects the handler
+        /// adds go back to the host as a list of entity names.
+        /// </summary>
+        private static unsafe resbuf* SelectionKeyword(char* text) => SelectionText(text, true);
+
+        private static unsafe resbuf* SelectionOther(char* text) => SelectionText(text, false);
+
+        private static unsafe resbuf* SelectionText(char* text, bool keyword)
+        {
+            SelectionTextInputEventArgs e = new SelectionTextInputEventArgs(text);
+            s_selecting.FireTextInput(keyword, e);
+            return (resbuf*)Marshaler.TypedValuesToResbuf((e.AddedObjects ?? new ObjectId[0]).Select(id => new TypedValue(5006, id)).ToArray());
         }
 
         public unsafe PromptSelectionResult SelectAll(SelectionFilter filter)

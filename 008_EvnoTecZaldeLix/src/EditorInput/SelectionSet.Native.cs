@@ -153,7 +153,14 @@ namespace EvnoTec.ZaldeLix.EditorInput
             if (this.mbRjctObjOnLckedLayers) controls.Append(":L");
             if (this.mbRejObjFromNonCurSpace) controls.Append(":C");
             if (this.mbRjctPspViewport) controls.Append(":P");
+            if (this.mUnknownSelTxtInputEvent != null) controls.Append(":?");
             return controls.ToString();
+        }
+
+        /// <summary>Raises KeywordInput for a typed keyword, UnknownInput for other text.</summary>
+        internal void FireTextInput(bool keyword, SelectionTextInputEventArgs e)
+        {
+            (keyword ? this.mSelTxtInputEvent : this.mUnknownSelTxtInputEvent)?.Invoke(this, e);
         }
     }
 

@@ -52,6 +52,16 @@ namespace EvnoTec.ZaldeLix.EditorInput
 			this.mMessage = errorMessage;
 		}
 
+		/// <summary> The objects the handler added; null when it added none.
+		/// </summary>
+		internal ObjectId[] AddedObjects
+		{
+			get
+			{
+				return this.mObjIds;
+			}
+		}
+
 		/// <summary> Input from the keyboard
 		/// </summary>
 		public string Input

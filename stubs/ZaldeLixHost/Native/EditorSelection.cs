@@ -30,6 +30,21 @@ namespace ZaldeLix.Host
         private static long s_nextSet;
         private static List<Picked> s_pickfirst;
 
+        /// <summary>The API's functions that answer a typed keyword and other typed text at a selection prompt.</summary>
+        private static delegate*<char*, resbuf*> s_keywordCallback, s_otherCallback;
+
+        public static int zcedSSSetKwordCallbackPtr(delegate*<char*, resbuf*> callback)
+        {
+            s_keywordCallback = callback;
+            return RTNORM;
+        }
+
+        public static int zcedSSSetOtherCallbackPtr(delegate*<char*, resbuf*> callback)
+        {
+            s_otherCallback = callback;
+            return RTNORM;
+        }
+
         private static Entity EntityOf(ObjectId id) => id.IsErased ? null : id.GetObject(OpenMode.ForRead) as Entity;
 
         private static List<Picked> SetOf(long* name) =>
@@ -44,13 +59,15 @@ namespace ZaldeLix.Host
 
         /// <summary>
         /// Selects entities of the current space. Mode null or controls only (":S" single, ":D"
-        /// duplicates, ":$" prompts given in pt1): the user picks; "X"/"A" all; "W"/"C" window
+        /// duplicates, ":$" prompts given in pt1, ":?" other text to the API): the user picks, and
+        /// the keywords armed by initget are answered by the API; "X"/"A" all; "W"/"C" window
         /// or crossing between the corners pt1 and pt2; "WP"/"CP"/"F" polygon or fence through
         /// the points of the result buffer pt1; "I" the implied selection. RTERROR when nothing
         /// is selected.
         /// </summary>
         public static int zcedSSGet(char* mode, void* pt1, void* pt2, resbuf* filter, long* ss)
         {
+            TakeInitGet(out _, out Keywords keywords);
             string text = mode == null ? "" : new string(mode);
             int colon = text.IndexOf(':');
             string kind = (colon < 0 ? text : text.Substring(0, colon)).Trim().ToUpperInvariant();
@@ -67,9 +84,9 @@ namespace ZaldeLix.Host
                 points.AddRange(Marshaler.ResbufToTypedValues((IntPtr)pt1).Select(v => (Point3d)v.Value));
 
             ZcGePoint3dArray* nativePoints = ZcGePoint3dArray.Create(points);
-            fixed (char* p = prompts?[0], c = controls)
+            fixed (char* p = prompts?[0], c = controls, k = keywords.Text)
                 foreach (IntPtr r in Listeners(Events.PromptingForSelection))
-                    if (V(r)->beginSSGet != null) V(r)->beginSSGet(r.ToPointer(), p, flags, null, c, nativePoints, filter);
+                    if (V(r)->beginSSGet != null) V(r)->beginSSGet(r.ToPointer(), p, flags, k, c, nativePoints, filter);
             Free(nativePoints->data);
             Free(nativePoints);
 
@@ -98,7 +115,7 @@ namespace ZaldeLix.Host
                     if (s_pickfirst != null && s_pickfirst.Count > 0)
                         Add(set, flags |= 32, s_pickfirst.Where(x => Matches(EntityOf(x.Id), rules)), duplicates);
                     else
-                        status = SelectInteractively(set, flags, rules, prompts, single, duplicates);
+                        status = SelectInteractively(set, flags, rules, prompts, single, duplicates, keywords, controls.Contains(":?"));
                     s_pickfirst = null;
                     break;
             }
@@ -119,8 +136,10 @@ namespace ZaldeLix.Host
         /// <summary>
         /// Typed picks until Enter: a point picks the entity under it, "W"/"C" ask for two corners,
         /// "F" for fence points, "ALL" takes everything, "R" switches to removing, "A" back to adding.
+        /// A keyword, or other text when the API asks for it, goes to the API, and the entities it
+        /// gives back are taken.
         /// </summary>
-        private static int SelectInteractively(List<Picked> set, int flags, TypedValue[] rules, string[] prompts, bool single, bool duplicates)
+        private static int SelectInteractively(List<Picked> set, int flags, TypedValue[] rules, string[] prompts, bool single, bool duplicates, Keywords keywords, bool other)
         {
             string addPrompt = prompts?[0] ?? "Select objects: ", removePrompt = prompts?[1] ?? "Remove objects: ";
             bool removing = false;
@@ -167,6 +186,10 @@ namespace ZaldeLix.Host
                         Entity e = PickAt(pick);
                         batch = e != null && Matches(e, rules) ? new[] { new Picked { Id = e.ObjectId, Method = PickPoint, Points = new[] { pick } } } : new Picked[0];
                     }
+                    else if (keywords.Match(line) >= 0 && s_keywordCallback != null)
+                        batch = Answered(s_keywordCallback, keywords.Global(keywords.Match(line)));
+                    else if (other && s_otherCallback != null)
+                        batch = Answered(s_otherCallback, line);
                     else
                     {
                         CommandLine.Write("*Invalid selection*" + NL);
@@ -184,6 +207,17 @@ namespace ZaldeLix.Host
             {
                 return RTCAN;
             }
+        }
+
+        /// <summary>Hands typed text to the API; the entity names in the list it gives back are taken.</summary>
+        private static IEnumerable<Picked> Answered(delegate*<char*, resbuf*> callback, string text)
+        {
+            resbuf* answer;
+            fixed (char* t = text)
+                answer = callback(t);
+            TypedValue[] values = Marshaler.ResbufToTypedValues((IntPtr)answer);
+            Marshaler.FreeResbuf((IntPtr)answer);
+            return values.Where(v => v.TypeCode == 5006).Select(v => new Picked { Id = (ObjectId)v.Value, Method = NonGraphical });
         }
 
         /// <summary>Adds a batch (without repeats unless duplicates are allowed) and tells the reactors.</summary>
