@@ -273,6 +273,7 @@ namespace ZwManaged.Tests
         private static void OnPromptedPoint(object s, PromptPointResultEventArgs e) => Log("prompted point " + e.Result.Status + " " + P(e.Result.Value));
         private static void OnPromptingDistance(object s, PromptDistanceOptionsEventArgs e) => Log("prompting distance " + e.Options.UseBasePoint);
         private static void OnPromptedDistance(object s, PromptDoubleResultEventArgs e) => Log("prompted distance " + N(e.Result.Value));
+        private static void OnPromptingNested(object s, PromptNestedEntityOptionsEventArgs e) => Log("prompting nested " + e.Options.UseNonInteractivePickPoint);
         private static void OnPromptedEntity(object s, PromptEntityResultEventArgs e) => Log("prompted entity " + e.Result.Status + " " + TypeOf(e.Result.ObjectId));
         private static void OnEntityEnding(object s, PromptForEntityEndingEventArgs e) => Log("entity ending " + P(e.Result.PickedPoint));
         private static void OnSelectionAdded(object s, SelectionAddedEventArgs e) => Log("added " + e.AddedObjects.Count + " of " + e.Selection.Count);
@@ -300,6 +301,7 @@ namespace ZwManaged.Tests
             ed.PromptedForPoint += OnPromptedPoint;
             ed.PromptingForDistance += OnPromptingDistance;
             ed.PromptedForDistance += OnPromptedDistance;
+            ed.PromptingForNestedEntity += OnPromptingNested;
             ed.PromptedForEntity += OnPromptedEntity;
             ed.PromptForEntityEnding += OnEntityEnding;
             ed.SelectionAdded += OnSelectionAdded;
@@ -321,6 +323,7 @@ namespace ZwManaged.Tests
             ed.PromptedForPoint -= OnPromptedPoint;
             ed.PromptingForDistance -= OnPromptingDistance;
             ed.PromptedForDistance -= OnPromptedDistance;
+            ed.PromptingForNestedEntity -= OnPromptingNested;
             ed.PromptedForEntity -= OnPromptedEntity;
             ed.PromptForEntityEnding -= OnEntityEnding;
             ed.SelectionAdded -= OnSelectionAdded;
@@ -340,6 +343,8 @@ namespace ZwManaged.Tests
             Say("got " + P(Ed.GetPoint("Where").Value));
             Say("got " + N(Ed.GetDistance(new PromptDistanceOptions("How far") { BasePoint = Point3d.Origin, UseBasePoint = true }).Value));
             Ed.GetEntity("Which");
+            Ed.GetNestedEntity(new PromptNestedEntityOptions("Stored") { NonInteractivePickPoint = new Point3d(25, 0, 0), UseNonInteractivePickPoint = true });
+            Ed.GetNestedEntity("Nested");
             Ed.GetSelection();
         }
 
@@ -520,8 +525,8 @@ namespace ZwManaged.Tests
         [Fact]
         public void EditorEventsAreRaisedAroundPromptsUntilRemoved()
         {
-            string output = HostSession.Run("ED_DRAW", "ED_HOOK", "ED_ASK", "1.4,2.6", "3,4", "25,0", "7,5", "", "ED_DRAG", "25.2,3",
-                "ED_UNHOOK", "ED_ASK", "1.4,2.6", "3,4", "25,0", "7,5", "");
+            string output = HostSession.Run("ED_DRAW", "ED_HOOK", "ED_ASK", "1.4,2.6", "3,4", "25,0", "25,0", "7,5", "", "ED_DRAG", "25.2,3",
+                "ED_UNHOOK", "ED_ASK", "1.4,2.6", "3,4", "25,0", "25,0", "7,5", "");
             string hooked = output.Substring(0, output.IndexOf("ED_UNHOOK", StringComparison.Ordinal));
             string unhooked = output.Substring(output.IndexOf("ED_UNHOOK", StringComparison.Ordinal));
             Assert.Contains("event entering quiescent", hooked);
@@ -532,6 +537,7 @@ namespace ZwManaged.Tests
             Assert.Contains("event prompting distance True", hooked);
             Assert.Contains("event prompted distance 5", hooked);
             Assert.Contains("event entity ending (25,0,0)\nevent prompted entity OK Line", hooked);
+            Assert.Contains("event prompting nested True\nevent prompting nested False\nNested: ", hooked);
             Assert.Contains("event added 1 of 1\n", hooked);
             Assert.Contains("event selection ending 1", hooked);
             Assert.Contains("event dragging Move to: \nMove to: 25.2,3", hooked);

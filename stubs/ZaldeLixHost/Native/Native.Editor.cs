@@ -315,9 +315,10 @@ namespace ZaldeLix.Host
         public static int zcedNEntSelP(char* prompt, ZcDbObjectId* entity, double* point, int pickFlag, ZcGeMatrix3d* xform, resbuf** containers)
         {
             TakeInitGet(out int flags, out Keywords keywords);
+            // The reactors hear whether the user picks: nonzero for a pick, zero for the given point.
             fixed (char* k = keywords.Text)
                 foreach (IntPtr r in Listeners(Events.PromptingForNestedEntity))
-                    if (V(r)->beginNentselp != null) V(r)->beginNentselp(r.ToPointer(), prompt, pickFlag, flags, k);
+                    if (V(r)->beginNentselp != null) V(r)->beginNentselp(r.ToPointer(), prompt, pickFlag == 0 ? 1 : 0, flags, k);
             Entity picked;
             Point3d p;
             int status;
