@@ -349,7 +349,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
         }
 
         /// <summary>
-        /// The options object runs the drag through DoIt. This editor instance is not passed to it.
+        /// The drag runs through this editor's DoPrompt, as the other prompts do.
         /// </summary>
         public PromptPointResult Drag(PromptDragOptions options)
         {
