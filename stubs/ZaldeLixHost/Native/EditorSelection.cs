@@ -186,8 +186,8 @@ namespace ZaldeLix.Host
                         Entity e = PickAt(pick);
                         batch = e != null && Matches(e, rules) ? new[] { new Picked { Id = e.ObjectId, Method = PickPoint, Points = new[] { pick } } } : new Picked[0];
                     }
-                    else if (keywords.Match(line) >= 0 && s_keywordCallback != null)
-                        batch = Answered(s_keywordCallback, keywords.Global(keywords.Match(line)));
+                    else if (keywords.Match(line) is int keyword && keyword >= 0 && s_keywordCallback != null)
+                        batch = Answered(s_keywordCallback, keywords.Global(keyword));
                     else if (other && s_otherCallback != null)
                         batch = Answered(s_otherCallback, line);
                     else
