@@ -28,21 +28,13 @@ namespace ZcadClassicCUI.Tests
         private static string Lines(params string[] lines) => string.Join(Environment.NewLine, lines);
 
         [Fact]
-        public void Workspaces_show_default_current_hidden_and_bars()
+        public void Cuiload_shows_workspaces_menus_and_toolbars()
         {
-            string output = Run("CUILOAD " + Sample);
             Assert.Contains(Lines(
                 "Workspaces (default Drafting, current Drafting):",
                 "  Drafting (current): menu bar on, navigation bar on, ribbon off",
                 "  Classic: menu bar on, navigation bar off, ribbon off",
                 "  Review (hidden): menu bar off, navigation bar off, ribbon on",
-                "Menus of Classic:"), output);
-        }
-
-        [Fact]
-        public void Menus_show_items_with_macros_and_split_names()
-        {
-            Assert.Contains(Lines(
                 "Menus of Classic:",
                 "  &File",
                 "    &New  [^C^C_new]",
@@ -54,13 +46,6 @@ namespace ZcadClassicCUI.Tests
                 "      &Grid  [^C^C_grid]  check $(if,$(getvar,gridmode),!.)",
                 "  Hatch patterns (image menu)",
                 "    Brick  [^C^C_-hatch p brick]",
-                "Toolbars of Classic:"), Run("CUILOAD " + Sample));
-        }
-
-        [Fact]
-        public void Toolbars_show_orientation_and_control_types()
-        {
-            Assert.Contains(Lines(
                 "Toolbars of Classic:",
                 "  Draw (Left)",
                 "    Line  [^C^C_line]",

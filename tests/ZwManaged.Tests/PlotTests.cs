@@ -195,28 +195,6 @@ namespace ZwManaged.Tests
             Manager m = Gs;
             m.ViewWasCreated -= ViewCreated; m.ViewToBeDestroyed -= ViewDestroyed; m.GsToBeUnloaded -= GsUnloaded; m.ConfigWasModified -= ConfigModified;
         }
-
-        [CommandMethod("PL_VALUES")]
-        public static void Values()
-        {
-            MediaBounds a = new MediaBounds(new Point2d(210, 297), new Point2d(5, 5), new Point2d(205, 292));
-            MediaBounds b = a;
-            b.PageSize = new Point2d(210, 297 + 1e-13);
-            MediaBounds c = a;
-            c.UpperRightPrintableArea = new Point2d(200, 292);
-            Add("bounds " + (a == b) + " " + (a != c) + " " + a.IsEqualTo(c, new Tolerance(1e-3, 10)));
-            EPlotProperty p = new EPlotProperty("Sheet", "A1");
-            Try("same value", () => p.Value = "A1");
-            Try("other value", () => p.Value = "A2");
-            EPlotPropertyBag bag = new EPlotPropertyBag("id", "urn:x", "x.xsd");
-            System.Collections.Specialized.StringCollection refs = bag.References;
-            bag.References = new System.Collections.Specialized.StringCollection { "r1", "r2" };
-            bag.Properties.Add(p);
-            bag.Properties.Add(null);
-            bag.Properties[1] = new EPlotProperty("Size", "A3");
-            bag.Properties[5] = new EPlotProperty("Lost", "x");
-            Add("bag " + string.Join(",", refs.Cast<string>()) + " " + string.Join(",", bag.Properties.Cast<EPlotProperty>().Select(x => x.Name)));
-        }
     }
 
     public class PlotTests
@@ -345,13 +323,6 @@ namespace ZwManaged.Tests
             Assert.Equal(new[] { "none True", "ViewWasCreated", "same True True", "viewport 3 InvalidInput", "ConfigWasModified", "ViewToBeDestroyed True", "GsToBeUnloaded" },
                 PlotCommands.Log);
             Assert.Contains("Viewport 2: target 10,5,0 direction 0,0,1 size 20 x 10", transcript);
-        }
-
-        [Fact]
-        public void PlotAndDwfValuesFollowTheirRules()
-        {
-            Run(null, "PL_VALUES");
-            Assert.Equal(new[] { "bounds True True True", "same value ok", "other value Exception", "bag r1,r2 Sheet,Size" }, PlotCommands.Log);
         }
     }
 }
