@@ -76,7 +76,7 @@ namespace ZaldeLix.Host
         private static CMDIFrameWnd* s_frame;
         private static CView* s_view;
 
-        /// <summary>The program's main window, made when something first needs it.</summary>
+        /// <summary>The program's main window, made and shown when something first needs it.</summary>
         public static Form MainForm
         {
             get
@@ -86,10 +86,25 @@ namespace ZaldeLix.Host
                     s_mainForm = new Form { Text = "ZaldeLix", ShowInTaskbar = false, Size = new Size(800, 600) };
                     s_dwgView = new Panel { Dock = DockStyle.Fill, Name = "DrawingView" };
                     s_mainForm.Controls.Add(s_dwgView);
-                    s_mainForm.CreateControl();
+                    s_mainForm.Show();
                 }
                 return s_mainForm;
             }
+        }
+
+        /// <summary>
+        /// Lets the program's windows paint what they show: the stand-in reads typed lines instead of
+        /// running a message loop, so it does this before it waits for the next line.
+        /// </summary>
+        public static void PaintWindows()
+        {
+            List<Form> shown = new List<Form>();
+            foreach (Form f in Application.OpenForms)
+                if (f.Visible)
+                    shown.Add(f);
+            foreach (Form f in shown)
+                f.Refresh();
+            Application.DoEvents();
         }
 
         public static HWND__* zdsw_zcadMainWnd() => (HWND__*)MainForm.Handle;
@@ -340,6 +355,7 @@ namespace ZaldeLix.Host
             DispatchPostedMessages();
             if (s_onIdle != IntPtr.Zero)
                 ((delegate*<void>)s_onIdle)();
+            PaintWindows();
         }
 
         public static void zcutPrintf(char* text) { CommandLine.Write(new string(text)); }

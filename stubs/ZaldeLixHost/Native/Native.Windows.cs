@@ -366,11 +366,12 @@ namespace ZaldeLix.Host
 
         public static void CFrameWnd_ShowControlBar(void* frame, CZdUiPaletteSet* set, int show, int delay) { Bar(set).ShowBar(show != 0); }
 
+        /// <summary>Makes the palette's window; the set puts it on a tab page of its own when the palette is added.</summary>
         public static void CZdUiPalette_Construct(CZdUiPalette* palette, char* name)
         {
-            TabPage page = new TabPage(new string(name));
+            Panel window = new Panel { Dock = DockStyle.Fill, Text = new string(name) };
             palette->vtbl = null;
-            palette->m_hWnd = (HWND__*)page.Handle;
+            palette->m_hWnd = (HWND__*)window.Handle;
             MapWindow(palette->m_hWnd, palette);
         }
 

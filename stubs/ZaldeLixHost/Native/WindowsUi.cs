@@ -49,8 +49,13 @@ namespace ZaldeLix.Host
 
         internal int AddPalette(IntPtr palette)
         {
+            // The page gets its window as it joins the tabs (under Mono a page made before then
+            // does not paint its children); the palette's window fills it.
+            Control window = Control.FromHandle((IntPtr)((CZdUiPalette*)palette)->m_hWnd);
+            TabPage page = new TabPage(window.Text);
+            page.Controls.Add(window);
             Palettes.Add(palette);
-            m_tabs.TabPages.Add((TabPage)Control.FromHandle((IntPtr)((CZdUiPalette*)palette)->m_hWnd));
+            m_tabs.TabPages.Add(page);
             Activated();
             return Palettes.Count - 1;
         }
@@ -435,8 +440,14 @@ namespace ZaldeLix.Host
             dialog.Shown += (s, e) => dialog.BeginInvoke((Action)(() =>
             {
                 string line;
-                while (!ok && (line = CommandLine.Prompt(prompt)) != null)
+                while (!ok)
+                {
+                    // The dialog paints before the line is read, so it waits drawn.
+                    Native.PaintWindows();
+                    if ((line = CommandLine.Prompt(prompt)) == null)
+                        break;
                     ok = accept(line);
+                }
                 (ok ? okButton : cancelButton).PerformClick();
             }));
             return dialog.ShowDialog() == DialogResult.OK;
