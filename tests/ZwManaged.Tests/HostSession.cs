@@ -19,16 +19,10 @@ namespace ZwManaged.Tests
         }
 
         /// <summary>Starts the program with exactly the given arguments.</summary>
-        public static string RunBare(string[] args, params string[] lines) =>
-            RunReading(args, new StringReader(string.Join("\n", lines) + "\n"));
-
-        /// <summary>Starts the program with this assembly as its plug-in, reading the typed lines from input.</summary>
-        public static string RunReading(TextReader input) => RunReading(new[] { "--load", typeof(HostSession).Assembly.Location }, input);
-
-        private static string RunReading(string[] args, TextReader input)
+        public static string RunBare(string[] args, params string[] lines)
         {
             StringWriter output = new StringWriter();
-            Program.Run(args, input, output);
+            Program.Run(args, new StringReader(string.Join("\n", lines) + "\n"), output);
             return output.ToString();
         }
     }

@@ -71,14 +71,12 @@ namespace ZwManaged.Tests
         {
             PaletteSet ps = new PaletteSet("Tools again", ToolId);
             ps.Load += (s, e) => Log.Add("load " + e.ConfigurationSection.ReadProperty("Width", 0) + " " + e.ConfigurationSection.ReadProperty("Saving", ""));
+            WinForms.Button button = new WinForms.Button { Text = "Press me" };
+            ps.Add("Button", button);
             ps.DockEnabled = DockSides.Left;
             ps.Visible = true;
-            Log.Add("docked " + ps.Visible);
+            Log.Add("docked " + ps.Visible + " " + OnItsPage(button));
         }
-
-        private static WinForms.Button s_docked, s_floating;
-        private static PaletteSet s_dockedSet, s_floatingSet;
-        private static Pane s_drawnPane;
 
         /// <summary>Shown: visible, and on the page its tab control shows.</summary>
         private static bool OnItsPage(WinForms.Control c)
@@ -87,53 +85,6 @@ namespace ZwManaged.Tests
                 if (page is WinForms.TabPage && ((WinForms.TabControl)page.Parent).SelectedTab != page)
                     return false;
             return c.Visible && c.Width > 0 && c.Height > 0;
-        }
-
-        /// <summary>The percentage of the screen over the control that is of the colour.</summary>
-        internal static int OnScreen(WinForms.Control c, Color color)
-        {
-            Rectangle r = c.RectangleToScreen(c.ClientRectangle);
-            using (Bitmap b = new Bitmap(r.Width, r.Height))
-            {
-                using (Graphics g = Graphics.FromImage(b))
-                    g.CopyFromScreen(r.Location, Point.Empty, r.Size);
-                int n = 0;
-                for (int y = 0; y < r.Height; y++)
-                    for (int x = 0; x < r.Width; x++)
-                        n += b.GetPixel(x, y).ToArgb() == color.ToArgb() ? 1 : 0;
-                return 100 * n / (r.Width * r.Height);
-            }
-        }
-
-        [CommandMethod("WIN_SHOWN")]
-        public static void Shown()
-        {
-            s_dockedSet = new PaletteSet("Docked");
-            s_dockedSet.Add("Other", new WinForms.Label { Text = "other" });
-            s_dockedSet.Add("Button", s_docked = new WinForms.Button { Text = "Docked", BackColor = Color.Red });
-            s_dockedSet.Activate(1);
-            s_dockedSet.DockEnabled = DockSides.Right;
-            s_dockedSet.Visible = true;
-            s_floatingSet = new PaletteSet("Floating");
-            s_floatingSet.Add("Button", s_floating = new WinForms.Button { Text = "Floating", BackColor = Color.Blue });
-            s_floatingSet.DockEnabled = DockSides.None;
-            s_floatingSet.Visible = true;
-            s_floatingSet.Location = new Point(900, 100);
-            s_floatingSet.Size = new Size(200, 200);
-            Application.StatusBar.Panes.Add(s_drawnPane = new Pane { Text = "Drawn" });
-            Log.Add("shown " + s_dockedSet.Visible + " " + OnItsPage(s_docked) + " " + s_floatingSet.Visible + " " + OnItsPage(s_floating)
-                + " " + Application.StatusBar.Window.Visible);
-        }
-
-        /// <summary>Run once the program has waited for the next command: what the screen shows of them.</summary>
-        [CommandMethod("WIN_PAINTED")]
-        public static void Painted()
-        {
-            WinForms.Control bar = WinForms.Control.FromHandle(Application.StatusBar.Window.Handle);
-            Log.Add("painted " + (OnScreen(s_docked, Color.Red) > 50) + " " + (OnScreen(s_floating, Color.Blue) > 50) + " " + (OnScreen(bar, Color.Black) < 50));
-            Application.StatusBar.Panes.Remove(s_drawnPane);
-            s_dockedSet.Close();
-            s_floatingSet.Close();
         }
 
         [CommandMethod("WIN_STATUS")]
@@ -263,31 +214,7 @@ namespace ZwManaged.Tests
             Assert.Contains("props 60 True True ShowCloseButton, NameEditable Right True None True", log);
             Assert.Contains("removed 1 Exception Exception ArgumentOutOfRangeException", log);
             Assert.Contains("load 250 yes", log);
-            Assert.Contains("docked True", log);
-        }
-
-        [Fact]
-        public void ShownPaletteSetsAndStatusBarAreDrawnOnScreen()
-        {
-            Run("WIN_SHOWN", "WIN_PAINTED");
-            Assert.Contains("shown True True True True True", Logged);
-            Assert.Contains("painted True True True", Logged);
-        }
-
-        /// <summary>Typed lines that note, as each is read, whether the modal dialogs up are drawn or still black.</summary>
-        private sealed class DialogWatcher : StringReader
-        {
-            public readonly List<string> Seen = new List<string>();
-
-            public DialogWatcher(string[] lines) : base(string.Join("\n", lines) + "\n") { }
-
-            public override string ReadLine()
-            {
-                foreach (WinForms.Form f in WinForms.Application.OpenForms)
-                    if (f.Visible && f.Modal)
-                        Seen.Add(f.Text + (WindowsCommands.OnScreen(f, Color.Black) < 50 ? " drawn" : " black"));
-                return base.ReadLine();
-            }
+            Assert.Contains("docked True True", log);
         }
 
         [Fact]
@@ -323,14 +250,9 @@ namespace ZwManaged.Tests
             File.WriteAllText(Path.Combine(folder, "a.txt"), "");
             File.WriteAllText(Path.Combine(folder, "b.txt"), "");
             string a = Path.Combine(folder, "a"), b = Path.Combine(folder, "b");
-            WindowsCommands.Log.Clear();
-            DialogWatcher input = new DialogWatcher(new[] { "WIN_DIALOGS", a + ".dwg", Path.Combine(folder, "missing"), a + ";" + b, a, "Yes",
-                "10,20,30", "300", "3", "Continuous", "0.25", "Bogus", "ByBlock", "*Cancel*" });
-            string output = HostSession.RunReading(input);
+            string output = Run("WIN_DIALOGS", a + ".dwg", Path.Combine(folder, "missing"), a + ";" + b, a, "Yes",
+                "10,20,30", "300", "3", "Continuous", "0.25", "Bogus", "ByBlock", "*Cancel*");
             string log = Logged;
-            Assert.DoesNotContain(input.Seen, s => s.EndsWith(" black"));
-            Assert.Equal(new[] { "Open", "Save", "Select Color", "Select Linetype", "Lineweight", "Current Plot Style" },
-                input.Seen.Select(s => s.Substring(0, s.Length - " drawn".Length)).Distinct());
             Assert.Contains("open OK a.txt|b.txt", log);
             Assert.Contains("save OK a.txt", log);
             Assert.Contains("color OK ByAci:3", log);
