@@ -71,8 +71,20 @@ namespace ZwManaged.Tests
         {
             PaletteSet ps = new PaletteSet("Tools again", ToolId);
             ps.Load += (s, e) => Log.Add("load " + e.ConfigurationSection.ReadProperty("Width", 0) + " " + e.ConfigurationSection.ReadProperty("Saving", ""));
+            WinForms.Button button = new WinForms.Button { Text = "Press me" };
+            ps.Add("Button", button);
             ps.DockEnabled = DockSides.Left;
             ps.Visible = true;
+            Log.Add("docked " + ps.Visible + " " + OnItsPage(button));
+        }
+
+        /// <summary>Shown: visible, and on the page its tab control shows.</summary>
+        private static bool OnItsPage(WinForms.Control c)
+        {
+            for (WinForms.Control page = c.Parent; page != null; page = page.Parent)
+                if (page is WinForms.TabPage && ((WinForms.TabControl)page.Parent).SelectedTab != page)
+                    return false;
+            return c.Visible && c.Width > 0 && c.Height > 0;
         }
 
         [CommandMethod("WIN_STATUS")]
@@ -202,6 +214,7 @@ namespace ZwManaged.Tests
             Assert.Contains("props 60 True True ShowCloseButton, NameEditable Right True None True", log);
             Assert.Contains("removed 1 Exception Exception ArgumentOutOfRangeException", log);
             Assert.Contains("load 250 yes", log);
+            Assert.Contains("docked True True", log);
         }
 
         [Fact]
