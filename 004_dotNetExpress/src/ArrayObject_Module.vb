@@ -41,10 +41,10 @@ Module ArrayObject_Module
                 Dim RowLvlsObjColl As DBObjectCollection
 
                 ColLvlsObjColl = New DBObjectCollection()
+                ColLvlsObjColl.Add(acEntBlock)
                 Dim iclCount As Integer
-                ' Runs nColumns + 1 times. Copy 0 gets a zero displacement and sits on the
-                ' original.
-                For iclCount = 0 To nColumns
+                ' The original is column 0; copies 1 to nColumns - 1 go beside it.
+                For iclCount = 1 To nColumns - 1
                     acEntClone = acEntBlock.Clone
                     ColLvlsObjColl.Add(acEntClone)
                     CalPtMove(pt2dTopLeft, dDirAng, ColumnOffset, iclCount, acEntClone, acBlkTblRec, acTrans)
@@ -61,10 +61,10 @@ Module ArrayObject_Module
                 Next
 
 
-                ' Each column copy is cloned nRows + 1 times. For nColumns = 2 and nRows = 1, that
-                ' makes 3 column copies plus 3 × 2 row copies, 9 new entities.
+                ' The original and each column copy are row 0 and get rows 1 to nRows - 1: nRows ×
+                ' nColumns - 1 new entities, 5 for nColumns = 3 and nRows = 2.
                 For Each tmpEnt As Entity In ColLvlsObjColl
-                    For irwCount = 0 To nRows
+                    For irwCount = 1 To nRows - 1
                         acEntClone2 = tmpEnt.Clone
                         ClmnLvlsObjColl.Add(acEntClone2)
                         CalPtMove(pt2dTopLeft, dDirAng, RowOffset, irwCount, acEntClone2, acBlkTblRec, acTrans)

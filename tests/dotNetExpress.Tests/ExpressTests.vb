@@ -53,13 +53,18 @@ Public Class ExpressTests
     End Function
 
     <Fact>
-    Public Sub ArrayObjectAddsTheCopiesOfEachColumnAndRowToTheCurrentSpace()
+    Public Sub ArrayObjectFillsEachPlaceOfTheGridOnceCountingTheOriginal()
         Dim dwg As String = Session.Drawing("a.dwg", "ENTITY LINE 0 0,0,0 2,0,0")
-        Dim text As String = Session.Run(dwg, "ARRAYOBJECT", "1,0", "0", "10", "5", "1", "1", "LIST")
-        ' Columns 0 and 1 along 0 degrees, then rows 0 and 1 of each at 90 degrees.
-        Assert.Contains("6 copies added.", text)
-        Assert.Equal(7, Regex.Matches(text, "\nLINE ").Count)
-        Assert.Contains("LINE 10,5,0 12,5,0", text)
+        Dim text As String = Session.Run(dwg, "ARRAYOBJECT", "1,0", "0", "10", "5", "2", "3", "LIST")
+        ' 2 rows by 3 columns: columns along 0 degrees, rows at 90 degrees.
+        Assert.Contains("5 copies added.", text)
+        Dim starts = Regex.Matches(text, "\nLINE (\S+) ").Cast(Of Match)().Select(Function(m) DrawingFile.ParsePoint(m.Groups(1).Value))
+        Assert.Equal(6, starts.Count())
+        For r As Integer = 0 To 1
+            For c As Integer = 0 To 2
+                Assert.Equal(1, starts.Count(Function(p) p = New Point3d(10 * c, 5 * r, 0)))
+            Next
+        Next
     End Sub
 
     <Fact>
