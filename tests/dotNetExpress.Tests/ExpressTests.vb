@@ -26,6 +26,12 @@ Public Class ReportCommands
         report.Drawings.Add(dwg)
         Call New XmlObjectData.XmlHelper().XmlSerializeToFile(report, res.StringResult, Encoding.UTF8)
     End Sub
+
+    <CommandMethod("DX_PRINTERFOLDERS")>
+    Public Shared Sub PrinterFolders()
+        Dim zcApp As ZALDELIX.ZcadApplication = Application.ZcadApplication
+        Application.DocumentManager.MdiActiveDocument.Editor.WriteMessage(vbLf & "Folders: " & zcApp.Preferences.Files.PrinterConfigPath & "|" & zcApp.Preferences.Files.PrinterStyleSheetPath & vbLf)
+    End Sub
 End Class
 
 Public Class ExpressTests
@@ -38,6 +44,12 @@ Public Class ExpressTests
         Assert.Equal("txt.shx", font.Attribute("filename").Value)
         Assert.Equal("", font.Attribute("foundPath").Value)
         Assert.Contains(vbCrLf & "    <Drawings>", text)
+    End Sub
+
+    <Fact>
+    Public Sub APlugInReadsTheProgramsPrinterFoldersThroughItsAutomationObject()
+        Dim folder As String = AppDomain.CurrentDomain.BaseDirectory
+        Assert.Contains("Folders: " & Path.Combine(folder, "Plotters") & "|" & Path.Combine(folder, "Plot Styles"), Session.Run(Nothing, "DX_PRINTERFOLDERS"))
     End Sub
 
     <Fact>

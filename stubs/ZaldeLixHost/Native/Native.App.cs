@@ -147,8 +147,8 @@ namespace ZaldeLix.Host
 
         public static HICON__* ZcUiGetApplicationIcon(int kind, bool large) => (HICON__*)SystemIcons.Application.Handle;
 
-        /// <summary>There is no COM here, so the program offers no automation object.</summary>
-        public static IDispatch* ZaldelixGetIDispatch(int addRef) => null;
+        /// <summary>The program's automation object.</summary>
+        public static IDispatch* ZaldelixGetIDispatch(int addRef) => (IDispatch*)Marshal.GetIDispatchForObject(ZcadApplicationObject.Instance);
 
         // ---- Win32 windows over WinForms ----
 
