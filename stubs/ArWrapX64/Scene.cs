@@ -1,7 +1,9 @@
-// Stand-in for the renderer core's in-memory scene (not rebuilt here): the drawing's objects, lights, materials, skies, render settings and views.
+// Stand-in for the renderer core's in-memory scene (not rebuilt here): the drawing's objects, lights, materials, skies, render settings and views;
+// objects, lights and materials are read from lines of their own in the drawing file.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
 using System.Runtime.InteropServices;
 
 namespace ArWrapX64
@@ -51,12 +53,45 @@ namespace ArWrapX64
     {
         public static ArScene Current { get; private set; } = new ArScene();
 
-        /// <summary>Drops the scene and starts the one of a new drawing.</summary>
-        public static void Reset()
+        /// <summary>Drops the scene and starts the one of the drawing read from a file (none: an empty scene).</summary>
+        public static void Reset(string drawing)
         {
             ArScene old = Current;
             Current = new ArScene();
             foreach (IntPtr p in old.m_Blocks) Marshal.FreeHGlobal(p);
+            if (!string.IsNullOrEmpty(drawing))
+                foreach (string line in File.ReadAllLines(drawing))
+                    Current.ReadLine(line);
+        }
+
+        /// <summary>
+        /// Reads one of the scene's lines of the drawing file; the drawing's own lines are left to it.
+        ///   RENDEROBJECT name|layer|minX,minY,minZ|maxX,maxY,maxZ|r,g,b
+        ///   RENDERLIGHT object|pattern|brightness|units      RENDERMATERIAL name|kind|r,g,b
+        /// </summary>
+        private void ReadLine(string line)
+        {
+            int space = line.IndexOf(' ');
+            string[] f = line.Substring(space + 1).Split('|');
+            switch (space < 0 ? "" : line.Substring(0, space))
+            {
+                case "RENDEROBJECT":
+                    double[] c = Numbers(f[4]);
+                    AddObject(f[0], f[1], Numbers(f[2]), Numbers(f[3]), (float)c[0], (float)c[1], (float)c[2]);
+                    break;
+                case "RENDERLIGHT":
+                    AddLight(FindObject(f[0]), int.Parse(f[1]), float.Parse(f[2], CultureInfo.InvariantCulture)).Light->m_Units = int.Parse(f[3]);
+                    break;
+                case "RENDERMATERIAL":
+                    double[] m = Numbers(f[2]);
+                    NewMaterial(int.Parse(f[1]), f[0], (float)m[0], (float)m[1], (float)m[2]);
+                    break;
+            }
+        }
+
+        private static double[] Numbers(string text)
+        {
+            return Array.ConvertAll(text.Split(','), v => double.Parse(v, CultureInfo.InvariantCulture));
         }
 
         public readonly List<ArObject> Objects = new List<ArObject>();
@@ -82,15 +117,6 @@ namespace ArWrapX64
             res->m_ViewAspect = (float)ViewportAspect;
             Settings->m_FocalDistance = 10;
             View = new ArCamera { X = 5, Y = -6, Z = 1.7, Fov = 60 };
-
-            AddObject("Floor", "0", new double[] { 0, 0, -0.1 }, new double[] { 10, 8, 0 }, 0.7f, 0.7f, 0.7f);
-            AddObject("Wall", "Walls", new double[] { 0, 8, 0 }, new double[] { 10, 8.2, 3 }, 0.9f, 0.9f, 0.85f);
-            AddObject("Table", "Furniture", new double[] { 4, 3, 0 }, new double[] { 6, 5, 0.8 }, 0.55f, 0.35f, 0.2f);
-            AddLight(AddObject("Lamp", "Lights", new double[] { 4.9, 3.9, 2.4 }, new double[] { 5.1, 4.1, 2.6 }, 1, 0.9f, 0.7f), 0, 60);
-            AddLight(AddObject("Spot", "Lights", new double[] { 1.9, 1.9, 2.8 }, new double[] { 2.1, 2.1, 3 }, 1, 1, 1), 1, 800).Light->m_Units = 1;
-            NewMaterial(0, "White", 0.9f, 0.9f, 0.9f);
-            NewMaterial(0, "Oak", 0.6f, 0.4f, 0.2f);
-            NewMaterial(1, "Steel", 0.6f, 0.6f, 0.65f);
         }
 
         public T* Alloc<T>() where T : unmanaged

@@ -17,6 +17,7 @@ namespace ZaldeLix.Host
             ArHost.Prompt = CommandLine.Prompt;
             ArHost.Write = CommandLine.Write;
             ArHost.ShowRenderWindow = ShowRenderWindow;
+            DocManager.Opened = ArScene.Reset;
             table["LIGHTPROPS"] = LightProps;
             table["DELETELIGHT"] = DeleteLight;
             table["HDRSKY"] = HdrSky;

@@ -4,6 +4,7 @@ extern alias api;
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Runtime.CompilerServices;
 using EvnoTec.ZaldeLix.DatabaseServices;
 using ApiLoader = api::EvnoTec.ZaldeLix.ApplicationServices.ExtensionLoader;
 
@@ -34,6 +35,8 @@ namespace ZaldeLix.Host
             if (!s_started)
             {
                 ApiLoader.Initialize();
+                // The CAD's own modules start with it, before any drawing opens: the render module reads each drawing's scene.
+                RuntimeHelpers.RunClassConstructor(typeof(HostCommands).TypeHandle);
                 s_started = true;
             }
             string drawing = null;

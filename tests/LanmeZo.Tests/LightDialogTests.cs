@@ -6,8 +6,6 @@ namespace LanmeZo.Tests
 {
     public unsafe class LightDialogTests
     {
-        public LightDialogTests() { ArScene.Reset(); }
-
         private static ArObject Obj(string name) { return ArScene.Current.FindObject(name); }
 
         [Fact]

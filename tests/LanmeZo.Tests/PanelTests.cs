@@ -1,4 +1,7 @@
+using System;
+using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
 using System.Linq;
 using System.Windows.Forms;
 using ArDisplayForm;
@@ -9,19 +12,19 @@ namespace LanmeZo.Tests
 {
     public unsafe class PanelTests
     {
-        public PanelTests() { ArScene.Reset(); }
-
         private static ArObject Obj(string name) { return ArScene.Current.FindObject(name); }
 
         [Fact]
         public void ObjectPropsSetFlagsOnTheSelectionAndEditItsDecals()
         {
-            ArObject table = Obj("Table");
-            ArScene.Current.Selection.Add(table);
-            CCPServices.Instance->NewDecal("/tmp/a.png");
-            CCPServices.Instance->NewDecal("/tmp/b.png");
-            Obj("Wall").Flags = CObjPropInfo.Thin | CObjPropInfo.Alpha;
-            Session.Run("OBJECTPROPS Table Wall\n1,2,3\n", f =>
+            ArObject table = null;
+            Session.Run(() =>
+            {
+                ArScene.Current.Selection.Add(table = Obj("Table"));
+                CCPServices.Instance->NewDecal("/tmp/a.png");
+                CCPServices.Instance->NewDecal("/tmp/b.png");
+                Obj("Wall").Flags = CObjPropInfo.Thin | CObjPropInfo.Alpha;
+            }, "OBJECTPROPS Table Wall\n1,2,3\n", f =>
             {
                 Assert.Equal("2 Objects Selected", f.Get<Label>("Status").Text);
                 Assert.False(f.Get<CheckBox>("checkThin").Checked);
@@ -71,11 +74,33 @@ namespace LanmeZo.Tests
             Assert.Equal("Steel", Obj("Floor").Material);
         }
 
+        /// <summary>The scene is the drawing's: another drawing opened brings its own, a new drawing none.</summary>
+        [Fact]
+        public void EachDrawingOpenedBringsItsScene()
+        {
+            string other = Path.Combine(Path.GetTempPath(), "box.dwg");
+            File.WriteAllLines(other, new[] { "ZALDELIX-DRAWING 1", "ENTITY LINE 0 0,0,0 1,1,0",
+                "RENDEROBJECT Box|0|0,0,0|1,1,1|1,0,0", "RENDERLIGHT Box|2|5|0", "RENDERMATERIAL Red|0|1,0,0" });
+            var lists = new List<string[]>();
+            Action<Form> materials = f =>
+            {
+                lists.Add(f.Get<ListView>("materialList").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray());
+                f.Close();
+            };
+            Session.Run("MATERIALS\nOPEN " + other + "\nMATERIALS\nLIGHTPROPS Box\nNEW\n", materials, materials, f =>
+            {
+                Assert.Equal("Box", f.Get<TextBox>("NameEdit").Text);
+                f.Close();
+            });
+            Assert.Equal(new[] { "Oak", "Steel", "White" }, lists[0]);
+            Assert.Equal(new[] { "Red" }, lists[1]);
+            Assert.Empty(ArScene.Current.Objects);
+        }
+
         [Fact]
         public void RenderWindowAndRealTimeViewShowTheScene()
         {
-            ArScene.Current.Skies[0].Intensity = 0;
-            string output = Session.Run("RENDER\nRTVIEW\n", f =>
+            string output = Session.Run(() => ArScene.Current.Skies[0].Intensity = 0, "RENDER\nRTVIEW\n", f =>
             {
                 DisplayButton display = f.Controls.OfType<DisplayButton>().Single();
                 display.Refresh();

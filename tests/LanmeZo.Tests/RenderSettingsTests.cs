@@ -6,8 +6,6 @@ namespace LanmeZo.Tests
 {
     public unsafe class RenderSettingsTests
     {
-        public RenderSettingsTests() { ArScene.Reset(); }
-
         private static CArResolution* Res { get { return &ArScene.Current.Settings->m_Res; } }
 
         [Fact]

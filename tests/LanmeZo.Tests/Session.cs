@@ -11,12 +11,18 @@ using ZaldeLix.Host;
 namespace LanmeZo.Tests
 {
     /// <summary>
-    /// Runs a zaldelix session in-process on typed lines. The host shows each dialog modally; each
-    /// step acts on the next window that opens, through its controls, and should close it.
+    /// Runs a zaldelix session in-process on typed lines, on the sample drawing of a room. The host
+    /// shows each dialog modally; each step acts on the next window that opens, through its
+    /// controls, and should close it.
     /// </summary>
     internal static class Session
     {
-        public static string Run(string script, params Action<Form>[] steps)
+        private static readonly string Room = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "room.dwg");
+
+        public static string Run(string script, params Action<Form>[] steps) { return Run(null, script, steps); }
+
+        /// <summary>As above; opened runs once the drawing has opened, before the first typed line.</summary>
+        public static string Run(Action opened, string script, params Action<Form>[] steps)
         {
             var pending = new Queue<Action<Form>>(steps);
             var served = new HashSet<Form>();
@@ -48,7 +54,7 @@ namespace LanmeZo.Tests
                 timer.Tick += tick;
                 timer.Start();
             }
-            Program.Run(new string[0], new StringReader(script), output);
+            Program.Run(new[] { Room }, new Typed(script, opened), output);
             foreach (Timer timer in timers)
                 timer.Dispose();
             if (failure != null)
@@ -56,6 +62,13 @@ namespace LanmeZo.Tests
             if (pending.Count > 0)
                 throw new Exception(pending.Count + " step(s) found no window; output:\n" + output);
             return output.ToString();
+        }
+
+        private sealed class Typed : StringReader
+        {
+            private Action m_Opened;
+            public Typed(string script, Action opened) : base(script) { m_Opened = opened; }
+            public override string ReadLine() { m_Opened?.Invoke(); m_Opened = null; return base.ReadLine(); }
         }
 
         public static T Get<T>(this Control root, string name) where T : Control

@@ -7,8 +7,6 @@ namespace LanmeZo.Tests
 {
     public class SkyTabTests
     {
-        public SkyTabTests() { ArScene.Reset(); }
-
         private static void Click(Control dial, int x, int y)
         {
             dial.Raise("OnMouseDown", new MouseEventArgs(MouseButtons.Left, 1, x, y, 0));

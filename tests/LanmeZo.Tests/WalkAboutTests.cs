@@ -8,14 +8,14 @@ namespace LanmeZo.Tests
 {
     public unsafe class WalkAboutTests
     {
-        public WalkAboutTests() { ArScene.Reset(); }
-
         [Fact]
         public void WalkSetViewNameItAndRaytrace()
         {
-            ArScene.Current.Settings->m_Res.m_Width = 160;
-            ArScene.Current.Settings->m_Res.m_Height = 120;
-            Session.Run("WALKABOUT\n", f =>
+            Session.Run(() =>
+            {
+                ArScene.Current.Settings->m_Res.m_Width = 160;
+                ArScene.Current.Settings->m_Res.m_Height = 120;
+            }, "WALKABOUT\n", f =>
             {
                 NavDisplay display = f.Field<NavDisplay>("m_pDisplay");
                 Assert.Equal(display.Width * 3 / 4, display.Height);

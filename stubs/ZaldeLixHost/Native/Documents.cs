@@ -57,6 +57,9 @@ namespace ZaldeLix.Host
         public static IReadOnlyList<HostDocument> Documents => s_documents;
         public static HostDocument Current { get; private set; }
 
+        /// <summary>Told of each drawing opened or begun, with the file it was read from: the render module reads its scene there.</summary>
+        public static Action<string> Opened = file => { };
+
         /// <summary>Opens a drawing file, or a new drawing when the path is null (read from the template when one is named).</summary>
         public static HostDocument Open(string path, string template = null)
         {
@@ -79,6 +82,7 @@ namespace ZaldeLix.Host
                     throw;
                 }
             }
+            Opened(path ?? template);
             Reactors.EachEditor(opener, (r, v) =>
             {
                 var f = (delegate*<void*, char*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->endDwgOpen;
