@@ -4,12 +4,13 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using StbImageSharp;
 
 namespace ArWrapX64
 {
     internal static unsafe class ArRaytracer
     {
-        private static readonly Dictionary<string, Bitmap> s_Images = new Dictionary<string, Bitmap>();
+        private static readonly Dictionary<string, ImageResultFloat> s_Images = new Dictionary<string, ImageResultFloat>();
 
         /// <summary>Fills a 32-bit BGRA image, one ray a pixel.</summary>
         public static void Render(ArScene scene, ArCamera cam, int width, int height, byte* bits, int stride)
@@ -114,7 +115,7 @@ namespace ArWrapX64
         private static float[] Sky(ArSky sky, double[] d, double sx, double sy)
         {
             float[] c = null;
-            Bitmap image = sky.Kind == 0 ? null : Image(sky.Kind == 1 ? sky.HdrFile : sky.ImageFile);
+            ImageResultFloat image = sky.Kind == 0 ? null : Image(sky.Kind == 1 ? sky.HdrFile : sky.ImageFile);
             if (image != null)
             {
                 double az = (Math.Atan2(d[0], d[1]) * 180 / Math.PI + 360) % 360, el = Math.Asin(d[2]) * 180 / Math.PI;
@@ -137,8 +138,8 @@ namespace ArWrapX64
                 }
                 if (v >= 0 && v <= 1)
                 {
-                    Color px = image.GetPixel((int)(u * (image.Width - 1)), (int)(v * (image.Height - 1)));
-                    c = new[] { px.R / 255f, px.G / 255f, px.B / 255f };
+                    int px = ((int)(v * (image.Height - 1)) * image.Width + (int)(u * (image.Width - 1))) * 3;
+                    c = new[] { image.Data[px], image.Data[px + 1], image.Data[px + 2] };
                 }
             }
             if (c == null)
@@ -151,15 +152,26 @@ namespace ArWrapX64
             return c;
         }
 
-        private static Bitmap Image(string file)
+        /// <summary>A sky image as RGB floats: a Radiance .hdr as it is stored, the common formats scaled to 0..1.</summary>
+        private static ImageResultFloat Image(string file)
         {
-            Bitmap image;
+            ImageResultFloat image;
             if (string.IsNullOrEmpty(file) || !File.Exists(file))
                 return null;
             if (!s_Images.TryGetValue(file, out image))
             {
-                try { image = new Bitmap(file); }
-                catch (ArgumentException) { image = null; }
+                try
+                {
+                    using (Stream stream = File.OpenRead(file))
+                        if (string.Equals(Path.GetExtension(file), ".hdr", StringComparison.OrdinalIgnoreCase))
+                            image = ImageResultFloat.FromStream(stream, ColorComponents.RedGreenBlue);
+                        else
+                        {
+                            ImageResult bytes = ImageResult.FromStream(stream, ColorComponents.RedGreenBlue);
+                            image = new ImageResultFloat { Width = bytes.Width, Height = bytes.Height, Data = Array.ConvertAll(bytes.Data, b => b / 255f) };
+                        }
+                }
+                catch (InvalidOperationException) { image = null; }
                 s_Images[file] = image;
             }
             return image;
