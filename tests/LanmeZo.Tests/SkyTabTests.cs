@@ -21,7 +21,7 @@ namespace LanmeZo.Tests
                 f.Get<NumericUpDown>("Saturation").Value = 0.5m;
                 f.Get<CheckBox>("Mirror").Checked = true;
                 Control dial = f.Get<Control>("AzDisplay");
-                Click(dial, 0, dial.Width / 2);       // due west of the centre
+                Click(dial, 0, dial.Height / 2);      // due west of the centre
                 Assert.Equal(-90, (double)f.Get<NumericUpDown>("HdrRotation").Value, 0);
                 f.Close();
             });
@@ -42,7 +42,8 @@ namespace LanmeZo.Tests
                 Assert.False(f.Get<NumericUpDown>("XScale").Visible);
                 f.Get<NumericUpDown>("Top").Value = 30;
                 Control dial = f.Get<Control>("AzDisplay");
-                Click(dial, 0, dial.Width / 2);
+                Click(dial, 0, dial.Height / 2);
+                Assert.Equal(270, (double)f.Get<NumericUpDown>("ImageAz").Value, 0);
                 f.Get<Control>("AzDisplay").Raise("OnMouseMove", new MouseEventArgs(MouseButtons.Left, 0, dial.Width / 2 - 1, 0, 0));
                 f.Get<ComboBox>("Projection").SelectedIndex = 0;
                 Assert.True(f.Get<NumericUpDown>("XScale").Visible);

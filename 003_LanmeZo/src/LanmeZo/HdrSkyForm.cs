@@ -232,8 +232,8 @@ namespace LanmeZo
         }
         /// <summary>
         /// A left click turns the dial position into a compass angle: 0 is straight up, growing
-        /// clockwise. Example: a click at (100, 20) on a 116-wide dial gives centre 58, x = 42, y =
-        /// 38, and atan2(42, 38) of about 47.9 degrees.
+        /// clockwise. Example: a click at (100, 20) on a 116 by 110 dial gives centre (58, 55), x = 42,
+        /// y = 35, and atan2(42, 35) of about 50.2 degrees.
         /// </summary>
         private void AzimuthDisplay_MouseDown(object sender, MouseEventArgs e)
         {
@@ -241,7 +241,7 @@ namespace LanmeZo
             {
                 Rectangle clientRectangle = this.m_pAzimuthDisplay.ClientRectangle;
                 int xCenter = clientRectangle.Width >> 1;
-                int yCenter = clientRectangle.Width >> 1;
+                int yCenter = clientRectangle.Height >> 1;
                 int x = e.X - xCenter;
                 // Screen Y grows downward, so it is negated to make "up" positive.
                 int y = yCenter - e.Y;
@@ -259,7 +259,7 @@ namespace LanmeZo
             {
                 Rectangle clientRectangle = this.m_pAzimuthDisplay.ClientRectangle;
                 int xCenter = clientRectangle.Width >> 1;
-                int yCenter = clientRectangle.Width >> 1;
+                int yCenter = clientRectangle.Height >> 1;
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
                 decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);

@@ -325,8 +325,8 @@ namespace LanmeZo
         }
         /// <summary>
         /// Same mapping as the HDR panel: 0 degrees at the top of the dial, clockwise positive.
-        /// Example: on the 120-wide dial the centre is 60, so a click at (60, 0) gives atan2(0, 60)
-        /// = 0.
+        /// Example: on the 120 by 120 dial the centre is (60, 60), so a click at (60, 0) gives
+        /// atan2(0, 60) = 0.
         /// </summary>
         private void AzimuthDisplay_MouseDown(object sender, MouseEventArgs e)
         {
@@ -334,7 +334,7 @@ namespace LanmeZo
             {
                 Rectangle clientRectangle = this.m_pAzimuthDisplay.ClientRectangle;
                 int xCenter = clientRectangle.Width >> 1;
-                int yCenter = clientRectangle.Width >> 1;
+                int yCenter = clientRectangle.Height >> 1;
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
                 decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
@@ -353,7 +353,7 @@ namespace LanmeZo
             {
                 Rectangle clientRectangle = this.m_pAzimuthDisplay.ClientRectangle;
                 int xCenter = clientRectangle.Width >> 1;
-                int yCenter = clientRectangle.Width >> 1;
+                int yCenter = clientRectangle.Height >> 1;
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
                 decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
