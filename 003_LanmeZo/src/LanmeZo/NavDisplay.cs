@@ -16,8 +16,8 @@ namespace LanmeZo
 
 		protected override void OnPaint(PaintEventArgs e)
 		{
-			/* Send event back to our form. */
-			this.RaisePaintEvent(this, e);
+			/* The control's Paint handlers (our form's) draw the view. */
+			base.OnPaint(e);
 		}
 
 		protected override bool IsInputKey(Keys keyData)
