@@ -73,7 +73,7 @@ namespace ArWrapX64
         public int m_Total, m_Width, m_Height;
         public float m_PageWidth, m_PageHeight;
         public int m_Units;         // 0 inches, 1 centimeters
-        public int m_Density;       // pixels per unit
+        public float m_Density;     // pixels per unit
         public float m_ViewAspect;  // width / height of the viewport
     }
 

@@ -52,14 +52,15 @@ namespace LanmeZo.Tests
                 Assert.Equal(150000, f.Get<NumericUpDown>("totalPixels").Value);
                 f.Get<ComboBox>("pageUnits").SelectedIndex = 1;
                 Assert.Equal(12.7m, f.Get<NumericUpDown>("pageWidth").Value);
-                Assert.Equal(39, f.Get<NumericUpDown>("pageDensity").Value);
+                Assert.Equal(39.37m, f.Get<NumericUpDown>("pageDensity").Value);
+                Assert.Equal(500, f.Get<NumericUpDown>("pixelWidth").Value);
                 f.Close();
             });
             Assert.Equal(2, Res->m_Mode);
             Assert.Equal(1, Res->m_Units);
             Assert.Equal(12.7f, Res->m_PageWidth, 3);
-            Assert.Equal(39, Res->m_Density);
-            Assert.Equal(495, Res->m_Width);     // 12.7 cm at 39 a centimeter
+            Assert.Equal(39.37f, Res->m_Density, 3);
+            Assert.Equal(500, Res->m_Width);     // 12.7 cm at 39.37 a centimeter
         }
     }
 }

@@ -555,9 +555,11 @@ namespace LanmeZo
             this.pageHeight.Maximum = new decimal(1000);
             this.pageHeight.DecimalPlaces = 2;
 
-            // Density accepts 0 to 10000. Zero is allowed here.
+            // Density accepts 0 to 10000 with two decimals, so a change of units keeps the pixels.
+            // Zero is allowed here.
             this.pageDensity.Minimum = value;
             this.pageDensity.Maximum = num2;
+            this.pageDensity.DecimalPlaces = 2;
             this.pageUnits.Items.Add("Inches");
             this.pageUnits.Items.Add("Centimeters");
             this.DepthOfField.DecimalPlaces = 3;

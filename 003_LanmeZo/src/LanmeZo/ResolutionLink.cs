@@ -75,7 +75,7 @@ namespace LanmeZo
 			{
 				res->m_PageWidth = (float)m_PageWidth.Value;
 				res->m_PageHeight = (float)m_PageHeight.Value;
-				res->m_Density = (int)m_Density.Value;
+				res->m_Density = (float)m_Density.Value;
 				width = (int)Math.Round(res->m_PageWidth * res->m_Density);
 				height = (int)Math.Round(res->m_PageHeight * res->m_Density);
 			}
@@ -104,7 +104,7 @@ namespace LanmeZo
 			m_Busy = true;
 			UpDown.Set(m_PageWidth, Math.Round(res->m_PageWidth * factor, 2));
 			UpDown.Set(m_PageHeight, Math.Round(res->m_PageHeight * factor, 2));
-			UpDown.Set(m_Density, Math.Round(res->m_Density / factor));
+			UpDown.Set(m_Density, Math.Round(res->m_Density / factor, 2));
 			m_Busy = false;
 			if (res->m_Mode == 2)
 			{
@@ -114,7 +114,7 @@ namespace LanmeZo
 			{
 				res->m_PageWidth = (float)m_PageWidth.Value;
 				res->m_PageHeight = (float)m_PageHeight.Value;
-				res->m_Density = (int)m_Density.Value;
+				res->m_Density = (float)m_Density.Value;
 			}
 		}
 
