@@ -154,7 +154,7 @@ namespace ArWrapX64
             return null;
         }
 
-        /// <summary>The material editor: asks for the colour; Enter keeps it. 0 when cancelled.</summary>
+        /// <summary>The material editor: asks for the colour (a line that is none is told and asked again); Enter keeps it. 0 when cancelled.</summary>
         public int EditMaterial(CArMaterial* m)
         {
             string answer = ArHost.Prompt("Color of " + m->GetName() + " <" + Rgb(m) + ">: ");
@@ -163,8 +163,15 @@ namespace ArWrapX64
             if (answer.Length > 0)
             {
                 string[] parts = answer.Split(',');
+                float[] rgb = new float[3];
                 for (int i = 0; i < 3 && i < parts.Length; i++)
-                    m->m_Color[i] = float.Parse(parts[i], CultureInfo.InvariantCulture);
+                    if (!float.TryParse(parts[i], NumberStyles.Float, CultureInfo.InvariantCulture, out rgb[i]))
+                    {
+                        ArHost.Write("Requires a color as r,g,b." + Environment.NewLine);
+                        return EditMaterial(m);
+                    }
+                for (int i = 0; i < 3 && i < parts.Length; i++)
+                    m->m_Color[i] = rgb[i];
             }
             return 1;
         }
