@@ -152,7 +152,7 @@ namespace ArWrapX64
             return c;
         }
 
-        /// <summary>A sky image as RGB floats: a Radiance .hdr as it is stored, the common formats scaled to 0..1.</summary>
+        /// <summary>A sky image as RGB floats: a Radiance .hdr as it is stored (StbImageSharp), the other formats read by System.Drawing and scaled to 0..1.</summary>
         private static ImageResultFloat Image(string file)
         {
             ImageResultFloat image;
@@ -162,16 +162,22 @@ namespace ArWrapX64
             {
                 try
                 {
-                    using (Stream stream = File.OpenRead(file))
-                        if (string.Equals(Path.GetExtension(file), ".hdr", StringComparison.OrdinalIgnoreCase))
+                    if (string.Equals(Path.GetExtension(file), ".hdr", StringComparison.OrdinalIgnoreCase))
+                        using (Stream stream = File.OpenRead(file))
                             image = ImageResultFloat.FromStream(stream, ColorComponents.RedGreenBlue);
-                        else
+                    else
+                        using (Bitmap bitmap = new Bitmap(file))
                         {
-                            ImageResult bytes = ImageResult.FromStream(stream, ColorComponents.RedGreenBlue);
-                            image = new ImageResultFloat { Width = bytes.Width, Height = bytes.Height, Data = Array.ConvertAll(bytes.Data, b => b / 255f) };
+                            image = new ImageResultFloat { Width = bitmap.Width, Height = bitmap.Height, Data = new float[bitmap.Width * bitmap.Height * 3] };
+                            for (int i = 0; i < image.Data.Length; i += 3)
+                            {
+                                Color px = bitmap.GetPixel(i / 3 % bitmap.Width, i / 3 / bitmap.Width);
+                                image.Data[i] = px.R / 255f; image.Data[i + 1] = px.G / 255f; image.Data[i + 2] = px.B / 255f;
+                            }
                         }
                 }
                 catch (InvalidOperationException) { image = null; }
+                catch (ArgumentException) { image = null; }
                 s_Images[file] = image;
             }
             return image;

@@ -52,16 +52,39 @@ namespace ArWrapX64
     public sealed unsafe class ArScene
     {
         public static ArScene Current { get; private set; } = new ArScene();
+        private static readonly Dictionary<object, ArScene> s_Scenes = new Dictionary<object, ArScene>();
 
-        /// <summary>Drops the scene and starts the one of the drawing read from a file (none: an empty scene).</summary>
-        public static void Reset(string drawing)
+        /// <summary>Starts the scene of a drawing just opened, read from its file (none: an empty scene).</summary>
+        public static void Open(object drawing, string file)
         {
-            ArScene old = Current;
-            Current = new ArScene();
-            foreach (IntPtr p in old.m_Blocks) Marshal.FreeHGlobal(p);
-            if (!string.IsNullOrEmpty(drawing))
-                foreach (string line in File.ReadAllLines(drawing))
-                    Current.ReadLine(line);
+            ArScene scene = s_Scenes[drawing] = new ArScene();
+            if (!string.IsNullOrEmpty(file))
+                foreach (string line in File.ReadAllLines(file))
+                    scene.ReadLine(line);
+        }
+
+        /// <summary>Makes the scene of the drawing that became active the current one.</summary>
+        public static void Activate(object drawing)
+        {
+            ArScene scene;
+            if (!s_Scenes.TryGetValue(drawing, out scene))
+                return;
+            if (!s_Scenes.ContainsValue(Current))
+                Current.Free();
+            Current = scene;
+        }
+
+        /// <summary>Frees the scene of a drawing that closed; the current one stays in use until another drawing becomes active.</summary>
+        public static void Close(object drawing)
+        {
+            ArScene scene;
+            if (s_Scenes.TryGetValue(drawing, out scene) && s_Scenes.Remove(drawing) && scene != Current)
+                scene.Free();
+        }
+
+        private void Free()
+        {
+            foreach (IntPtr p in m_Blocks) Marshal.FreeHGlobal(p);
         }
 
         /// <summary>

@@ -17,7 +17,9 @@ namespace ZaldeLix.Host
             ArHost.Prompt = CommandLine.Prompt;
             ArHost.Write = CommandLine.Write;
             ArHost.ShowRenderWindow = ShowRenderWindow;
-            DocManager.Opened = ArScene.Reset;
+            DocManager.Opened = ArScene.Open;
+            DocManager.Activated = ArScene.Activate;
+            DocManager.Closed = ArScene.Close;
             table["LIGHTPROPS"] = LightProps;
             table["DELETELIGHT"] = DeleteLight;
             table["HDRSKY"] = HdrSky;

@@ -87,13 +87,14 @@ namespace LanmeZo.Tests
                 lists.Add(f.Get<ListView>("materialList").Items.Cast<ListViewItem>().Select(i => i.Text).ToArray());
                 f.Close();
             };
-            Session.Run("MATERIALS\nOPEN " + other + "\nMATERIALS\nLIGHTPROPS Box\nNEW\n", materials, materials, f =>
+            Session.Run("MATERIALS\nOPEN " + other + "\nMATERIALS\nLIGHTPROPS Box\nSWITCH room.dwg\nMATERIALS\nNEW\n", materials, materials, f =>
             {
                 Assert.Equal("Box", f.Get<TextBox>("NameEdit").Text);
                 f.Close();
-            });
+            }, materials);
             Assert.Equal(new[] { "Oak", "Steel", "White" }, lists[0]);
             Assert.Equal(new[] { "Red" }, lists[1]);
+            Assert.Equal(lists[0], lists[2]);
             Assert.Empty(ArScene.Current.Objects);
         }
 

@@ -58,7 +58,9 @@ namespace ZaldeLix.Host
         public static HostDocument Current { get; private set; }
 
         /// <summary>Told of each drawing opened or begun, with the file it was read from: the render module reads its scene there.</summary>
-        public static Action<string> Opened = file => { };
+        public static Action<HostDocument, string> Opened = (doc, file) => { };
+        /// <summary>Told of the drawing that became active, and of each drawing closed: the render module keeps a scene per drawing.</summary>
+        public static Action<HostDocument> Activated = doc => { }, Closed = doc => { };
 
         /// <summary>Opens a drawing file, or a new drawing when the path is null (read from the template when one is named).</summary>
         public static HostDocument Open(string path, string template = null)
@@ -82,7 +84,7 @@ namespace ZaldeLix.Host
                     throw;
                 }
             }
-            Opened(path ?? template);
+            Opened(doc, path ?? template);
             Reactors.EachEditor(opener, (r, v) =>
             {
                 var f = (delegate*<void*, char*, ZcDbDatabase*, void>)((ZcEditorReactorVtbl*)v)->endDwgOpen;
@@ -107,6 +109,7 @@ namespace ZaldeLix.Host
             HostApplicationServices.WorkingDatabase = doc?.Database;
             if (doc != null)
             {
+                Activated(doc);
                 Reactors.EachDocManager((r, v) => Call(((ZcApDocManagerReactorVtbl*)v)->documentActivated, r, doc.Pointer));
                 Reactors.EachDocManager((r, v) => Call(((ZcApDocManagerReactorVtbl*)v)->documentBecameCurrent, r, doc.Pointer));
             }
@@ -143,6 +146,7 @@ namespace ZaldeLix.Host
                 HostApplicationServices.WorkingDatabase = null;
             }
             doc.Release();
+            Closed(doc);
             Reactors.EachDocManager((r, v) => CallString(((ZcApDocManagerReactorVtbl*)v)->documentDestroyed, r, name));
             if (Current == null && s_documents.Count > 0)
                 Activate(s_documents[s_documents.Count - 1]);
