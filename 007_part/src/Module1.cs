@@ -556,7 +556,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Database_HasWorkspace(ZcadCuixInterOpDatabase* p, char* pWorkspace, int bVisibleOnly)
     {
-		if (!(0 == (nint)pWorkspace) && *(ushort*)pWorkspace != 0)
+		if (!(0 == (nint)pWorkspace) && *(ushort*)pWorkspace != 0 && null != (object)DatabaseRootValue((l*)((nint)p + 4)))
 		{
 			bool containVisibilityFlag = bVisibleOnly != 0;
 			string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
