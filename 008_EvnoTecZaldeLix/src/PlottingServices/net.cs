@@ -1073,7 +1073,10 @@ namespace EvnoTec.ZaldeLix.Publishing
         // appends, and other values are ignored without error.
         if ((null != value) && (index <= m_ALattributes.Count))
         {
-          this.m_ALattributes.Insert(index, value);
+          if (index < m_ALattributes.Count)
+            this.m_ALattributes[index] = value;
+          else
+            this.m_ALattributes.Insert(index, value);
         }
       }
     }
@@ -1309,7 +1312,10 @@ namespace EvnoTec.ZaldeLix.Publishing
         // appends.
         if (null != value && index <= this.m_ALproperties.Count)
         {
-          this.m_ALproperties.Insert(index, value);
+          if (index < this.m_ALproperties.Count)
+            this.m_ALproperties[index] = value;
+          else
+            this.m_ALproperties.Insert(index, value);
         }
       }
     }
