@@ -11,11 +11,13 @@ internal partial class Module1
     /// </summary>
     internal static readonly int PtrScale = IntPtr.Size / 4;
 
-    /// <summary>The x86 offsets of the menu item's strings, each a malloc'd copy that iz frees.</summary>
+    /// <summary>
+    /// The x86 offsets of the menu item's strings, each a malloc'd copy that MenuItemDestruct frees.
+    /// </summary>
     private static readonly int[] MenuItemStrings = { 4, 8, 12, 48, 68, 72, 76, 80, 84, 88, 116, 120, 124, 128, 132, 136, 140, 144, 156 };
 
     /// <summary>The shared manager, made on first use.</summary>
-    internal unsafe static ZcadCuiManager* eg;
+    internal unsafe static ZcadCuiManager* SharedCuiManager;
 
     /// <summary>operator new and malloc: native memory, zeroed.</summary>
     internal unsafe static void* AllocZeroed(uint size)
@@ -29,17 +31,17 @@ internal partial class Module1
     }
 
     /// <summary>Builds the manager in p: a new ZwCui.Manager held at +4, no main database yet.</summary>
-    internal unsafe static ZcadCuiManager* mj(ZcadCuiManager* p)
+    internal unsafe static ZcadCuiManager* ManagerConstruct(ZcadCuiManager* p)
     {
-        ManagerRootAssign(ManagerRootInit((av*)((nint)p + 4)), new ZwCui.Manager());
+        ManagerRootAssign(ManagerRootInit((ManagerRoot*)((nint)p + 4)), new ZwCui.Manager());
         return p;
     }
 
     /// <summary>Tears the manager down: its main database, then the hold on the ZwCui.Manager.</summary>
-    internal unsafe static void mk(ZcadCuiManager* p)
+    internal unsafe static void ManagerDestruct(ZcadCuiManager* p)
     {
         Manager_FreeMainDatabase(p);
-        ManagerRootFree((av*)((nint)p + 4));
+        ManagerRootFree((ManagerRoot*)((nint)p + 4));
     }
 
     private unsafe static void Manager_FreeMainDatabase(ZcadCuiManager* p)
@@ -47,7 +49,7 @@ internal partial class Module1
         ZcadCuixInterOpDatabase** mainDatabase = (ZcadCuixInterOpDatabase**)((nint)p + 8 * PtrScale);
         if (*mainDatabase != null)
         {
-            gc(*mainDatabase);
+            DatabaseDestruct(*mainDatabase);
             delete((void*)*mainDatabase);
             *mainDatabase = null;
         }
@@ -62,9 +64,9 @@ internal partial class Module1
     }
 
     /// <summary>Tears a database object down: frees the hold on its ZcUd.Database.</summary>
-    internal unsafe static void gc(ZcadCuixInterOpDatabase* p)
+    internal unsafe static void DatabaseDestruct(ZcadCuixInterOpDatabase* p)
     {
-        DatabaseRootFree((l*)((nint)p + 4));
+        DatabaseRootFree((DatabaseRoot*)((nint)p + 4));
     }
 
     /// <summary>
@@ -73,7 +75,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static ZuIp.FilerStatus Manager_LoadCuix(ZcadCuiManager* p, char* pCuixFile)
     {
-        ZwCui.Manager manager = ManagerRootTarget((av*)((nint)p + 4));
+        ZwCui.Manager manager = ManagerRootTarget((ManagerRoot*)((nint)p + 4));
         ZuIp.FilerStatus status = ConvertFilerStatus(manager.loadCuix(PtrToString(pCuixFile)));
         if (status == ZuIp.FilerStatus.Ok)
         {
@@ -108,7 +110,7 @@ internal partial class Module1
 
     private unsafe static MenuGroup Database_FindMenuGroup(ZcadCuixInterOpDatabase* p, char* pMenuGroupName)
     {
-        l* pDatabase = (l*)((nint)p + 4);
+        DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
         if (null == (object)DatabaseRootValue(pDatabase))
         {
             return null;
@@ -205,19 +207,19 @@ internal partial class Module1
         if (pParent != null)
         {
             MenuItem_SetParentItem(item, (IZcadClassicMenuItem*)pParent);
-            ItemVectorPushBack((std.af*)((nint)pParent + 24 * PtrScale), (IZcadClassicMenuItem**)&item);
+            ItemVectorPushBack((std.ItemVector*)((nint)pParent + 24 * PtrScale), (IZcadClassicMenuItem**)&item);
         }
         return item;
     }
 
     /// <summary>Reads one image item of an image menu into a new child of pChildMenuItem.</summary>
-    internal unsafe static void gs(ZcadCuixInterOpDatabase* p, ImageMenuItem imageMenuItem, char* pMenuGroupName, ZcadClassicMenuItemInterOp* pChildMenuItem)
+    internal unsafe static void Database_ReadImageMenuItem(ZcadCuixInterOpDatabase* p, ImageMenuItem imageMenuItem, char* pMenuGroupName, ZcadClassicMenuItemInterOp* pChildMenuItem)
     {
         Database_NewMenuItem(p, eClassicUiType.ImageMenuItem, imageMenuItem, pMenuGroupName, pChildMenuItem);
     }
 
     /// <summary>Fills an item from the macro it runs: the command string and the help text.</summary>
-    internal unsafe static void hd(ZcadCuixInterOpDatabase* p, Macro macro, ZcadClassicMenuItemInterOp* pChildMenuItem)
+    internal unsafe static void Database_ReadMacro(ZcadCuixInterOpDatabase* p, Macro macro, ZcadClassicMenuItemInterOp* pChildMenuItem)
     {
         fixed (char* pCommand = macro.Command, pHelpText = macro.HelpString)
         {
@@ -233,15 +235,15 @@ internal partial class Module1
     }
 
     /// <summary>Tears an item down: releases its children, empties both vectors and frees its strings.</summary>
-    internal unsafe static void iz(ZcadClassicMenuItemInterOp* p)
+    internal unsafe static void MenuItemDestruct(ZcadClassicMenuItemInterOp* p)
     {
         int childCount = MenuItem_GetChildCount(p);
         for (int index = 0; index < childCount; index++)
         {
             Database_ReleaseMenuItem(null, (IZcadClassicInterOpMenuItem*)MenuItem_GetChild(p, index));
         }
-        ItemVectorTidy((std.af*)((nint)p + 24 * PtrScale));
-        StringVectorTidy((std.m*)((nint)p + 52 * PtrScale));
+        ItemVectorTidy((std.ItemVector*)((nint)p + 24 * PtrScale));
+        StringVectorTidy((std.StringVector*)((nint)p + 52 * PtrScale));
         foreach (int offset in MenuItemStrings)
         {
             char** field = (char**)((nint)p + offset * PtrScale);
@@ -253,12 +255,12 @@ internal partial class Module1
         }
     }
 
-    internal unsafe static void ik(std.m* p, uint count)
+    internal unsafe static void StringVectorGrow(std.StringVector* p, uint count)
     {
         VectorGrow(p, count);
     }
 
-    internal unsafe static void mc(std.af* p, uint count)
+    internal unsafe static void ItemVectorGrow(std.ItemVector* p, uint count)
     {
         VectorGrow(p, count);
     }

@@ -194,14 +194,14 @@ internal partial class Module1
 	}
 
     /// <summary>
-    /// Runs the item teardown (iz) before delete, so the item releases what it holds before its own
-    /// memory goes.
+    /// Runs the item teardown (MenuItemDestruct) before delete, so the item releases what it holds
+    /// before its own memory goes.
     /// </summary>
     internal unsafe static void Database_ReleaseMenuItem(ZcadCuixInterOpDatabase* p, IZcadClassicInterOpMenuItem* pInterOpObj)
     {
 		if (!(0 == (nint)pInterOpObj))
 		{
-			iz((ZcadClassicMenuItemInterOp*)pInterOpObj);
+			MenuItemDestruct((ZcadClassicMenuItemInterOp*)pInterOpObj);
 			delete((void*)pInterOpObj);
 		}
 	}
@@ -320,8 +320,8 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// Only children whose Name is exactly "ImageMenuItem" are passed on to gs. Other children and
-    /// null slots are skipped.
+    /// Only children whose Name is exactly "ImageMenuItem" are passed on to
+    /// Database_ReadImageMenuItem. Other children and null slots are skipped.
     /// </summary>
     internal unsafe static void Database_ReadImageMenu(ZcadCuixInterOpDatabase* p, ImageMenu imageMenu, char* pMenuGroupName, ZcadClassicMenuItemInterOp* pChildMenuItem)
     {
@@ -344,7 +344,7 @@ internal partial class Module1
 						ImageMenuItem imageMenuItem = (ImageMenuItem)(object)cuiObject;
 						if ((object)imageMenuItem != null)
 						{
-							gs(p, imageMenuItem, pMenuGroupName, pChildMenuItem);
+							Database_ReadImageMenuItem(p, imageMenuItem, pMenuGroupName, pChildMenuItem);
 						}
 					}
 				}
@@ -354,13 +354,14 @@ internal partial class Module1
 
     /// <summary>
     /// Every macro in every macro group of the named menu group is checked. Each one whose UID
-    /// equals sMenuMacroID is passed to hd, so a duplicate UID is handled more than once.
+    /// equals sMenuMacroID is passed to Database_ReadMacro, so a duplicate UID is handled more
+    /// than once.
     /// </summary>
     internal unsafe static void Database_ReadMenuMacro(ZcadCuixInterOpDatabase* p, string sMenuMacroID, char* pMenuGroupName, ZcadClassicMenuItemInterOp* pChildMenuItem)
     {
 		// The managed database is held through a GCHandle stored 4 bytes into the native object.
 		// With no database attached, nothing is read.
-		if (null != (object)DatabaseRootValue((l*)((nint)p + 4)) && !(sMenuMacroID == (string)null))
+		if (null != (object)DatabaseRootValue((DatabaseRoot*)((nint)p + 4)) && !(sMenuMacroID == (string)null))
 		{
 			string text;
 			// A null or empty group name becomes "", and that is used for the lookup.
@@ -372,7 +373,7 @@ internal partial class Module1
 			{
 				text = "";
 			}
-			MenuGroup menuGroupByName = DatabaseRootTarget((l*)((nint)p + 4)).GetMenuGroupByName(text);
+			MenuGroup menuGroupByName = DatabaseRootTarget((DatabaseRoot*)((nint)p + 4)).GetMenuGroupByName(text);
 			if ((object)menuGroupByName == null)
 			{
 				return;
@@ -407,7 +408,7 @@ internal partial class Module1
 							Macro macro = menuMacro.Macro;
 							if ((object)macro != null)
 							{
-								hd(p, macro, pChildMenuItem);
+								Database_ReadMacro(p, macro, pChildMenuItem);
 							}
 						}
 					}
@@ -431,24 +432,24 @@ internal partial class Module1
 				if (sNameRefValue.Contains("~"))
 				{
 					// The enable part runs up to and including the first ")" after "~". For
-					// "$(x,~y)Open", num=4 and num2=1, so it gives "$(x,~y)" and a display name of
+					// "$(x,~y)Open", tilde=4 and close=1, so it gives "$(x,~y)" and a display name of
 					// "Open".
-					int num = sNameRefValue.IndexOf("~");
-					int num2 = sNameRefValue.Substring(num + 1, sNameRefValue.Length - num - 1).IndexOf(")");
-					sDclForEnable = sNameRefValue.Substring(0, num + num2 + 2);
+					int tilde = sNameRefValue.IndexOf("~");
+					int close = sNameRefValue.Substring(tilde + 1, sNameRefValue.Length - tilde - 1).IndexOf(")");
+					sDclForEnable = sNameRefValue.Substring(0, tilde + close + 2);
 					sDclForCheck = null;
-					sDisplayName = sNameRefValue.Substring(num + num2 + 2, sNameRefValue.Length + (-2 - num2 - num));
+					sDisplayName = sNameRefValue.Substring(tilde + close + 2, sNameRefValue.Length + (-2 - close - tilde));
 				}
 				else if (sNameRefValue.Contains("!."))
 				{
 					// The check part runs up to and including the first ")" after "!.". For
-					// "$(!.a)Copy", num3=2 and num4=1, so it gives "$(!.a)" and a display name of
+					// "$(!.a)Copy", bang=2 and close=1, so it gives "$(!.a)" and a display name of
 					// "Copy".
-					int num3 = sNameRefValue.IndexOf("!.");
-					int num4 = sNameRefValue.Substring(num3 + 2, sNameRefValue.Length + (-2 - num3)).IndexOf(")");
+					int bang = sNameRefValue.IndexOf("!.");
+					int close = sNameRefValue.Substring(bang + 2, sNameRefValue.Length + (-2 - bang)).IndexOf(")");
 					sDclForEnable = null;
-					sDclForCheck = sNameRefValue.Substring(0, num3 + num4 + 3);
-					sDisplayName = sNameRefValue.Substring(num3 + num4 + 3, sNameRefValue.Length + (-3 - num4 - num3));
+					sDclForCheck = sNameRefValue.Substring(0, bang + close + 3);
+					sDisplayName = sNameRefValue.Substring(bang + close + 3, sNameRefValue.Length + (-3 - close - bang));
 				}
 				else
 				{
@@ -473,11 +474,11 @@ internal partial class Module1
     internal unsafe static uint Database_GetWorkspaceNames(ZcadCuixInterOpDatabase* p, char* pWorkspace, char** pNameBuf, uint nBufSize)
     {
 		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((l*)pDatabase))
+		if (null == (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
 		{
 			return 0u;
 		}
-		WorkspaceRoot workspaceRoot = DatabaseRootTarget((l*)pDatabase).WorkspaceRoot;
+		WorkspaceRoot workspaceRoot = DatabaseRootTarget((DatabaseRoot*)pDatabase).WorkspaceRoot;
 		if ((object)workspaceRoot == null)
 		{
 			return 0u;
@@ -556,11 +557,11 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Database_HasWorkspace(ZcadCuixInterOpDatabase* p, char* pWorkspace, int bVisibleOnly)
     {
-		if (!(0 == (nint)pWorkspace) && *(ushort*)pWorkspace != 0 && null != (object)DatabaseRootValue((l*)((nint)p + 4)))
+		if (!(0 == (nint)pWorkspace) && *(ushort*)pWorkspace != 0 && null != (object)DatabaseRootValue((DatabaseRoot*)((nint)p + 4)))
 		{
 			bool containVisibilityFlag = bVisibleOnly != 0;
 			string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
-			return DatabaseRootTarget((l*)((nint)p + 4)).hasWorkSpace(workspace, containVisibilityFlag) ? 1 : 0;
+			return DatabaseRootTarget((DatabaseRoot*)((nint)p + 4)).hasWorkSpace(workspace, containVisibilityFlag) ? 1 : 0;
 		}
 		return 0;
 	}
@@ -568,14 +569,14 @@ internal partial class Module1
     internal unsafe static int Database_IsMenubarVisible(ZcadCuixInterOpDatabase* p, char* pWorkspace)
     {
 		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null != (object)DatabaseRootValue((l*)pDatabase))
+		if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
 		{
 			if (!(0 == (nint)pWorkspace))
 			{
 				if (*(ushort*)pWorkspace != 0)
 				{
 					string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
-					return DatabaseRootTarget((l*)pDatabase).isMenubarVisible(workspace) ? 1 : 0;
+					return DatabaseRootTarget((DatabaseRoot*)pDatabase).isMenubarVisible(workspace) ? 1 : 0;
 				}
 			}
 		}
@@ -585,14 +586,14 @@ internal partial class Module1
     internal unsafe static int Database_IsNavigationBarVisible(ZcadCuixInterOpDatabase* p, char* pWorkspace)
     {
 		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null != (object)DatabaseRootValue((l*)pDatabase))
+		if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
 		{
 			if (!(0 == (nint)pWorkspace))
 			{
 				if (*(ushort*)pWorkspace != 0)
 				{
 					string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
-					return DatabaseRootTarget((l*)pDatabase).isNavigationBarVisible(workspace) ? 1 : 0;
+					return DatabaseRootTarget((DatabaseRoot*)pDatabase).isNavigationBarVisible(workspace) ? 1 : 0;
 				}
 			}
 		}
@@ -610,7 +611,7 @@ internal partial class Module1
 			{
 				string workspaceName;
 				ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-				if (null != (object)DatabaseRootValue((l*)pDatabase))
+				if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
 				{
 					if (*(ushort*)pWorkspace != 0)
 					{
@@ -620,7 +621,7 @@ internal partial class Module1
 					{
 						workspaceName = "";
 					}
-					if (!DatabaseRootTarget((l*)pDatabase).isRibbonMenuBarVisible(workspaceName))
+					if (!DatabaseRootTarget((DatabaseRoot*)pDatabase).isRibbonMenuBarVisible(workspaceName))
 					{
 						return 0;
 					}
@@ -639,12 +640,12 @@ internal partial class Module1
     {
 		*(short*)buf = 0;
 		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((l*)pDatabase))
+		if (null == (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
 		{
 			return 0u;
 		}
 		// A path of 1023 or more characters fails the copy and returns 0.
-		if (CopyStringToBuffer(buf, 1023, DatabaseRootTarget((l*)pDatabase).CuixFilePathName) != 0)
+		if (CopyStringToBuffer(buf, 1023, DatabaseRootTarget((DatabaseRoot*)pDatabase).CuixFilePathName) != 0)
 		{
 			char* ptr = buf;
 			while (*(short*)ptr != 0)
@@ -664,11 +665,11 @@ internal partial class Module1
     {
 		*(short*)buf = 0;
 		ZcadCuixInterOpDatabase* p2 = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((l*)p2))
+		if (null == (object)DatabaseRootValue((DatabaseRoot*)p2))
 		{
 			return 0u;
 		}
-		string defaultWorkspaceName = DatabaseRootTarget((l*)p2).DefaultWorkspaceName;
+		string defaultWorkspaceName = DatabaseRootTarget((DatabaseRoot*)p2).DefaultWorkspaceName;
 		if (string.IsNullOrEmpty(defaultWorkspaceName))
 		{
 			return 0u;
@@ -685,7 +686,7 @@ internal partial class Module1
     /// be freed separately.
     /// </summary>
     [SpecialName]
-    internal unsafe static l* DatabaseRootCopy(l* p, l* r)
+    internal unsafe static DatabaseRoot* DatabaseRootCopy(DatabaseRoot* p, DatabaseRoot* r)
     {
 		// Handles are stored as 32-bit ints in the native object, which ties this layout to 4-byte
 		// pointers.
@@ -697,7 +698,7 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal unsafe static void DatabaseRootFree(l* p)
+    internal unsafe static void DatabaseRootFree(DatabaseRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		((GCHandle)num).Free();
@@ -705,14 +706,14 @@ internal partial class Module1
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZcUd.Database DatabaseRootValue(l* p)
+    internal unsafe static ZcUd.Database DatabaseRootValue(DatabaseRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZcUd.Database)((GCHandle)num).Target;
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZcUd.Database DatabaseRootTarget(l* p)
+    internal unsafe static ZcUd.Database DatabaseRootTarget(DatabaseRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZcUd.Database)((GCHandle)num).Target;
@@ -722,7 +723,7 @@ internal partial class Module1
     /// Vector layout is first, last and end pointers in slots 0, 4 and 8. Storage is freed only
     /// when first is set, and afterwards all three are zeroed so the vector is empty.
     /// </summary>
-    internal unsafe static void StringVectorTidy(std.m* p)
+    internal unsafe static void StringVectorTidy(std.StringVector* p)
     {
 		if (*(nint*)p != 0)
 		{
@@ -736,9 +737,9 @@ internal partial class Module1
 
     /// <summary>
     /// Appends one pointer. When _Val points into the vector's own storage, its index is kept,
-    /// because growing (ik) can reallocate and leave _Val dangling.
+    /// because growing (StringVectorGrow) can reallocate and leave _Val dangling.
     /// </summary>
-    internal unsafe static void StringVectorPushBack(std.m* p, char** _Val)
+    internal unsafe static void StringVectorPushBack(std.StringVector* p, char** _Val)
     {
 		char** last = *(char***)((nint)p + 4 * PtrScale);
 		bool isInside = !(_Val >= last) && !(*(char***)p > _Val);
@@ -747,30 +748,30 @@ internal partial class Module1
 			int index = (int)(_Val - *(char***)p);
 			if (last == *(char***)((nint)p + 8 * PtrScale))
 			{
-				ik(p, 1u);
+				StringVectorGrow(p, 1u);
 			}
 			// Reads the source through the index after any growth, so it is taken from the new
 			// storage.
-			StringAllocatorConstructInside((std.n*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), *(char***)p + index);
+			StringAllocatorConstructInside((std.StringAllocator*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), *(char***)p + index);
 			*(char***)((nint)p + 4 * PtrScale) = *(char***)((nint)p + 4 * PtrScale) + 1;
 		}
 		else
 		{
 			if (last == *(char***)((nint)p + 8 * PtrScale))
 			{
-				ik(p, 1u);
+				StringVectorGrow(p, 1u);
 			}
-			StringAllocatorConstruct((std.n*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), _Val);
+			StringAllocatorConstruct((std.StringAllocator*)((nint)p + 12 * PtrScale), *(char***)((nint)p + 4 * PtrScale), _Val);
 			*(char***)((nint)p + 4 * PtrScale) = *(char***)((nint)p + 4 * PtrScale) + 1;
 		}
 	}
 
-    internal unsafe static void StringAllocatorDeallocate(std.n* p, char** _Ptr, uint count)
+    internal unsafe static void StringAllocatorDeallocate(std.StringAllocator* p, char** _Ptr, uint count)
     {
 		delete((void*)_Ptr);
 	}
 
-    internal unsafe static void StringAllocatorConstructInside(std.n* _Alval, char** _Pdest, char** _Src)
+    internal unsafe static void StringAllocatorConstructInside(std.StringAllocator* _Alval, char** _Pdest, char** _Src)
     {
 		char** ptr = _Pdest;
 		bool flag = false;
@@ -791,7 +792,7 @@ internal partial class Module1
 		}
 	}
 
-    internal unsafe static void StringAllocatorConstruct(std.n* _Alval, char** _Pdest, char** _Src)
+    internal unsafe static void StringAllocatorConstruct(std.StringAllocator* _Alval, char** _Pdest, char** _Src)
     {
 		void* ptr = _Pdest;
 		char** ptr2 = _Pdest;
@@ -817,7 +818,7 @@ internal partial class Module1
     /// Moves (_Last - _First) 4-byte pointers and returns the end of the destination. Three
     /// elements means 12 bytes, returning _Ptr + 3.
     /// </summary>
-    internal unsafe static char** StringVectorMoveRange(std.m* p, char** _First, char** _Last, char** _Ptr)
+    internal unsafe static char** StringVectorMoveRange(std.StringVector* p, char** _First, char** _Last, char** _Ptr)
     {
 		uint num = (uint)(int)((_Last - _First) * 4);
 		return (char**)((nint)memmove(_Ptr, _First, num) + (int)num);
@@ -1268,7 +1269,7 @@ internal partial class Module1
     /// <summary>
     /// Same layout and reset rules as StringVectorTidy, for the menu item pointer vector.
     /// </summary>
-    internal unsafe static void ItemVectorTidy(std.af* p)
+    internal unsafe static void ItemVectorTidy(std.ItemVector* p)
     {
 		if (*(nint*)p != 0)
 		{
@@ -1282,9 +1283,9 @@ internal partial class Module1
 
     /// <summary>
     /// Same aliasing rule as StringVectorPushBack. A source inside the vector is re-read by index
-    /// after mc may have reallocated.
+    /// after ItemVectorGrow may have reallocated.
     /// </summary>
-    internal unsafe static void ItemVectorPushBack(std.af* p, IZcadClassicMenuItem** _Val)
+    internal unsafe static void ItemVectorPushBack(std.ItemVector* p, IZcadClassicMenuItem** _Val)
     {
 		IZcadClassicMenuItem** last = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale);
 		bool isInside = !(_Val >= last) && !(*(IZcadClassicMenuItem***)p > _Val);
@@ -1293,28 +1294,28 @@ internal partial class Module1
 			int index = (int)(_Val - *(IZcadClassicMenuItem***)p);
 			if (last == *(IZcadClassicMenuItem***)((nint)p + 8 * PtrScale))
 			{
-				mc(p, 1u);
+				ItemVectorGrow(p, 1u);
 			}
-			ItemAllocatorConstructInside((std.ag*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), *(IZcadClassicMenuItem***)p + index);
+			ItemAllocatorConstructInside((std.ItemAllocator*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), *(IZcadClassicMenuItem***)p + index);
 			*(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) + 1;
 		}
 		else
 		{
 			if (last == *(IZcadClassicMenuItem***)((nint)p + 8 * PtrScale))
 			{
-				mc(p, 1u);
+				ItemVectorGrow(p, 1u);
 			}
-			ItemAllocatorConstruct((std.ag*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), _Val);
+			ItemAllocatorConstruct((std.ItemAllocator*)((nint)p + 12 * PtrScale), *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale), _Val);
 			*(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) = *(IZcadClassicMenuItem***)((nint)p + 4 * PtrScale) + 1;
 		}
 	}
 
-    internal unsafe static void ItemAllocatorDeallocate(std.ag* p, IZcadClassicMenuItem** _Ptr, uint count)
+    internal unsafe static void ItemAllocatorDeallocate(std.ItemAllocator* p, IZcadClassicMenuItem** _Ptr, uint count)
     {
 		delete((void*)_Ptr);
 	}
 
-    internal unsafe static void ItemAllocatorConstructInside(std.ag* _Alval, IZcadClassicMenuItem** _Pdest, IZcadClassicMenuItem** _Src)
+    internal unsafe static void ItemAllocatorConstructInside(std.ItemAllocator* _Alval, IZcadClassicMenuItem** _Pdest, IZcadClassicMenuItem** _Src)
     {
 		IZcadClassicMenuItem** ptr = _Pdest;
 		bool flag = false;
@@ -1335,7 +1336,7 @@ internal partial class Module1
 		}
 	}
 
-    internal unsafe static void ItemAllocatorConstruct(std.ag* _Alval, IZcadClassicMenuItem** _Pdest, IZcadClassicMenuItem** _Src)
+    internal unsafe static void ItemAllocatorConstruct(std.ItemAllocator* _Alval, IZcadClassicMenuItem** _Pdest, IZcadClassicMenuItem** _Src)
     {
 		void* ptr = _Pdest;
 		IZcadClassicMenuItem** ptr2 = _Pdest;
@@ -1360,7 +1361,7 @@ internal partial class Module1
     /// <summary>
     /// Moves 4-byte item pointers and returns the end of the destination range.
     /// </summary>
-    internal unsafe static IZcadClassicMenuItem** ItemVectorMoveRange(std.af* p, IZcadClassicMenuItem** _First, IZcadClassicMenuItem** _Last, IZcadClassicMenuItem** _Ptr)
+    internal unsafe static IZcadClassicMenuItem** ItemVectorMoveRange(std.ItemVector* p, IZcadClassicMenuItem** _First, IZcadClassicMenuItem** _Last, IZcadClassicMenuItem** _Ptr)
     {
 		uint num = (uint)(int)((_Last - _First) * 4);
 		return (IZcadClassicMenuItem**)((nint)memmove(_Ptr, _First, num) + (int)num);
@@ -1371,10 +1372,10 @@ internal partial class Module1
     /// </summary>
     internal unsafe static ZcadCuiManager* GetCuiManagerInstance()
     {
-		if (eg == null)
+		if (SharedCuiManager == null)
 		{
-			// Takes 24 raw bytes. When mj throws, flag stays false and the block is deleted, so no
-			// half-built manager is kept.
+			// Takes 24 raw bytes. When ManagerConstruct throws, flag stays false and the block is
+			// deleted, so no half-built manager is kept.
 			ZcadCuiManager* p = (ZcadCuiManager*)@new(24u);
 			bool flag = false;
 			ZcadCuiManager* result;
@@ -1382,7 +1383,7 @@ internal partial class Module1
 			{
 				if (p != null)
 				{
-					result = mj(p);
+					result = ManagerConstruct(p);
 				}
 				else
 				{
@@ -1397,30 +1398,30 @@ internal partial class Module1
 					delete((void*)p);
 				}
 			}
-			eg = result;
+			SharedCuiManager = result;
 		}
-		return eg;
+		return SharedCuiManager;
 	}
 
     /// <summary>
-    /// mk runs before delete so the manager releases its contents first. eg is nulled so the next
-    /// Get builds a new instance.
+    /// ManagerDestruct runs before delete so the manager releases its contents first.
+    /// SharedCuiManager is nulled so the next Get builds a new instance.
     /// </summary>
     internal unsafe static void ReleaseCuiManagerInstance()
     {
-		if (!(0 == (nint)eg))
+		if (!(0 == (nint)SharedCuiManager))
 		{
-			ZcadCuiManager* ptr = eg;
-			mk(eg);
+			ZcadCuiManager* ptr = SharedCuiManager;
+			ManagerDestruct(SharedCuiManager);
 			delete((void*)ptr);
-			eg = null;
+			SharedCuiManager = null;
 		}
 	}
 
     internal unsafe static int Manager_IsLoaded(ZcadCuiManager* p)
     {
 		int num;
-		if (!ManagerRootTarget((av*)((nint)p + 4)).IsLoaded)
+		if (!ManagerRootTarget((ManagerRoot*)((nint)p + 4)).IsLoaded)
 		{
 			num = 0;
 		}
@@ -1440,7 +1441,7 @@ internal partial class Module1
 			bool overwriteIfExist = bOverwriteIfExist != 0;
 			// Maps the managed result onto the native enum one value at a time. Any unmapped value
 			// becomes UnknownError.
-			switch (ManagerRootTarget((av*)((nint)p + 4)).saveToCuix(PtrToString(pCuixFile), PtrToString(pName), overwriteIfExist))
+			switch (ManagerRootTarget((ManagerRoot*)((nint)p + 4)).saveToCuix(PtrToString(pCuixFile), PtrToString(pName), overwriteIfExist))
 			{
 			case ZwCui.eCuixSave.Ok:
 				return ZuIp.eCuixSave.Ok;
@@ -1466,7 +1467,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetMenuGroupNames(ZcadCuiManager* p, char** pNameBuf, uint nBufSize)
     {
-		List<string> list = ManagerRootTarget((av*)((nint)p + 4)).getMenuGroupNames();
+		List<string> list = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getMenuGroupNames();
 		if (null == list)
 		{
 			return 0;
@@ -1505,7 +1506,7 @@ internal partial class Module1
 
     internal unsafe static void Manager_RefreshRibbonUI(ZcadCuiManager* p)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).refreshRibbonUI();
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).refreshRibbonUI();
 	}
 
     /// <summary>
@@ -1524,7 +1525,7 @@ internal partial class Module1
 			{
 				text = "";
 			}
-			ManagerRootTarget((av*)((nint)p + 4)).setCaptionHead(text);
+			ManagerRootTarget((ManagerRoot*)((nint)p + 4)).setCaptionHead(text);
 		}
 	}
 
@@ -1535,7 +1536,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetCaptionHead(ZcadCuiManager* p, char* pBuf, int bufLen)
     {
-		string captionHead = ManagerRootTarget((av*)((nint)p + 4)).getCaptionHead();
+		string captionHead = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getCaptionHead();
 		if (string.IsNullOrEmpty(captionHead))
 		{
 			return 0;
@@ -1564,7 +1565,7 @@ internal partial class Module1
 			{
 				text = "";
 			}
-			ManagerRootTarget((av*)((nint)p + 4)).setChildTitle(text);
+			ManagerRootTarget((ManagerRoot*)((nint)p + 4)).setChildTitle(text);
 		}
 	}
 
@@ -1574,7 +1575,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetCurrentWorkspace(ZcadCuiManager* p, char* pBuf, int bufLen)
     {
-		string currentWorkSpace = ManagerRootTarget((av*)((nint)p + 4)).CurrentWorkSpace;
+		string currentWorkSpace = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).CurrentWorkSpace;
 		if (string.IsNullOrEmpty(currentWorkSpace))
 		{
 			return 0;
@@ -1592,7 +1593,7 @@ internal partial class Module1
 
     /// <summary>
     /// The database stored at offset 8 belongs to the manager and is never deleted here. Any other
-    /// database is torn down by gc and then freed.
+    /// database is torn down by DatabaseDestruct and then freed.
     /// </summary>
     internal unsafe static void Manager_ReleaseDatabase(ZcadCuiManager* p, ZuIp.IZcadCuixInterOpDatabase* pDatabase)
     {
@@ -1600,7 +1601,7 @@ internal partial class Module1
 		{
 			if (*(void**)((nint)p + 8 * PtrScale) != pDatabase)
 			{
-				gc((ZcadCuixInterOpDatabase*)pDatabase);
+				DatabaseDestruct((ZcadCuixInterOpDatabase*)pDatabase);
 				delete((void*)pDatabase);
 			}
 		}
@@ -1612,7 +1613,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetAcceleratorList(ZcadCuiManager* p, char** pAccelList, uint nBufSize)
     {
-		List<string> list = ManagerRootTarget((av*)((nint)p + 4)).getAcceleratorList();
+		List<string> list = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getAcceleratorList();
 		if (null == list)
 		{
 			return 0;
@@ -1690,7 +1691,7 @@ internal partial class Module1
 
     internal unsafe static void Manager_MainframeSizeStateChanged(ZcadCuiManager* p, uint newState)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).MainframeSizeStateChanged((int)newState);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).MainframeSizeStateChanged((int)newState);
 	}
 
     internal unsafe static void Manager_SetLanguageShortName(ZcadCuiManager* p, char* pLocaleIdStr)
@@ -1706,7 +1707,7 @@ internal partial class Module1
 			{
 				text = "";
 			}
-			ManagerRootTarget((av*)((nint)p + 4)).setLanguageShortName(text);
+			ManagerRootTarget((ManagerRoot*)((nint)p + 4)).setLanguageShortName(text);
 		}
 	}
 
@@ -1723,7 +1724,7 @@ internal partial class Module1
 			{
 				text = "";
 			}
-			ManagerRootTarget((av*)((nint)p + 4)).setZcadProgramPath(text);
+			ManagerRootTarget((ManagerRoot*)((nint)p + 4)).setZcadProgramPath(text);
 		}
 	}
 
@@ -1734,7 +1735,7 @@ internal partial class Module1
 			if (*(ushort*)pGroupName != 0)
 			{
 				string menuGroupName = Marshal.PtrToStringUni((IntPtr)(void*)pGroupName);
-				return ManagerRootTarget((av*)((nint)p + 4)).isSameMenuGroupNameWithMainDb(menuGroupName) ? 1 : 0;
+				return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).isSameMenuGroupNameWithMainDb(menuGroupName) ? 1 : 0;
 			}
 		}
 		return 0;
@@ -1751,7 +1752,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal unsafe static bool Manager_CheckCanLostFocus(ZcadCuiManager* p)
     {
-		return ManagerRootTarget((av*)((nint)p + 4)).CheckCanLostFocus();
+		return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).CheckCanLostFocus();
 	}
 
     /// <summary>
@@ -1759,7 +1760,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetLispFilesList(ZcadCuiManager* p, char** pLispFilesList, uint nBufSize)
     {
-		List<string> list = ManagerRootTarget((av*)((nint)p + 4)).getLispFilesList();
+		List<string> list = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getLispFilesList();
 		if (null == list)
 		{
 			return 0;
@@ -1798,7 +1799,7 @@ internal partial class Module1
 
     internal unsafe static void Manager_SaveInternalDatabases(ZcadCuiManager* p)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).InternalNamedDatabaseSet.saveToCuix();
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).InternalNamedDatabaseSet.saveToCuix();
 	}
 
 	/// <summary>
@@ -1815,7 +1816,7 @@ internal partial class Module1
 		{
 			name = "";
 		}
-		return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(name);
+		return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(name);
 	}
 
 	/// <summary>
@@ -1827,17 +1828,17 @@ internal partial class Module1
 		switch (rct)
 		{
 		case ZuIp.eRibbonContextTab.None:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.None);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.None);
 		case ZuIp.eRibbonContextTab.Solid:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Solid);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Solid);
 		case ZuIp.eRibbonContextTab.Surface:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Surface);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Surface);
 		case ZuIp.eRibbonContextTab.Mesh:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Mesh);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Mesh);
 		case ZuIp.eRibbonContextTab.Document:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Document);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Document);
 		case ZuIp.eRibbonContextTab.Cell:
-			return ManagerRootTarget((av*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Cell);
+			return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getTabHandle(ZwRibbonBase.RibbonContextTab.Cell);
 		default:
 			return 0L;
 		}
@@ -1848,12 +1849,12 @@ internal partial class Module1
     {
 		// Tab handles are stored as int by the manager, so the 64-bit value is truncated to its
 		// low 32 bits.
-		return ManagerRootTarget((av*)((nint)p + 4)).hasTabHandle((int)tabHandle);
+		return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).hasTabHandle((int)tabHandle);
 	}
 
     internal unsafe static long Manager_GetCurrentTab(ZcadCuiManager* p)
     {
-		return ManagerRootTarget((av*)((nint)p + 4)).CurrentTab;
+		return ManagerRootTarget((ManagerRoot*)((nint)p + 4)).CurrentTab;
 	}
 
     /// <summary>
@@ -1864,9 +1865,9 @@ internal partial class Module1
     {
 		int hashTableHandle = (int)tabHandle;
 		ZcadCuiManager* ptr = (ZcadCuiManager*)((nint)p + 4);
-		if (ManagerRootTarget((av*)ptr).hasTabHandle(hashTableHandle))
+		if (ManagerRootTarget((ManagerRoot*)ptr).hasTabHandle(hashTableHandle))
 		{
-			ManagerRootTarget((av*)ptr).CurrentTab = hashTableHandle;
+			ManagerRootTarget((ManagerRoot*)ptr).CurrentTab = hashTableHandle;
 			return 1;
 		}
 		return 0;
@@ -1874,22 +1875,22 @@ internal partial class Module1
 
     internal unsafe static void Manager_ModifyTabStatus(ZcadCuiManager* p, long tabHandle, [MarshalAs(UnmanagedType.U1)] bool bShow)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow);
 	}
 
     internal unsafe static void Manager_ModifyTabStatus(ZcadCuiManager* p, long tabHandle, [MarshalAs(UnmanagedType.U1)] bool bShow, int numbOfEntsInPickfirst)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow, numbOfEntsInPickfirst);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow, numbOfEntsInPickfirst);
 	}
 
     internal unsafe static void Manager_ModifyTabStatus(ZcadCuiManager* p, long tabHandle, [MarshalAs(UnmanagedType.U1)] bool bShow, int numbOfEntsInPickfirst, int numbOfTableCellSelected)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow, numbOfEntsInPickfirst, numbOfTableCellSelected);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).modifyTabStatus((int)tabHandle, bShow, numbOfEntsInPickfirst, numbOfTableCellSelected);
 	}
 
     internal unsafe static void Manager_HideRibbonContextTab(ZcadCuiManager* p)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).hideRibbonContextTab();
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).hideRibbonContextTab();
 	}
 
     /// <summary>
@@ -1907,17 +1908,17 @@ internal partial class Module1
 			b = 1;
 		}
 		byte b2 = b;
-		ManagerRootTarget((av*)((nint)p + 4)).hideRibbonMenu(b2 != 0);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).hideRibbonMenu(b2 != 0);
 	}
 
     internal unsafe static void Manager_MinimizeRibbonMenu(ZcadCuiManager* p)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).minimizeRibbonMenu();
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).minimizeRibbonMenu();
 	}
 
     internal unsafe static void Manager_RestoreRibbonMenu(ZcadCuiManager* p)
     {
-		ManagerRootTarget((av*)((nint)p + 4)).restoreRibbonMenu();
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).restoreRibbonMenu();
 	}
 
     /// <summary>
@@ -1934,7 +1935,7 @@ internal partial class Module1
 				if (!(0 == (nint)pResultBuf))
 				{
 					string s = Marshal.PtrToStringUni((IntPtr)(void*)pGroupName);
-					ZcUd.Database databaseByName = ManagerRootTarget((av*)((nint)p + 4)).getDatabaseByName(s);
+					ZcUd.Database databaseByName = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getDatabaseByName(s);
 					if (null == (object)databaseByName)
 					{
 						return 0;
@@ -1993,7 +1994,7 @@ internal partial class Module1
 			}
 		}
 		bool visibilityParameter = bHasVisibilityParameter != 0;
-		ManagerRootTarget((av*)((nint)p + 4)).updateBEditorVisibilityPanel((int)tabHandle, visibilityParameter, nCurrentStateIndex, list);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).updateBEditorVisibilityPanel((int)tabHandle, visibilityParameter, nCurrentStateIndex, list);
 	}
 
     internal unsafe static ZuIp.IZcadCuiManager* zuipGetCuiManager()
@@ -2057,7 +2058,7 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecuritySafeCritical]
-    internal unsafe static av* ManagerRootInit(av* p)
+    internal unsafe static ManagerRoot* ManagerRootInit(ManagerRoot* p)
     {
 		IntPtr value = (IntPtr)GCHandle.Alloc(null);
 		*(int*)p = value.ToInt32();
@@ -2066,7 +2067,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal unsafe static void ManagerRootFree(av* p)
+    internal unsafe static void ManagerRootFree(ManagerRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		((GCHandle)num).Free();
@@ -2075,7 +2076,7 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal unsafe static av* ManagerRootAssign(av* p, ZwCui.Manager cuiManager)
+    internal unsafe static ManagerRoot* ManagerRootAssign(ManagerRoot* p, ZwCui.Manager cuiManager)
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
@@ -2084,14 +2085,14 @@ internal partial class Module1
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZwCui.Manager ManagerRootValue(av* p)
+    internal unsafe static ZwCui.Manager ManagerRootValue(ManagerRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZwCui.Manager)((GCHandle)num).Target;
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZwCui.Manager ManagerRootTarget(av* p)
+    internal unsafe static ZwCui.Manager ManagerRootTarget(ManagerRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZwCui.Manager)((GCHandle)num).Target;
@@ -2099,7 +2100,7 @@ internal partial class Module1
 
     [SecuritySafeCritical]
     [DebuggerStepThrough]
-    internal unsafe static aw* HwndSourceRootInit(aw* p)
+    internal unsafe static HwndSourceRoot* HwndSourceRootInit(HwndSourceRoot* p)
     {
 		IntPtr value = (IntPtr)GCHandle.Alloc(null);
 		*(int*)p = value.ToInt32();
@@ -2108,7 +2109,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal unsafe static void HwndSourceRootFree(aw* p)
+    internal unsafe static void HwndSourceRootFree(HwndSourceRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		((GCHandle)num).Free();
@@ -2117,7 +2118,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal unsafe static aw* HwndSourceRootAssign(aw* p, HwndSource hwndSource)
+    internal unsafe static HwndSourceRoot* HwndSourceRootAssign(HwndSourceRoot* p, HwndSource hwndSource)
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
@@ -2126,14 +2127,14 @@ internal partial class Module1
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static HwndSource HwndSourceRootValue(aw* p)
+    internal unsafe static HwndSource HwndSourceRootValue(HwndSourceRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (HwndSource)((GCHandle)num).Target;
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static HwndSource HwndSourceRootTarget(aw* p)
+    internal unsafe static HwndSource HwndSourceRootTarget(HwndSourceRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (HwndSource)((GCHandle)num).Target;
@@ -2141,7 +2142,7 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecuritySafeCritical]
-    internal unsafe static ax* LauncherRootInit(ax* p)
+    internal unsafe static LauncherRoot* LauncherRootInit(LauncherRoot* p)
     {
 		IntPtr value = (IntPtr)GCHandle.Alloc(null);
 		*(int*)p = value.ToInt32();
@@ -2150,7 +2151,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal unsafe static void LauncherRootFree(ax* p)
+    internal unsafe static void LauncherRootFree(LauncherRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		((GCHandle)num).Free();
@@ -2159,7 +2160,7 @@ internal partial class Module1
 
     [SecurityCritical]
     [DebuggerStepThrough]
-    internal unsafe static ax* LauncherRootAssign(ax* p, ZwCui.CuiLauncher cuiLauncher)
+    internal unsafe static LauncherRoot* LauncherRootAssign(LauncherRoot* p, ZwCui.CuiLauncher cuiLauncher)
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
@@ -2168,20 +2169,20 @@ internal partial class Module1
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZwCui.CuiLauncher LauncherRootValue(ax* p)
+    internal unsafe static ZwCui.CuiLauncher LauncherRootValue(LauncherRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZwCui.CuiLauncher)((GCHandle)num).Target;
 	}
 
     [SecuritySafeCritical]
-    internal unsafe static ZwCui.CuiLauncher LauncherRootTarget(ax* p)
+    internal unsafe static ZwCui.CuiLauncher LauncherRootTarget(LauncherRoot* p)
     {
 		nint num = new IntPtr(*(int*)p);
 		return (ZwCui.CuiLauncher)((GCHandle)num).Target;
 	}
 
-    internal unsafe static IZwUiStyleItem* StyleItemIteratorGet(az* p)
+    internal unsafe static IZwUiStyleItem* StyleItemIteratorGet(StyleItemIterator* p)
     {
 		return *(IZwUiStyleItem**)p;
 	}
@@ -2190,7 +2191,7 @@ internal partial class Module1
     /// Compares the iterator's current pointer with p. The result is true when they differ.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal unsafe static bool StyleItemIteratorNotEqual(az* r, IZwUiStyleItem* p)
+    internal unsafe static bool StyleItemIteratorNotEqual(StyleItemIterator* r, IZwUiStyleItem* p)
     {
 		int num2Ptr;
 		if (!(*(IZwUiStyleItem**)r != p))

@@ -113,27 +113,27 @@ namespace ZcadClassicCUI
     }
 
     /// <summary>Holds a ZcUd.Database: a GCHandle stored as an int.</summary>
-    internal struct l
+    internal struct DatabaseRoot
     {
     }
 
     /// <summary>Holds a ZwCui.Manager: a GCHandle stored as an int.</summary>
-    internal struct av
+    internal struct ManagerRoot
     {
     }
 
     /// <summary>Holds an HwndSource: a GCHandle stored as an int.</summary>
-    internal struct aw
+    internal struct HwndSourceRoot
     {
     }
 
     /// <summary>Holds a ZwCui.CuiLauncher: a GCHandle stored as an int.</summary>
-    internal struct ax
+    internal struct LauncherRoot
     {
     }
 
     /// <summary>An iterator over UI style items: the current item pointer.</summary>
-    internal struct az
+    internal struct StyleItemIterator
     {
     }
 }

@@ -13,22 +13,22 @@ namespace std
     }
 
     /// <summary>vector&lt;wchar_t*&gt;: first, last and end pointers, then its allocator.</summary>
-    public struct m
+    public struct StringVector
     {
     }
 
     /// <summary>allocator&lt;wchar_t*&gt;.</summary>
-    public struct n
+    public struct StringAllocator
     {
     }
 
     /// <summary>vector of menu item pointers: first, last and end pointers, then its allocator.</summary>
-    public struct af
+    public struct ItemVector
     {
     }
 
     /// <summary>allocator of menu item pointers.</summary>
-    public struct ag
+    public struct ItemAllocator
     {
     }
 }
