@@ -98,20 +98,20 @@ internal partial class Module1
     internal unsafe static uint Database_GetMenus(ZcadCuixInterOpDatabase* p, char* pMenuGroupName, IZcadClassicMenuItem** ppItems, uint nSize)
     {
         MenuGroup menuGroup = Database_FindMenuGroup(p, pMenuGroupName);
-        return (object)menuGroup == null ? 0u : Database_ReadMenus(p, menuGroup.Menus, pMenuGroupName, ppItems, nSize);
+        return menuGroup == null ? 0u : Database_ReadMenus(p, menuGroup.Menus, pMenuGroupName, ppItems, nSize);
     }
 
     /// <summary>Same as Database_GetMenus, for the toolbars of a menu group.</summary>
     internal unsafe static uint Database_GetToolbars(ZcadCuixInterOpDatabase* p, char* pMenuGroupName, IZcadClassicMenuItem** ppItems, uint nSize)
     {
         MenuGroup menuGroup = Database_FindMenuGroup(p, pMenuGroupName);
-        return (object)menuGroup == null ? 0u : Database_ReadMenus(p, menuGroup.Toolbars, pMenuGroupName, ppItems, nSize);
+        return menuGroup == null ? 0u : Database_ReadMenus(p, menuGroup.Toolbars, pMenuGroupName, ppItems, nSize);
     }
 
     private unsafe static MenuGroup Database_FindMenuGroup(ZcadCuixInterOpDatabase* p, char* pMenuGroupName)
     {
         DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
-        if (null == (object)DatabaseRootValue(pDatabase))
+        if (DatabaseRootValue(pDatabase) == null)
         {
             return null;
         }
@@ -175,7 +175,7 @@ internal partial class Module1
             item = Database_NewMenuItem(p, eClassicUiType.Separator, cuiObject, pMenuGroupName, pParent);
             break;
         }
-        for (int index = 0; (object)children != null && index < children.ChildCount; index++)
+        for (int index = 0; children != null && index < children.ChildCount; index++)
         {
             Database_ReadMenu(p, children[index], pMenuGroupName, item);
         }

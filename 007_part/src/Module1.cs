@@ -140,9 +140,9 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int CopyStringToBuffer(char* pStrBuf, int nBufSize, string str)
     {
-		if (!(0 == (nint)pStrBuf) && nBufSize > 0)
+		if (pStrBuf != null && nBufSize > 0)
 		{
-			if ((string)null == str)
+			if (str == null)
 			{
 				return 0;
 			}
@@ -186,7 +186,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static string PtrToString(char* pStr)
     {
-		if (!(0 == (nint)pStr) && *(ushort*)pStr != 0)
+		if (pStr != null && *(ushort*)pStr != 0)
 		{
 			return Marshal.PtrToStringUni((IntPtr)(void*)pStr);
 		}
@@ -199,7 +199,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void Database_ReleaseMenuItem(ZcadCuixInterOpDatabase* p, IZcadClassicInterOpMenuItem* pInterOpObj)
     {
-		if (!(0 == (nint)pInterOpObj))
+		if (pInterOpObj != null)
 		{
 			MenuItemDestruct((ZcadClassicMenuItemInterOp*)pInterOpObj);
 			delete((void*)pInterOpObj);
@@ -211,7 +211,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static eClassicUiOrient Database_ParseToolbarOrient(ZcadCuixInterOpDatabase* p, string strToolBarOrient)
     {
-        if (strToolBarOrient == (string)null)
+        if (strToolBarOrient == null)
         {
             return eClassicUiOrient.Unknown;
         }
@@ -246,7 +246,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static eClassicUiControl Database_ParseControlType(ZcadCuixInterOpDatabase* p, string strControl)
     {
-        if (strControl == (string)null)
+        if (strControl == null)
         {
             return eClassicUiControl.None;
         }
@@ -325,10 +325,10 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void Database_ReadImageMenu(ZcadCuixInterOpDatabase* p, ImageMenu imageMenu, char* pMenuGroupName, ZcadClassicMenuItemInterOp* pChildMenuItem)
     {
-		if ((object)imageMenu != null)
+		if (imageMenu != null)
 		{
-			CuiObjectContainer imageMenuItems = (CuiObjectContainer)(object)imageMenu.ImageMenuItems;
-			if ((object)imageMenuItems == null)
+			CuiObjectContainer imageMenuItems = imageMenu.ImageMenuItems;
+			if (imageMenuItems == null)
 			{
 				return;
 			}
@@ -336,13 +336,13 @@ internal partial class Module1
 			for (int index = 0; index < childCount; index++)
 			{
 				CuiObject cuiObject = imageMenuItems[index];
-				if ((object)cuiObject != null)
+				if (cuiObject != null)
 				{
 					string text = cuiObject.Name;
-					if (!(text == (string)null) && text.Equals("ImageMenuItem"))
+					if (text != null && text.Equals("ImageMenuItem"))
 					{
-						ImageMenuItem imageMenuItem = (ImageMenuItem)(object)cuiObject;
-						if ((object)imageMenuItem != null)
+						ImageMenuItem imageMenuItem = (ImageMenuItem)cuiObject;
+						if (imageMenuItem != null)
 						{
 							Database_ReadImageMenuItem(p, imageMenuItem, pMenuGroupName, pChildMenuItem);
 						}
@@ -361,11 +361,11 @@ internal partial class Module1
     {
 		// The managed database is held through a GCHandle stored 4 bytes into the native object.
 		// With no database attached, nothing is read.
-		if (null != (object)DatabaseRootValue((DatabaseRoot*)((nint)p + 4)) && !(sMenuMacroID == (string)null))
+		if (DatabaseRootValue((DatabaseRoot*)((nint)p + 4)) != null && sMenuMacroID != null)
 		{
 			string text;
 			// A null or empty group name becomes "", and that is used for the lookup.
-			if (!(0 == (nint)pMenuGroupName) && *(ushort*)pMenuGroupName != 0)
+			if (pMenuGroupName != null && *(ushort*)pMenuGroupName != 0)
 			{
 				text = Marshal.PtrToStringUni((IntPtr)(void*)pMenuGroupName);
 			}
@@ -374,39 +374,39 @@ internal partial class Module1
 				text = "";
 			}
 			MenuGroup menuGroupByName = DatabaseRootTarget((DatabaseRoot*)((nint)p + 4)).GetMenuGroupByName(text);
-			if ((object)menuGroupByName == null)
+			if (menuGroupByName == null)
 			{
 				return;
 			}
-			CuiObjectContainer macroGroups = (CuiObjectContainer)(object)menuGroupByName.MacroGroups;
-			if ((object)macroGroups == null)
+			CuiObjectContainer macroGroups = menuGroupByName.MacroGroups;
+			if (macroGroups == null)
 			{
 				return;
 			}
 			int groupCount = macroGroups.ChildCount;
 			for (int groupIndex = 0; groupIndex < groupCount; groupIndex++)
 			{
-				MacroGroup macroGroup = (MacroGroup)(object)macroGroups[groupIndex];
-				if ((object)macroGroup == null)
+				MacroGroup macroGroup = (MacroGroup)macroGroups[groupIndex];
+				if (macroGroup == null)
 				{
 					continue;
 				}
-				CuiObjectContainer menuMacros = (CuiObjectContainer)(object)macroGroup.MenuMacros;
-				if ((object)menuMacros == null)
+				CuiObjectContainer menuMacros = macroGroup.MenuMacros;
+				if (menuMacros == null)
 				{
 					continue;
 				}
 				int macroCount = menuMacros.ChildCount;
 				for (int macroIndex = 0; macroIndex < macroCount; macroIndex++)
 				{
-					MenuMacro menuMacro = (MenuMacro)(object)menuMacros[macroIndex];
-					if ((object)menuMacro != null)
+					MenuMacro menuMacro = (MenuMacro)menuMacros[macroIndex];
+					if (menuMacro != null)
 					{
 						string uID = menuMacro.UID;
-						if (!(uID == (string)null) && uID.Equals(sMenuMacroID))
+						if (uID != null && uID.Equals(sMenuMacroID))
 						{
 							Macro macro = menuMacro.Macro;
-							if ((object)macro != null)
+							if (macro != null)
 							{
 								Database_ReadMacro(p, macro, pChildMenuItem);
 							}
@@ -423,7 +423,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void Database_SplitNameReference(ZcadCuixInterOpDatabase* p, string sNameRefValue, ref string sDclForEnable, ref string sDclForCheck, ref string sDisplayName)
     {
-		if (!(sNameRefValue == (string)null) && !(sNameRefValue == ""))
+		if (!string.IsNullOrEmpty(sNameRefValue))
 		{
 			// Only a value that starts with "$" can carry an expression. Any other value is used
 			// as the display name as it stands.
@@ -473,18 +473,18 @@ internal partial class Module1
     /// </summary>
     internal unsafe static uint Database_GetWorkspaceNames(ZcadCuixInterOpDatabase* p, char* pWorkspace, char** pNameBuf, uint nBufSize)
     {
-		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
+		DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+		if (DatabaseRootValue(pDatabase) == null)
 		{
 			return 0u;
 		}
-		WorkspaceRoot workspaceRoot = DatabaseRootTarget((DatabaseRoot*)pDatabase).WorkspaceRoot;
-		if ((object)workspaceRoot == null)
+		WorkspaceRoot workspaceRoot = DatabaseRootTarget(pDatabase).WorkspaceRoot;
+		if (workspaceRoot == null)
 		{
 			return 0u;
 		}
-		CuiObjectContainer cuiObjectContainer = (CuiObjectContainer)(object)workspaceRoot.Workspaces;
-		if ((object)cuiObjectContainer == null)
+		CuiObjectContainer cuiObjectContainer = workspaceRoot.Workspaces;
+		if (cuiObjectContainer == null)
 		{
 			return 0u;
 		}
@@ -495,20 +495,20 @@ internal partial class Module1
 		for (uint index = 0u; index < childCount; index++)
 		{
 			CuiObject cuiObject = cuiObjectContainer[(int)index];
-			if ((object)cuiObject == null)
+			if (cuiObject == null)
 			{
 				continue;
 			}
-			Workspace workspace = (Workspace)(object)cuiObject;
-			if ((object)workspace == null)
+			Workspace workspace = (Workspace)cuiObject;
+			if (workspace == null)
 			{
 				continue;
 			}
 			Name name = workspace.WorkspaceName;
-			if ((object)name != null)
+			if (name != null)
 			{
 				string text = name.AbcText;
-				if (!(text == (string)null))
+				if (text != null)
 				{
 					list.Add(text);
 				}
@@ -526,7 +526,7 @@ internal partial class Module1
 			for (uint index = 0u; index < result; index++)
 			{
 				string text2 = list[(int)index];
-				if (!(text2 == (string)null))
+				if (text2 != null)
 				{
 					int length = text2.Length;
 					if (length > 0)
@@ -557,7 +557,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Database_HasWorkspace(ZcadCuixInterOpDatabase* p, char* pWorkspace, int bVisibleOnly)
     {
-		if (!(0 == (nint)pWorkspace) && *(ushort*)pWorkspace != 0 && null != (object)DatabaseRootValue((DatabaseRoot*)((nint)p + 4)))
+		if (pWorkspace != null && *(ushort*)pWorkspace != 0 && DatabaseRootValue((DatabaseRoot*)((nint)p + 4)) != null)
 		{
 			bool containVisibilityFlag = bVisibleOnly != 0;
 			string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
@@ -568,15 +568,15 @@ internal partial class Module1
 
     internal unsafe static int Database_IsMenubarVisible(ZcadCuixInterOpDatabase* p, char* pWorkspace)
     {
-		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
+		DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+		if (DatabaseRootValue(pDatabase) != null)
 		{
-			if (!(0 == (nint)pWorkspace))
+			if (pWorkspace != null)
 			{
 				if (*(ushort*)pWorkspace != 0)
 				{
 					string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
-					return DatabaseRootTarget((DatabaseRoot*)pDatabase).isMenubarVisible(workspace) ? 1 : 0;
+					return DatabaseRootTarget(pDatabase).isMenubarVisible(workspace) ? 1 : 0;
 				}
 			}
 		}
@@ -585,15 +585,15 @@ internal partial class Module1
 
     internal unsafe static int Database_IsNavigationBarVisible(ZcadCuixInterOpDatabase* p, char* pWorkspace)
     {
-		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
+		DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+		if (DatabaseRootValue(pDatabase) != null)
 		{
-			if (!(0 == (nint)pWorkspace))
+			if (pWorkspace != null)
 			{
 				if (*(ushort*)pWorkspace != 0)
 				{
 					string workspace = Marshal.PtrToStringUni((IntPtr)(void*)pWorkspace);
-					return DatabaseRootTarget((DatabaseRoot*)pDatabase).isNavigationBarVisible(workspace) ? 1 : 0;
+					return DatabaseRootTarget(pDatabase).isNavigationBarVisible(workspace) ? 1 : 0;
 				}
 			}
 		}
@@ -610,8 +610,8 @@ internal partial class Module1
 			if (*(ushort*)pWorkspace != 0)
 			{
 				string workspaceName;
-				ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-				if (null != (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
+				DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+				if (DatabaseRootValue(pDatabase) != null)
 				{
 					if (*(ushort*)pWorkspace != 0)
 					{
@@ -621,7 +621,7 @@ internal partial class Module1
 					{
 						workspaceName = "";
 					}
-					if (!DatabaseRootTarget((DatabaseRoot*)pDatabase).isRibbonMenuBarVisible(workspaceName))
+					if (!DatabaseRootTarget(pDatabase).isRibbonMenuBarVisible(workspaceName))
 					{
 						return 0;
 					}
@@ -639,13 +639,13 @@ internal partial class Module1
     internal unsafe static uint Database_GetCuixFilePath(ZcadCuixInterOpDatabase* p, char* buf)
     {
 		*(short*)buf = 0;
-		ZcadCuixInterOpDatabase* pDatabase = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((DatabaseRoot*)pDatabase))
+		DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+		if (DatabaseRootValue(pDatabase) == null)
 		{
 			return 0u;
 		}
 		// A path of 1023 or more characters fails the copy and returns 0.
-		if (CopyStringToBuffer(buf, 1023, DatabaseRootTarget((DatabaseRoot*)pDatabase).CuixFilePathName) != 0)
+		if (CopyStringToBuffer(buf, 1023, DatabaseRootTarget(pDatabase).CuixFilePathName) != 0)
 		{
 			char* ptr = buf;
 			while (*(short*)ptr != 0)
@@ -664,12 +664,12 @@ internal partial class Module1
     internal unsafe static uint Database_GetDefaultWorkspaceName(ZcadCuixInterOpDatabase* p, char* buf)
     {
 		*(short*)buf = 0;
-		ZcadCuixInterOpDatabase* p2 = (ZcadCuixInterOpDatabase*)((nint)p + 4);
-		if (null == (object)DatabaseRootValue((DatabaseRoot*)p2))
+		DatabaseRoot* pDatabase = (DatabaseRoot*)((nint)p + 4);
+		if (DatabaseRootValue(pDatabase) == null)
 		{
 			return 0u;
 		}
-		string defaultWorkspaceName = DatabaseRootTarget((DatabaseRoot*)p2).DefaultWorkspaceName;
+		string defaultWorkspaceName = DatabaseRootTarget(pDatabase).DefaultWorkspaceName;
 		if (string.IsNullOrEmpty(defaultWorkspaceName))
 		{
 			return 0u;
@@ -935,14 +935,14 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void MenuItem_SetAliasName(ZcadClassicMenuItemInterOp* p, char* pAliasName)
     {
-		ZcadClassicMenuItemInterOp* ptr = (ZcadClassicMenuItemInterOp*)((nint)p + 48 * PtrScale);
-		char* current = *(char**)ptr;
+		char** alias = (char**)((nint)p + 48 * PtrScale);
+		char* current = *alias;
 		if (current != null)
 		{
 			free(current);
-			*(char**)ptr = null;
+			*alias = null;
 		}
-		MenuItem_AssignString(p, (char**)ptr, pAliasName);
+		MenuItem_AssignString(p, alias, pAliasName);
 	}
 
     internal unsafe static int MenuItem_GetAliasListCount(ZcadClassicMenuItemInterOp* p)
@@ -1198,7 +1198,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void MenuItem_AssignString(ZcadClassicMenuItemInterOp* p, char** mpBuf, char* buffer)
     {
-		if (!(0 == (nint)buffer))
+		if (buffer != null)
 		{
 			char* end = buffer;
 			while (*(short*)end != 0)
@@ -1237,7 +1237,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static uint MenuItem_GetAccelerators(ZcadClassicMenuItemInterOp* p, IZcadClassicMenuItem** ppAccItem, uint nSize)
     {
-		if (!(0 == (nint)ppAccItem))
+		if (ppAccItem != null)
 		{
 			*ppAccItem = null;
 		}
@@ -1249,7 +1249,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static uint MenuItem_GetImageMenus(ZcadClassicMenuItemInterOp* p, IZcadClassicMenuItem** ppImageMenus, uint nSize)
     {
-		if (!(0 == (nint)ppImageMenus))
+		if (ppImageMenus != null)
 		{
 			*ppImageMenus = null;
 		}
@@ -1409,7 +1409,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void ReleaseCuiManagerInstance()
     {
-		if (!(0 == (nint)SharedCuiManager))
+		if (SharedCuiManager != null)
 		{
 			ZcadCuiManager* ptr = SharedCuiManager;
 			ManagerDestruct(SharedCuiManager);
@@ -1436,7 +1436,7 @@ internal partial class Module1
     {
 		// Both the file path and the name must be non-empty, or the result is InvalidInput without
 		// calling the manager.
-		if (!(0 == (nint)pCuixFile) && *(ushort*)pCuixFile != 0 && !(0 == (nint)pName) && *(ushort*)pName != 0)
+		if (pCuixFile != null && *(ushort*)pCuixFile != 0 && pName != null && *(ushort*)pName != 0)
 		{
 			bool overwriteIfExist = bOverwriteIfExist != 0;
 			// Maps the managed result onto the native enum one value at a time. Any unmapped value
@@ -1482,7 +1482,7 @@ internal partial class Module1
 			for (uint index = 0u; index < count; index++)
 			{
 				string text = list[(int)index];
-				if (!(text == (string)null))
+				if (text != null)
 				{
 					int length = text.Length;
 					if (length > 0)
@@ -1541,7 +1541,7 @@ internal partial class Module1
 		{
 			return 0;
 		}
-		if (!(0 == (nint)pBuf) && bufLen > captionHead.Length)
+		if (pBuf != null && bufLen > captionHead.Length)
 		{
 			if (CopyStringToBuffer(pBuf, bufLen, captionHead) == 0)
 			{
@@ -1580,7 +1580,7 @@ internal partial class Module1
 		{
 			return 0;
 		}
-		if (!(0 == (nint)pBuf) && bufLen > currentWorkSpace.Length)
+		if (pBuf != null && bufLen > currentWorkSpace.Length)
 		{
 			if (CopyStringToBuffer(pBuf, bufLen, currentWorkSpace) == 0)
 			{
@@ -1597,7 +1597,7 @@ internal partial class Module1
     /// </summary>
     internal unsafe static void Manager_ReleaseDatabase(ZcadCuiManager* p, ZuIp.IZcadCuixInterOpDatabase* pDatabase)
     {
-		if (!(0 == (nint)pDatabase))
+		if (pDatabase != null)
 		{
 			if (*(void**)((nint)p + 8 * PtrScale) != pDatabase)
 			{
@@ -1628,7 +1628,7 @@ internal partial class Module1
 			for (int index = 0; index < count; index++)
 			{
 				string text = list[index];
-				if (!(text == (string)null))
+				if (text != null)
 				{
 					int length = text.Length;
 					if (length > 0)
@@ -1775,7 +1775,7 @@ internal partial class Module1
 			for (int index = 0; index < count; index++)
 			{
 				string text = list[index];
-				if (!(text == (string)null))
+				if (text != null)
 				{
 					int length = text.Length;
 					if (length > 0)
@@ -1808,7 +1808,7 @@ internal partial class Module1
 	internal unsafe static long Manager_GetTabHandle(ZcadCuiManager* p, char* tabDisplayName)
 	{
 		string name;
-		if (!(0 == (nint)tabDisplayName) && *(ushort*)tabDisplayName != 0)
+		if (tabDisplayName != null && *(ushort*)tabDisplayName != 0)
 		{
 			name = Marshal.PtrToStringUni((IntPtr)(void*)tabDisplayName);
 		}
@@ -1864,10 +1864,10 @@ internal partial class Module1
     internal unsafe static int Manager_SetCurrentTab(ZcadCuiManager* p, long tabHandle)
     {
 		int hashTableHandle = (int)tabHandle;
-		ZcadCuiManager* ptr = (ZcadCuiManager*)((nint)p + 4);
-		if (ManagerRootTarget((ManagerRoot*)ptr).hasTabHandle(hashTableHandle))
+		ManagerRoot* pManager = (ManagerRoot*)((nint)p + 4);
+		if (ManagerRootTarget(pManager).hasTabHandle(hashTableHandle))
 		{
-			ManagerRootTarget((ManagerRoot*)ptr).CurrentTab = hashTableHandle;
+			ManagerRootTarget(pManager).CurrentTab = hashTableHandle;
 			return 1;
 		}
 		return 0;
@@ -1907,8 +1907,7 @@ internal partial class Module1
 		{
 			b = 1;
 		}
-		byte b2 = b;
-		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).hideRibbonMenu(b2 != 0);
+		ManagerRootTarget((ManagerRoot*)((nint)p + 4)).hideRibbonMenu(b != 0);
 	}
 
     internal unsafe static void Manager_MinimizeRibbonMenu(ZcadCuiManager* p)
@@ -1928,15 +1927,15 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int Manager_GetCuixTempPath(ZcadCuiManager* p, char* pGroupName, char* pResultBuf, int bufLen)
     {
-		if (!(0 == (nint)pGroupName))
+		if (pGroupName != null)
 		{
 			if (*(ushort*)pGroupName != 0)
 			{
-				if (!(0 == (nint)pResultBuf))
+				if (pResultBuf != null)
 				{
 					string s = Marshal.PtrToStringUni((IntPtr)(void*)pGroupName);
 					ZcUd.Database databaseByName = ManagerRootTarget((ManagerRoot*)((nint)p + 4)).getDatabaseByName(s);
-					if (null == (object)databaseByName)
+					if (databaseByName == null)
 					{
 						return 0;
 					}
@@ -1979,7 +1978,7 @@ internal partial class Module1
 			{
 				char* ptr = pStatesListBuf[index];
 				string text;
-				if (!(0 == (nint)ptr) && *(ushort*)ptr != 0)
+				if (ptr != null && *(ushort*)ptr != 0)
 				{
 					text = Marshal.PtrToStringUni((IntPtr)(void*)ptr);
 				}
@@ -2009,11 +2008,11 @@ internal partial class Module1
 
     internal unsafe static ZuIp.FilerStatus zuipConvertAcadCuix(char* pAcadCuixFile, char* pZcadCuixFile)
     {
-		if (!(0 == (nint)pAcadCuixFile))
+		if (pAcadCuixFile != null)
 		{
 			if (*(ushort*)pAcadCuixFile != 0)
 			{
-				if (!(0 == (nint)pZcadCuixFile))
+				if (pZcadCuixFile != null)
 				{
 					if (*(ushort*)pZcadCuixFile != 0)
 					{
@@ -2031,11 +2030,11 @@ internal partial class Module1
     /// </summary>
     internal unsafe static int zuipIsSameWorkspaceName(char* pName1, char* pName2)
     {
-		if (!(0 == (nint)pName1))
+		if (pName1 != null)
 		{
 			if (*(ushort*)pName1 != 0)
 			{
-				if (!(0 == (nint)pName2))
+				if (pName2 != null)
 				{
 					if (*(ushort*)pName2 != 0)
 					{
@@ -2080,7 +2079,7 @@ internal partial class Module1
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
-		gCHandle.Target = (object)cuiManager;
+		gCHandle.Target = cuiManager;
 		return p;
 	}
 
@@ -2122,7 +2121,7 @@ internal partial class Module1
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
-		gCHandle.Target = (object)hwndSource;
+		gCHandle.Target = hwndSource;
 		return p;
 	}
 
@@ -2164,7 +2163,7 @@ internal partial class Module1
     {
 		nint num = new IntPtr(*(int*)p);
 		GCHandle gCHandle = (GCHandle)num;
-		gCHandle.Target = (object)cuiLauncher;
+		gCHandle.Target = cuiLauncher;
 		return p;
 	}
 
