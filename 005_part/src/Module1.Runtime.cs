@@ -151,29 +151,29 @@ internal partial class Module1
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aaq(AcDMMWideString* target, AcDMMWideString* source);
+    internal unsafe static extern void CopyDMMWideString(AcDMMWideString* target, AcDMMWideString* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aar(AcDMMWideString* target);
+    internal unsafe static extern void DestroyDMMWideString(AcDMMWideString* target);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akd(std.ChunkHandle* target, std.ChunkHandle* source);
+    internal unsafe static extern void AssignChunkHandle(std.ChunkHandle* target, std.ChunkHandle* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akk(std.NodeRef* target, std.NodeRef* source);
+    internal unsafe static extern void AssignNodeRef(std.NodeRef* target, std.NodeRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akp(std.ValueRef* target, std.ValueRef* source);
+    internal unsafe static extern void AssignValueRef(std.ValueRef* target, std.ValueRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void avm(std.SlotRef* target, std.SlotRef* source);
+    internal unsafe static extern void AssignSlotRef(std.SlotRef* target, std.SlotRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aqx(std.KeyRef* target, std.KeyRef* source);
+    internal unsafe static extern void AssignKeyRef(std.KeyRef* target, std.KeyRef* source);
 }

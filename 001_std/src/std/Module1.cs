@@ -13,13 +13,13 @@ using Microsoft.VisualC;
 internal struct AcDMMWideString {
     [SpecialName]
     public static unsafe void CopyWideString(AcDMMWideString* target, AcDMMWideString* source) {
-        Module1.aaq(target, source);
+        Module1.CopyDMMWideString(target, source);
     }
 
     [SpecialName]
     public static unsafe void DestroyWideString(AcDMMWideString* target) {
         // Releases the native storage behind the string; target must not be used afterward.
-        Module1.aar(target);
+        Module1.DestroyDMMWideString(target);
     }
 }
 
@@ -37,7 +37,7 @@ namespace std {
         /// </summary>
         [SpecialName]
         public static unsafe void AssignChunk(ChunkHandle* target, ChunkHandle* source) {
-            Module1.akd(target, source);
+            Module1.AssignChunkHandle(target, source);
         }
     }
 }
@@ -52,7 +52,7 @@ namespace std {
     internal struct NodeRef {
         [SpecialName]
         public static unsafe void AssignNode(NodeRef* target, NodeRef* source) {
-            Module1.akk(target, source);
+            Module1.AssignNodeRef(target, source);
         }
     }
 }
@@ -67,7 +67,7 @@ namespace std {
     internal struct ValueRef {
         [SpecialName]
         public static unsafe void AssignValue(ValueRef* target, ValueRef* source) {
-            Module1.akp(target, source);
+            Module1.AssignValueRef(target, source);
         }
     }
 }
@@ -82,7 +82,7 @@ namespace std {
     internal struct SlotRef {
         [SpecialName]
         public static unsafe void AssignSlot(SlotRef* target, SlotRef* source) {
-            Module1.avm(target, source);
+            Module1.AssignSlotRef(target, source);
         }
     }
 }
@@ -97,7 +97,7 @@ namespace std {
     internal struct KeyRef {
         [SpecialName]
         public static unsafe void AssignKey(KeyRef* target, KeyRef* source) {
-            Module1.aqx(target, source);
+            Module1.AssignKeyRef(target, source);
         }
     }
 }
