@@ -10,7 +10,7 @@ using d;
 namespace d
 {
     /// <summary>Holds a GC handle in its first pointer-sized slot.</summary>
-    internal struct dl
+    internal struct GCHandleHolder
     {
         public IntPtr m_Handle;
     }
@@ -18,7 +18,7 @@ namespace d
 
 internal struct LanguageSupport
 {
-    public dl m_Holder;
+    public GCHandleHolder m_Holder;
 }
 
 internal enum __enative_startup_state
@@ -98,10 +98,10 @@ internal partial class Module1
     internal static bool wp;
     internal static bool wq;
     internal static bool wu;
-    internal static int wr;
-    internal static uint wy;
-    internal unsafe static delegate*<void>* wz;
-    internal unsafe static delegate*<void>* xa;
+    internal static int DomainCount;
+    internal static uint __exit_list_size;
+    internal unsafe static delegate*<void>* __onexitbegin_m;
+    internal unsafe static delegate*<void>* __onexitend_m;
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
@@ -127,15 +127,15 @@ internal partial class Module1
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void abi(object value);
+    internal static extern void StoreLockObject(object value);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern object abj();
+    internal static extern object GetLockObject();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void abk();
+    internal static extern void DestroyLockObject();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]

@@ -1380,7 +1380,7 @@ internal partial class Module1
 	[SecurityCritical]
 	internal unsafe static void InitializeDefaultDomain(LanguageSupport* support)
 	{
-		SetGCHandleTarget((dl*)support, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
+		SetGCHandleTarget((GCHandleHolder*)support, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
 		aae();
 	}
 
@@ -1391,7 +1391,7 @@ internal partial class Module1
 	[SecurityCritical]
 	internal unsafe static void InitializeUninitializer(LanguageSupport* support)
 	{
-		SetGCHandleTarget((dl*)support, "The C++ module failed to load during registration for the unload events.\n");
+		SetGCHandleTarget((GCHandleHolder*)support, "The C++ module failed to load during registration for the unload events.\n");
 		RegisterModuleUninitializer(new EventHandler(DomainUnload));
 	}
 
@@ -1433,7 +1433,7 @@ internal partial class Module1
 		{
 			// Only the call that brings the shared count to zero performs the final teardown after
 			// the per-domain exit list.
-			bool lastDomain = Interlocked.Decrement(ref wr) == 0;
+			bool lastDomain = Interlocked.Decrement(ref DomainCount) == 0;
 			UninitializeAppDomain();
 			if (lastDomain)
 			{
@@ -1453,7 +1453,7 @@ internal partial class Module1
 	{
 		try
 		{
-			bool lastDomain = Interlocked.Decrement(ref wr) == 0;
+			bool lastDomain = Interlocked.Decrement(ref DomainCount) == 0;
 			UninitializeAppDomain();
 			if (lastDomain)
 			{
@@ -1473,14 +1473,14 @@ internal partial class Module1
 	[SecurityCritical]
 	internal unsafe static LanguageSupport* ConstructLanguageSupport(LanguageSupport* support)
 	{
-		ConstructGCHandleHolder((dl*)support);
+		ConstructGCHandleHolder((GCHandleHolder*)support);
 		return support;
 	}
 
 	[SecurityCritical]
 	internal unsafe static void DestroyLanguageSupport(LanguageSupport* support)
 	{
-		DestroyGCHandleHolder((dl*)support);
+		DestroyGCHandleHolder((GCHandleHolder*)support);
 	}
 
 	[ReliabilityContract(Consistency.WillNotCorruptState, Cer.Success)]
@@ -1494,7 +1494,7 @@ internal partial class Module1
 		RuntimeHelpers.PrepareConstrainedRegions();
 		try
 		{
-			SetGCHandleTarget((dl*)support, "The C++ module failed to load.\n");
+			SetGCHandleTarget((GCHandleHolder*)support, "The C++ module failed to load.\n");
 			// The increment sits in a finally block of an empty try. Inside a constrained region
 			// this cannot be interrupted between the increment and the flag assignment.
 			RuntimeHelpers.PrepareConstrainedRegions();
@@ -1503,7 +1503,7 @@ internal partial class Module1
 			}
 			finally
 			{
-				Interlocked.Increment(ref wr);
+				Interlocked.Increment(ref DomainCount);
 				countIncremented = true;
 			}
 			aas(support);
@@ -1515,7 +1515,7 @@ internal partial class Module1
 				Cleanup(support, exception);
 			}
 			// The message reported is whatever stage text was last stored in the handle.
-			ThrowModuleLoadException(GetGCHandleTarget((dl*)support), exception);
+			ThrowModuleLoadException(GetGCHandleTarget((GCHandleHolder*)support), exception);
 		}
 		catch
 		{
@@ -1523,7 +1523,7 @@ internal partial class Module1
 			{
 				Cleanup(support, null);
 			}
-			ThrowModuleLoadException(GetGCHandleTarget((dl*)support), null);
+			ThrowModuleLoadException(GetGCHandleTarget((GCHandleHolder*)support), null);
 		}
 	}
 
@@ -1533,7 +1533,7 @@ internal partial class Module1
 	/// </summary>
 	[DebuggerStepThrough]
 	[SecuritySafeCritical]
-	internal unsafe static dl* ConstructGCHandleHolder(dl* holder)
+	internal unsafe static GCHandleHolder* ConstructGCHandleHolder(GCHandleHolder* holder)
 	{
 		IntPtr handle = (IntPtr)GCHandle.Alloc(null);
 		*(void**)holder = handle.ToPointer();
@@ -1546,7 +1546,7 @@ internal partial class Module1
 	/// </summary>
 	[SecurityCritical]
 	[DebuggerStepThrough]
-	internal unsafe static void DestroyGCHandleHolder(dl* holder)
+	internal unsafe static void DestroyGCHandleHolder(GCHandleHolder* holder)
 	{
 		GCHandle handle = (GCHandle)new IntPtr(*(void**)holder);
 		handle.Free();
@@ -1555,7 +1555,7 @@ internal partial class Module1
 
 	[DebuggerStepThrough]
 	[SecurityCritical]
-	internal unsafe static dl* SetGCHandleTarget(dl* holder, string t)
+	internal unsafe static GCHandleHolder* SetGCHandleTarget(GCHandleHolder* holder, string t)
 	{
 		GCHandle handle = (GCHandle)new IntPtr(*(void**)holder);
 		handle.Target = t;
@@ -1563,7 +1563,7 @@ internal partial class Module1
 	}
 
 	[SecuritySafeCritical]
-	internal unsafe static string GetGCHandleTarget(dl* holder)
+	internal unsafe static string GetGCHandleTarget(GCHandleHolder* holder)
 	{
 		GCHandle handle = (GCHandle)new IntPtr(*(void**)holder);
 		return (string)handle.Target;
@@ -1589,7 +1589,7 @@ internal partial class Module1
 	{
 		// The stored pointer is cleared before the new lock object is installed.
 		GCHandlePointer = null;
-		abi(value);
+		StoreLockObject(value);
 	}
 
 	[DebuggerStepThrough]
@@ -1597,7 +1597,7 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool HasLock()
 	{
-		return abj() != null;
+		return GetLockObject() != null;
 	}
 
 	/// <summary>
@@ -1627,7 +1627,7 @@ internal partial class Module1
 		ReferenceCount = ReferenceCount - 1;
 		if (ReferenceCount == 0)
 		{
-			abk();
+			DestroyLockObject();
 		}
 	}
 
@@ -1663,9 +1663,9 @@ internal partial class Module1
 		if (AcquireReference())
 		{
 			IntPtr block = Marshal.AllocHGlobal(128);
-			wz = (delegate*<void>*)EncodePointer(block.ToPointer());
-			xa = wz;
-			wy = 32u;
+			__onexitbegin_m = (delegate*<void>*)EncodePointer(block.ToPointer());
+			__onexitend_m = __onexitbegin_m;
+			__exit_list_size = 32u;
 			result = 1;
 		}
 		return result;
