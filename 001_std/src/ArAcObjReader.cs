@@ -43,6 +43,6 @@ public unsafe partial class ArAcObjReader : IDisposable
         Dispose(true);
         // Called only after Dispose(true) finishes, so no finalizer runs for this object once its
         // native resources are released.
-        System.GC.SuppressFinalize((Object)this);
+        System.GC.SuppressFinalize(this);
     }
 }

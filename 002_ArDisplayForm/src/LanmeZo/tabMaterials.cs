@@ -13,8 +13,7 @@ namespace LanmeZo
             // Setup icon display
             materialList.LargeImageList = new ImageList();
             // Thumbnails are scaled to 50x50 in 24-bit colour when added to the large icon list.
-            System.Drawing.Size siz = new System.Drawing.Size(50, 50);
-            materialList.LargeImageList.ImageSize = siz;
+            materialList.LargeImageList.ImageSize = new System.Drawing.Size(50, 50);
             materialList.LargeImageList.ColorDepth = ColorDepth.Depth24Bit;
 
             m_bCaptured = 0;
@@ -74,9 +73,7 @@ namespace LanmeZo
 
         private void materialList_MouseDown(object sender, MouseEventArgs e)
         {
-            ListViewItem refItem = null;
-            ListViewHitTestInfo testItem = materialList.HitTest(e.Location);
-            refItem = testItem.Item;
+            ListViewItem refItem = materialList.HitTest(e.Location).Item;
 
             if (refItem == null)
                 return;

@@ -245,8 +245,7 @@ namespace LanmeZo
                 int x = e.X - xCenter;
                 // Screen Y grows downward, so it is negated to make "up" positive.
                 int y = yCenter - e.Y;
-                decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
-                HdrRotation.Value = angle;
+                HdrRotation.Value = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
             }
         }
         /// <summary>
@@ -262,8 +261,7 @@ namespace LanmeZo
                 int yCenter = clientRectangle.Height >> 1;
                 int x = e.X - xCenter;
                 int y = yCenter - e.Y;
-                decimal angle = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
-                HdrRotation.Value = angle;
+                HdrRotation.Value = new decimal(Math.Atan2(x, y) * 180d / 3.141593);
             }
         }
         /// <summary>

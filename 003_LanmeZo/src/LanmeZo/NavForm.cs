@@ -99,8 +99,8 @@ namespace LanmeZo
 			 pageHeight.DecimalPlaces =2;
 			 // Density gets no designer range, so 0 to 10000 is set here, with two decimals so that
 			 // a change of units keeps the pixels.
-			 pageDensity.Minimum	 = (Decimal)minDensity;
-			 pageDensity.Maximum	 = (Decimal)maxDensity;
+			 pageDensity.Minimum	 = minDensity;
+			 pageDensity.Maximum	 = maxDensity;
 			 pageDensity.DecimalPlaces =2;
 			 pageUnits.Items.Add("Inches");
 			 pageUnits.Items.Add("Centimeters");

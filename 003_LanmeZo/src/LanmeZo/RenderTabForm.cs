@@ -542,8 +542,6 @@ namespace LanmeZo
 		//######################################################################
         public void Init()
         {
-            Decimal value = 0;
-            Decimal num2 = 10000;
             // Init runs after the designer code, so these settings replace the designer's 16 to
             // 16000 range. The designer value of 16 already lies inside 0 to 1000, so it is not
             // clamped.
@@ -557,8 +555,8 @@ namespace LanmeZo
 
             // Density accepts 0 to 10000 with two decimals, so a change of units keeps the pixels.
             // Zero is allowed here.
-            this.pageDensity.Minimum = value;
-            this.pageDensity.Maximum = num2;
+            this.pageDensity.Minimum = 0;
+            this.pageDensity.Maximum = 10000;
             this.pageDensity.DecimalPlaces = 2;
             this.pageUnits.Items.Add("Inches");
             this.pageUnits.Items.Add("Centimeters");
