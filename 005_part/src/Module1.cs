@@ -1068,7 +1068,7 @@ internal partial class Module1
 			}
 			else
 			{
-				pOut[outIndex] = (char)(ushort)lead;
+				pOut[outIndex] = (char)lead;
 				inIndex++;
 			}
 			outIndex++;
@@ -1535,8 +1535,7 @@ internal partial class Module1
 	[SecuritySafeCritical]
 	internal unsafe static GCHandleHolder* ConstructGCHandleHolder(GCHandleHolder* holder)
 	{
-		IntPtr handle = (IntPtr)GCHandle.Alloc(null);
-		*(void**)holder = handle.ToPointer();
+		*(void**)holder = ((IntPtr)GCHandle.Alloc(null)).ToPointer();
 		return holder;
 	}
 
@@ -1565,8 +1564,7 @@ internal partial class Module1
 	[SecuritySafeCritical]
 	internal unsafe static string GetGCHandleTarget(GCHandleHolder* holder)
 	{
-		GCHandle handle = (GCHandle)new IntPtr(*(void**)holder);
-		return (string)handle.Target;
+		return (string)((GCHandle)new IntPtr(*(void**)holder)).Target;
 	}
 
 	/// <summary>
@@ -1662,8 +1660,7 @@ internal partial class Module1
 		int result = 0;
 		if (AcquireReference())
 		{
-			IntPtr block = Marshal.AllocHGlobal(128);
-			__onexitbegin_m = (delegate*<void>*)EncodePointer(block.ToPointer());
+			__onexitbegin_m = (delegate*<void>*)EncodePointer(Marshal.AllocHGlobal(128).ToPointer());
 			__onexitend_m = __onexitbegin_m;
 			__exit_list_size = 32u;
 			result = 1;
@@ -1681,8 +1678,7 @@ internal partial class Module1
 	{
 		if (AcquireReference())
 		{
-			IntPtr block = Marshal.AllocHGlobal(128);
-			__onexitbegin_app_domain = (delegate*<void>*)EncodePointer(block.ToPointer());
+			__onexitbegin_app_domain = (delegate*<void>*)EncodePointer(Marshal.AllocHGlobal(128).ToPointer());
 			__onexitend_app_domain = __onexitbegin_app_domain;
 			__exit_list_size_app_domain = 32u;
 		}
@@ -1703,9 +1699,6 @@ internal partial class Module1
 	[SecurityCritical]
 	internal unsafe static delegate*<void*> ResolveMethodToken(delegate*<void*> methodToken)
 	{
-		ModuleHandle module = GetModuleHandle();
-		RuntimeMethodHandle method = module.ResolveMethodHandle((int)methodToken);
-		IntPtr pointer = method.GetFunctionPointer();
-		return (delegate*<void*>)pointer.ToPointer();
+		return (delegate*<void*>)GetModuleHandle().ResolveMethodHandle((int)methodToken).GetFunctionPointer().ToPointer();
 	}
 }
