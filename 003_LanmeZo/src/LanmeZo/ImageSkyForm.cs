@@ -371,26 +371,26 @@ namespace LanmeZo
         private void SetImageProjectionControls()
         {
             // The dial and azimuth box are shown for Cylindrical and Spherical, not for Planar.
-            bool isPlanar = Projection.SelectedIndex != 0;
-            m_pAzimuthDisplay.Visible = isPlanar;
-            ImageAz.Visible = isPlanar;
+            bool visible = Projection.SelectedIndex != 0;
+            m_pAzimuthDisplay.Visible = visible;
+            ImageAz.Visible = visible;
             // Top and Bottom are shown only for Cylindrical.
-            isPlanar = Projection.SelectedIndex == 1;
-            Top.Visible = isPlanar;
-            TopLbl.Visible = isPlanar;
-            Bottom.Visible = isPlanar;
-            BottomLbl.Visible = isPlanar;
+            visible = Projection.SelectedIndex == 1;
+            Top.Visible = visible;
+            TopLbl.Visible = visible;
+            Bottom.Visible = visible;
+            BottomLbl.Visible = visible;
             // Scale and offset are shown only for Planar. With no selection (-1), the dial and
             // azimuth box are shown and every other group is hidden.
-            isPlanar = Projection.SelectedIndex == 0;
-            this.XScale.Visible = isPlanar;
-            this.XScaleLbl.Visible = isPlanar;
-            this.YScale.Visible = isPlanar;
-            this.YScaleLbl.Visible = isPlanar;
-            this.XOffset.Visible = isPlanar;
-            this.XOffsetLbl.Visible = isPlanar;
-            this.YOffset.Visible = isPlanar;
-            this.YOffsetLbl.Visible = isPlanar;
+            visible = Projection.SelectedIndex == 0;
+            this.XScale.Visible = visible;
+            this.XScaleLbl.Visible = visible;
+            this.YScale.Visible = visible;
+            this.YScaleLbl.Visible = visible;
+            this.XOffset.Visible = visible;
+            this.XOffsetLbl.Visible = visible;
+            this.YOffset.Visible = visible;
+            this.YOffsetLbl.Visible = visible;
         }
         /// <summary>
         /// components owns toolTip1; the finally block still runs base disposal if disposing that
