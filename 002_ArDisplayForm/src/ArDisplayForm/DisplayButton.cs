@@ -34,10 +34,7 @@ public unsafe partial class DisplayButton : System.Windows.Forms.Button {
 
 	private void ReleaseBitmap() {
 		if (this.m_pBitmap != null) {
-			System.IDisposable local = this.m_pBitmap;
-			if (local != null) {
-				local.Dispose();
-			}
+			this.m_pBitmap.Dispose();
 		}
 	}
 
