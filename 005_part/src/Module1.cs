@@ -1242,7 +1242,7 @@ internal partial class Module1
 	/// </summary>
 	internal unsafe static void AddSceneTriangle(nXtSceneTriangulator* triangulator, int* indices)
 	{
-		zg(*(int*)((byte*)triangulator + 36), indices);
+		AddTriangle(*(int*)((byte*)triangulator + 36), indices);
 		int* count = *(int**)((byte*)triangulator + 44);
 		*count = *count + 1;
 	}
