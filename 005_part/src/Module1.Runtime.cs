@@ -10,7 +10,7 @@ using d;
 namespace d
 {
     /// <summary>Holds a GC handle in its first pointer-sized slot.</summary>
-    internal struct dl
+    internal struct GCHandleHolder
     {
         public IntPtr m_Handle;
     }
@@ -18,7 +18,7 @@ namespace d
 
 internal struct LanguageSupport
 {
-    public dl m_Holder;
+    public GCHandleHolder m_Holder;
 }
 
 internal enum __enative_startup_state
@@ -98,10 +98,10 @@ internal partial class Module1
     internal static bool wp;
     internal static bool wq;
     internal static bool wu;
-    internal static int wr;
-    internal static uint wy;
-    internal unsafe static delegate*<void>* wz;
-    internal unsafe static delegate*<void>* xa;
+    internal static int DomainCount;
+    internal static uint __exit_list_size;
+    internal unsafe static delegate*<void>* __onexitbegin_m;
+    internal unsafe static delegate*<void>* __onexitend_m;
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
@@ -127,15 +127,15 @@ internal partial class Module1
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void abi(object value);
+    internal static extern void StoreLockObject(object value);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern object abj();
+    internal static extern object GetLockObject();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void abk();
+    internal static extern void DestroyLockObject();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
@@ -147,33 +147,33 @@ internal partial class Module1
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void zg(int triangulator, int* indices);
+    internal unsafe static extern void AddTriangle(int triangulator, int* indices);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aaq(AcDMMWideString* target, AcDMMWideString* source);
+    internal unsafe static extern void CopyDMMWideString(AcDMMWideString* target, AcDMMWideString* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aar(AcDMMWideString* target);
+    internal unsafe static extern void DestroyDMMWideString(AcDMMWideString* target);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akd(std.ChunkHandle* target, std.ChunkHandle* source);
+    internal unsafe static extern void AssignChunkHandle(std.ChunkHandle* target, std.ChunkHandle* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akk(std.NodeRef* target, std.NodeRef* source);
+    internal unsafe static extern void AssignNodeRef(std.NodeRef* target, std.NodeRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void akp(std.ValueRef* target, std.ValueRef* source);
+    internal unsafe static extern void AssignValueRef(std.ValueRef* target, std.ValueRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void avm(std.SlotRef* target, std.SlotRef* source);
+    internal unsafe static extern void AssignSlotRef(std.SlotRef* target, std.SlotRef* source);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aqx(std.KeyRef* target, std.KeyRef* source);
+    internal unsafe static extern void AssignKeyRef(std.KeyRef* target, std.KeyRef* source);
 }
