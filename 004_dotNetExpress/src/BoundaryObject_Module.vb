@@ -15,9 +15,9 @@ Module BoundaryObject_Module
     Private Sub joinPlines(ByRef pline As Polyline, ByVal cpl As Polyline, ByVal startIdx As Integer, ByVal endIdx As Integer, ByVal bAppToStart As Boolean)
         ' endIdx is exclusive. Callers pick the range so that the vertex shared with pline is
         ' skipped.
-        Dim step__1 As Integer = 1
+        Dim stepDir As Integer = 1
         If startIdx > endIdx Then
-            step__1 = -1
+            stepDir = -1
         End If
 
         ' A range that never reaches endIdx would not end. Callers therefore pass one step past
@@ -35,7 +35,7 @@ Module BoundaryObject_Module
                 pline.AddVertexAt(pline.NumberOfVertices, pt, bulge, 0, 0)
             End If
 
-            startIdx += step__1
+            startIdx += stepDir
         End While
 
     End Sub
@@ -47,18 +47,18 @@ Module BoundaryObject_Module
     ''' <param name="pt2"></param>
     ''' <param name="pt3"></param>
     ''' <returns></returns>
-    Private Function getAngel(ByVal pt1 As Point2d, ByVal pt2 As Point2d, ByVal pt3 As Point2d) As Double
+    Private Function getAngle(ByVal pt1 As Point2d, ByVal pt2 As Point2d, ByVal pt3 As Point2d) As Double
         ' Returns the turn at pt2 folded into 0..π/2. A 30° turn and a 150° turn both give 30°.
-        Dim dAngel As Double
+        Dim dAngle As Double
 
         Dim v1 As Vector2d = New Vector2d(pt2.X - pt1.X, pt2.Y - pt1.Y)
         Dim v2 As Vector2d = New Vector2d(pt3.X - pt2.X, pt3.Y - pt2.Y)
-        dAngel = Math.Abs(v1.GetAngleTo(v2))
-        If dAngel > (Math.PI / 2) Then
-            dAngel = Math.PI - dAngel
+        dAngle = Math.Abs(v1.GetAngleTo(v2))
+        If dAngle > (Math.PI / 2) Then
+            dAngle = Math.PI - dAngle
         End If
 
-        Return dAngel
+        Return dAngle
     End Function
 
     ''' <summary>
@@ -92,7 +92,7 @@ Module BoundaryObject_Module
                 If pline.NumberOfVertices > 2 AndAlso i < pl2d.NumberOfVertices - 1 Then
                     prevPt2d = pline.GetPoint2dAt(pline.NumberOfVertices - 1)
                     Dim prevPt2 As Point2d = pline.GetPoint2dAt(pline.NumberOfVertices - 2)
-                    If getAngel(prevPt2, prevPt2d, pt2d) > (Math.PI / 60) Then
+                    If getAngle(prevPt2, prevPt2d, pt2d) > (Math.PI / 60) Then
                         pline.AddVertexAt(pline.NumberOfVertices, pt2d, pl2d.GetBulgeAt(i), 0, 0)
                     End If
                 Else
@@ -209,7 +209,7 @@ Module BoundaryObject_Module
         Dim acRes As Object = Nothing
 
         'ハッチで使う境界コレクションを確保する（空のコレクション）
-        Dim objIds As DBObjectCollection = Nothing
+        Dim tracedObjs As DBObjectCollection = Nothing
         Dim doc As Document = Application.DocumentManager.MdiActiveDocument
         Dim db As Database = doc.Database
         Dim ed As Editor = doc.Editor
@@ -231,13 +231,13 @@ Module BoundaryObject_Module
 
                     ' With island detection off, only the outer boundary is traced. The traced
                     ' objects are not yet in the database.
-                    objIds = ed.TraceBoundary(pPtRes.Value, False)
+                    tracedObjs = ed.TraceBoundary(pPtRes.Value, False)
 
                     ' それ以外は境界に含まれないため、メッセージを出力する
-                    If objIds.Count = 0 Then
+                    If tracedObjs.Count = 0 Then
                         ed.WriteMessage(Utils.FromZRX.LoadRes(362, "Valid hatch boundary not found." + vbCrLf))
                     End If
-                Loop While objIds.Count <= 0
+                Loop While tracedObjs.Count <= 0
             End Using
         End Using
 
@@ -246,22 +246,22 @@ Module BoundaryObject_Module
             Using acTrans As Transaction = db.TransactionManager.StartTransaction() ' Start the transaction
                 ' Nothing only when the first prompt was cancelled. After failed tries, the
                 ' collection is empty and the loop does nothing.
-                If Not objIds Is Nothing Then
+                If Not tracedObjs Is Nothing Then
 
                     Dim acBlkTblRec As BlockTableRecord = acTrans.GetObject(HostApplicationServices.WorkingDatabase.CurrentSpaceId, OpenMode.ForWrite)
 
                     'Define the location of in the BlockTableRecord:
                     Dim blockLocation As ObjectId
 
-                    For n As Integer = 0 To objIds.Count - 1
+                    For n As Integer = 0 To tracedObjs.Count - 1
 
                         ' Only the last traced object becomes the outline.
-                        If (n = objIds.Count - 1) Then
+                        If (n = tracedObjs.Count - 1) Then
 
-                            Dim curEnt As Entity = TryCast(objIds(n), Entity)
+                            Dim curEnt As Entity = TryCast(tracedObjs(n), Entity)
                             If Not TypeOf curEnt Is Polyline Then
                                 ' Non-polyline results are flattened into one closed polyline.
-                                curEnt = getBoundPolyline(TryCast(objIds(n), Entity))
+                                curEnt = getBoundPolyline(TryCast(tracedObjs(n), Entity))
                             End If
                             blockLocation = acBlkTblRec.AppendEntity(curEnt)
                             acTrans.AddNewlyCreatedDBObject(curEnt, True)
