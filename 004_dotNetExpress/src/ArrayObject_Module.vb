@@ -77,11 +77,11 @@ Module ArrayObject_Module
     End Sub
 
     ''' <summary>
-    ''' Moves the clone RowOffset × nRowsCount along dArrayAng, then appends it and registers it
+    ''' Moves the clone dOffset × nCount along dArrayAng, then appends it and registers it
     ''' with the transaction. For offset 10, count 3 and angle 0, the move is (30, 0, 0).
     ''' </summary>
-    Private Sub CalPtMove(ByVal acPt2dArrayBase As Point2d, ByVal dArrayAng As Double, ByVal RowOffset As Double, ByVal nRowsCount As Double, ByVal acEntClone As Entity, ByVal ZcBlkTblRec As BlockTableRecord, ByVal ZcTrans As Transaction)
-        Dim acPt2dBCornerFinal As Point2d = PolarPoints(acPt2dArrayBase, dArrayAng, RowOffset * nRowsCount)
+    Private Sub CalPtMove(ByVal acPt2dArrayBase As Point2d, ByVal dArrayAng As Double, ByVal dOffset As Double, ByVal nCount As Double, ByVal acEntClone As Entity, ByVal ZcBlkTblRec As BlockTableRecord, ByVal ZcTrans As Transaction)
+        Dim acPt2dBCornerFinal As Point2d = PolarPoints(acPt2dArrayBase, dArrayAng, dOffset * nCount)
         Dim acVecFinal As Vector2d = acPt2dArrayBase.GetVectorTo(acPt2dBCornerFinal)
         Dim acVec3dFinal As Vector3d = New Vector3d(acVecFinal.X, acVecFinal.Y, 0)
 
@@ -89,7 +89,7 @@ Module ArrayObject_Module
         acDBObjCollLvlsID.Add(ZcBlkTblRec.AppendEntity(acEntClone))
         ZcTrans.AddNewlyCreatedDBObject(acEntClone, True)
 
-        nRowsCount = nRowsCount + 1
+        nCount = nCount + 1
 
     End Sub
 
@@ -98,8 +98,7 @@ Module ArrayObject_Module
     ''' the result is about (1,6).
     ''' </summary>
     Public Function PolarPoints(ByVal pPt As Point2d, ByVal dAng As Double, ByVal dDist As Double) As Object
-        Dim polarPt As Point2d = New Point2d(pPt.X + (dDist * Math.Cos(dAng)), pPt.Y + (dDist * Math.Sin(dAng)))
-        Return polarPt
+        Return New Point2d(pPt.X + (dDist * Math.Cos(dAng)), pPt.Y + (dDist * Math.Sin(dAng)))
     End Function
 
 End Module

@@ -52,8 +52,7 @@ Module ChangeUCS_Module
             db.ReadDwgFile(filename, System.IO.FileShare.Read, True, "")
             Dim vDwgInsertPoint As Point3d = db.Insbase
             ' create a Matrix3d to move the clone
-            Dim vMt As Matrix3d = Matrix3d.Displacement(New Vector3d(vDwgInsertPoint.X, vDwgInsertPoint.Y, vDwgInsertPoint.Z))
-            Return vMt
+            Return Matrix3d.Displacement(New Vector3d(vDwgInsertPoint.X, vDwgInsertPoint.Y, vDwgInsertPoint.Z))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
             Return Matrix3d.Identity
         End Try
