@@ -21,7 +21,7 @@ Partial Public Class RefWindow
     ''' root and ID 1 to "All Drawings". The tree is rebuilt by matching Parent.ID, so each stored
     ''' node must get a distinct value from here.
     ''' </summary>
-    Private n As Integer = 1   'id number
+    Private nextNodeID As Integer = 1   'id number
     Private selectedTreeViewItem As TreeViewItem
 
 
@@ -258,18 +258,18 @@ Partial Public Class RefWindow
     End Sub
 
     ''' <summary>
-    ''' "All Drawings" takes ID 1 only if n is still 1; after this n is 2.
+    ''' "All Drawings" takes ID 1 only if nextNodeID is still 1; after this nextNodeID is 2.
     ''' </summary>
     Public Sub InitTreeView()
         Dim tRootItem As New PropertyNodeItem()
         tRootItem.ID = 0
         Dim propItemAllDrawing = New PropertyNodeItem()
         propItemAllDrawing.DisplayName = FromZRX.LoadRes(265, "All Drawings")
-        propItemAllDrawing.ID = n
+        propItemAllDrawing.ID = nextNodeID
         propItemAllDrawing.Parent = tRootItem
         propItemAllDrawing.IsExpanded = True
         treeViewItems.Add(propItemAllDrawing)
-        n += 1      ': n = 2
+        nextNodeID += 1      ': nextNodeID = 2
     End Sub
     ''' <summary>
     ''' Builds a fresh node tree from treeViewItems on every call and rebinds the TreeView. In the
@@ -373,13 +373,13 @@ Partial Public Class RefWindow
                     If datas.ReferenceName = eachItem.DisplayName And Not datas.status = FromZRX.LoadRes(276, "Not Found") AndAlso datas.IsLoaded Then
                         Dim newItem = New PropertyNodeItem()
                         newItem.DisplayName = FromZRX.LoadRes(412, "Circular reference")
-                        newItem.ID = n
+                        newItem.ID = nextNodeID
                         newItem.Parent = eachItem
                         eachItem.Children.Add(newItem)
                         newPList.Add(newItem)
                         treeViewItems.Add(newItem)  'allitems
                         datas.IsCircle = True
-                        n += 1
+                        nextNodeID += 1
                     End If
                 Next
 
@@ -398,7 +398,7 @@ Partial Public Class RefWindow
     ''' <summary>
     ''' Builds the flat list for the references view: a root with ID 1 under a dummy ID 0, one node
     ''' per type in order of first appearance, then one node per file name. These IDs are local and
-    ''' restart at 1, independent of n, so the XAML triggers on ID 1 and Parent.ID 1 also apply to
+    ''' restart at 1, independent of nextNodeID, so the XAML triggers on ID 1 and Parent.ID 1 also apply to
     ''' this root and its type nodes.
     ''' </summary>
     Private Sub BuilditemTreeList(ByRef itemTreeList As ObservableCollection(Of PropertyNodeItem))
@@ -736,7 +736,7 @@ Partial Public Class RefWindow
     ''' Reads one drawing and records its references. All new nodes and rows go into temporary lists
     ''' and are merged only after the transaction commits. A drawing that fails to open therefore
     ''' leaves treeViewItems, AllList, SubXrefList and AddedFiles unchanged; the IDs already taken
-    ''' from n are simply skipped.
+    ''' from nextNodeID are simply skipped.
     ''' </summary>
     Public Sub ProcessRefManager(DrawingName As String, ByRef SubXrefList As ObservableCollection(Of ObjectDatas))
         ' AddedFiles holds upper-cased paths, so a drawing reached again with different letter
@@ -750,11 +750,11 @@ Partial Public Class RefWindow
 
         Dim drawItem As New PropertyNodeItem()    'new drawing tree node item
         drawItem.DisplayName = DrawingName '"FileName"
-        drawItem.ID = n ' 2 + 1 + findex
+        drawItem.ID = nextNodeID ' 2 + 1 + findex
         drawItem.Parent = treeViewItems(0)
         drawItem.FullPathStr = DrawingName
         tempItems.Add(drawItem)
-        n += 1
+        nextNodeID += 1
 
         ' No default content and no document: the file is read into a side database.
         Dim dest As New Database(False, True)
@@ -779,10 +779,10 @@ Partial Public Class RefWindow
                 If dbd.Contains("ACAD_IMAGE_DICT") Then
                     Dim Image_Item As New PropertyNodeItem()
                     Image_Item.DisplayName = FromZRX.LoadRes(268, "Images")
-                    Image_Item.ID = n
+                    Image_Item.ID = nextNodeID
                     Image_Item.Parent = drawItem
                     tempItems.Add(Image_Item)
-                    n += 1
+                    nextNodeID += 1
 
                     'divergence
                     Dim xrefList As List(Of PropertyNodeItem) = connectTreeItems(DrawingName)
@@ -792,10 +792,10 @@ Partial Public Class RefWindow
                     For Each Xref As PropertyNodeItem In xrefList
                         Dim divImageItem As New PropertyNodeItem()
                         divImageItem.DisplayName = FromZRX.LoadRes(268, "Images")
-                        divImageItem.ID = n
+                        divImageItem.ID = nextNodeID
                         divImageItem.Parent = Xref
                         tempItems.Add(divImageItem)
-                        n += 1
+                        nextNodeID += 1
 
                     Next
 
@@ -818,10 +818,10 @@ Partial Public Class RefWindow
                             'add PlotConfig parent
                             Dim PConItem As New PropertyNodeItem()
                             PConItem.DisplayName = FromZRX.LoadRes(269, "Plot Configurations")  'Plot Configurations
-                            PConItem.ID = n
+                            PConItem.ID = nextNodeID
                             PConItem.Parent = drawItem
                             tempItems.Add(PConItem)
-                            n += 1
+                            nextNodeID += 1
                             PConAdded = True
                         End If
                         getPlotConfigStyle(configName, layoutName, dest, HostVersion, HostDrawing, tmpXrefDatas, "Con")
@@ -833,10 +833,10 @@ Partial Public Class RefWindow
                         If PStyleAdded = False Then
                             Dim PStyleItem As New PropertyNodeItem()
                             PStyleItem.DisplayName = FromZRX.LoadRes(270, "Plot Styles")    'Plot Styles
-                            PStyleItem.ID = n
+                            PStyleItem.ID = nextNodeID
                             PStyleItem.Parent = drawItem
                             tempItems.Add(PStyleItem)
-                            n += 1
+                            nextNodeID += 1
                             PStyleAdded = True
                         End If
 
@@ -850,20 +850,20 @@ Partial Public Class RefWindow
                 If Not TextStyleTable Is Nothing Then
                     Dim Font_Item As New PropertyNodeItem()
                     Font_Item.DisplayName = FromZRX.LoadRes(271, "Fonts")    'Fonts
-                    Font_Item.ID = n
+                    Font_Item.ID = nextNodeID
                     Font_Item.Parent = drawItem
                     tempItems.Add(Font_Item)
-                    n += 1
+                    nextNodeID += 1
 
                     'divergence -- Font to all sub tree Node
                     Dim xrefList As List(Of PropertyNodeItem) = connectTreeItems(DrawingName)
                     For Each Xref As PropertyNodeItem In xrefList
                         Dim divFontItem As New PropertyNodeItem()
                         divFontItem.DisplayName = FromZRX.LoadRes(271, "Fonts")    'Fonts
-                        divFontItem.ID = n
+                        divFontItem.ID = nextNodeID
                         divFontItem.Parent = Xref
                         tempItems.Add(divFontItem)
-                        n += 1
+                        nextNodeID += 1
 
                     Next
 
@@ -878,10 +878,10 @@ Partial Public Class RefWindow
                                 'Fonts - Shapes
                                 Dim shapeFont As New PropertyNodeItem()
                                 shapeFont.DisplayName = FromZRX.LoadRes(272, "Shapes")    'Shapes
-                                shapeFont.ID = n
+                                shapeFont.ID = nextNodeID
                                 shapeFont.Parent = drawItem
                                 tempItems.Add(shapeFont)
-                                n += 1
+                                nextNodeID += 1
                                 shapeState = False  'For add Shape once 
                             End If
                             getShape(HostVersion, HostDrawing, dest, textStyleR, tmpXrefDatas)
@@ -911,10 +911,10 @@ Partial Public Class RefWindow
                 ' xref.
                 If xrefGraph.NumNodes > 1 Then
                     NewPItem.DisplayName = FromZRX.LoadRes(273, "Xrefs")    'Xrefs
-                    NewPItem.ID = n
+                    NewPItem.ID = nextNodeID
                     NewPItem.Parent = drawItem
                     tempItems.Add(NewPItem)
-                    n += 1
+                    nextNodeID += 1
 
                     'xrefs Divergence
                     'add xrefs for all drawing name item
@@ -922,10 +922,10 @@ Partial Public Class RefWindow
                     For Each PXItem As PropertyNodeItem In xreflist
                         Dim sameNode = New PropertyNodeItem()
                         sameNode.DisplayName = FromZRX.LoadRes(273, "Xrefs") 'Xrefs 
-                        sameNode.ID = n
+                        sameNode.ID = nextNodeID
                         sameNode.Parent = PXItem
                         tempItems.Add(sameNode)
-                        n += 1
+                        nextNodeID += 1
                     Next
 
                 End If
@@ -1189,12 +1189,12 @@ Partial Public Class RefWindow
 
         Dim newPitem = New PropertyNodeItem()
         newPitem.DisplayName = ReferenceName
-        newPitem.ID = n
+        newPitem.ID = nextNodeID
         newPitem.Parent = Pnode
         ' With no found folder this is just the file name, which matches no added drawing.
         newPitem.FullPathStr = getFullPath(filePath, FileName)
         newItems.Add(newPitem)
-        n += 1
+        nextNodeID += 1
 
         If AddedFiles.Contains(newPitem.FullPathStr.ToUpper()) Then '"FullPathStr"
             newdata.IsLoaded = True
@@ -1230,11 +1230,11 @@ Partial Public Class RefWindow
             If PXid <> 0 Then
                 Dim subPItem = New PropertyNodeItem()
                 subPItem.DisplayName = ReferenceName
-                subPItem.ID = n
+                subPItem.ID = nextNodeID
                 subPItem.Parent = Pitem
                 subPItem.FullPathStr = getFullPath(filePath, FileName)
                 newItems.Add(subPItem)
-                n += 1
+                nextNodeID += 1
             End If
         Next
 
@@ -1254,7 +1254,7 @@ Partial Public Class RefWindow
     'add CopyNode for all treeview, added node has no Children, only add treeViewItems.
     Private Sub AddCopyNode(existId As Double, pSubNode As PropertyNodeItem, ByRef tempTreeViewItems As ObservableCollection(Of PropertyNodeItem))
         ' Recursion follows the original child IDs, and the copies are not in treeViewItems yet,
-        ' so it never walks into its own output. Every copy takes a fresh ID from n.
+        ' so it never walks into its own output. Every copy takes a fresh ID from nextNodeID.
         For Each tpitem As PropertyNodeItem In treeViewItems
             If tpitem.Parent.ID = existId Then
                 Dim newNode = New PropertyNodeItem()
@@ -1262,8 +1262,8 @@ Partial Public Class RefWindow
                 newNode.FullPathStr = tpitem.FullPathStr
                 newNode.IsExpanded = False
                 newNode.Parent = pSubNode
-                newNode.ID = n
-                n += 1
+                newNode.ID = nextNodeID
+                nextNodeID += 1
                 tempTreeViewItems.Add(newNode)
                 AddCopyNode(tpitem.ID, newNode, tempTreeViewItems)
             End If
@@ -2117,7 +2117,7 @@ SecondDoubleCycleNext:
         AllList = New ObservableCollection(Of ObjectDatas)()
         ' Must be back at 1 before InitTreeView, so that "All Drawings" gets ID 1 again. The
         ' Parent.ID = 1 drawing tests and the XAML menu triggers depend on it.
-        n = 1
+        nextNodeID = 1
         Me.ExpReport.IsEnabled = False
         Me.editPaths.IsEnabled = False
         Me.findAndreplace.IsEnabled = False
