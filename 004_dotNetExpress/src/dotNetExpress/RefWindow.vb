@@ -497,9 +497,7 @@ Partial Public Class RefWindow
     ''' </summary>
     Private Sub AddDrawing_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles AddDrawing.Click
         Dim OpenFile As New EvnoTec.ZaldeLix.Windows.OpenFileDialog(FromZRX.LoadRes(306, "Reference Manager"), vbNullString, "dwg", "", EvnoTec.ZaldeLix.Windows.OpenFileDialog.OpenFileDialogFlags.AllowMultiple)
-        Dim dlgResult As System.Windows.Forms.DialogResult
-        dlgResult = OpenFile.ShowDialog
-        If dlgResult.ToString = "OK" Then
+        If OpenFile.ShowDialog.ToString = "OK" Then
 
             Me.Cursor = System.Windows.Input.Cursors.Wait
             Dim autoAdd As Boolean = False
@@ -551,9 +549,7 @@ Partial Public Class RefWindow
         SaveDlg.RestoreDirectory = (True)
         SaveDlg.Title = FromZRX.LoadRes(401, "Export Report")
 
-        Dim TheDiaResule As System.Windows.Forms.DialogResult
-        TheDiaResule = SaveDlg.ShowDialog
-        If TheDiaResule.ToString() = "OK" Then
+        If SaveDlg.ShowDialog.ToString() = "OK" Then
 
             Dim filename As String = SaveDlg.FileName
             If SaveDlg.FilterIndex = 1 Then  'csv file
@@ -973,8 +969,7 @@ Partial Public Class RefWindow
             AddedFiles.Add(DrawingName.ToUpper()) '"FileName"
 
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
-            Dim errmsg As String = FromZRX.LoadRes(306, "Reference Manager")
-            MsgBox(DrawingName & FromZRX.LoadRes(274, " is failed to open!") + vbNewLine + FromZRX.LoadRes(275, " It might be using."), , errmsg)
+            MsgBox(DrawingName & FromZRX.LoadRes(274, " is failed to open!") + vbNewLine + FromZRX.LoadRes(275, " It might be using."), , FromZRX.LoadRes(306, "Reference Manager"))
         End Try
     End Sub
 
@@ -988,7 +983,7 @@ Partial Public Class RefWindow
         Dim filePath As String = ""
 
         ' Get the current document and database
-        Dim doc As HostApplicationServices = HostApplicationServices.Current
+        Dim HostApp As HostApplicationServices = HostApplicationServices.Current
         Dim zcApp As ZALDELIX.ZcadApplication = EvnoTec.ZaldeLix.ApplicationServices.Application.ZcadApplication
 
         Dim findFileName As String = ""
@@ -1002,14 +997,14 @@ Partial Public Class RefWindow
         Try
             ' FindFile throws when nothing matches. The empty catch leaves filePath as "", which
             ' drives the next step.
-            filePath = IO.Path.GetDirectoryName(doc.FindFile(findFileName, NewDB, FindFileHint.Default))
+            filePath = IO.Path.GetDirectoryName(HostApp.FindFile(findFileName, NewDB, FindFileHint.Default))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
         End Try
 
         ' Second searhing file with relative path from current drawing.
         If filePath = "" Then
             Try
-                filePath = IO.Path.GetDirectoryName(doc.FindFile(FileName, NewDB, FindFileHint.Default))
+                filePath = IO.Path.GetDirectoryName(HostApp.FindFile(FileName, NewDB, FindFileHint.Default))
             Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
 
             End Try
@@ -1048,12 +1043,12 @@ Partial Public Class RefWindow
         Dim ReferenceName As String = IO.Path.GetFileNameWithoutExtension(onlyFileName)
 
         ' Get the current document and database
-        Dim doc As HostApplicationServices = HostApplicationServices.Current
+        Dim HostApp As HostApplicationServices = HostApplicationServices.Current
         Dim filePath As String = ""
 
         ' First searching file with absolute path from ACAD config.
         Try
-            filePath = IO.Path.GetDirectoryName(doc.FindFile(FileName, NewDB, FindFileHint.Default))
+            filePath = IO.Path.GetDirectoryName(HostApp.FindFile(FileName, NewDB, FindFileHint.Default))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
         End Try
 
@@ -1369,8 +1364,7 @@ Partial Public Class RefWindow
     Private Function SortList(lst As ObservableCollection(Of ObjectDatas)) As ObservableCollection(Of ObjectDatas)
         Dim tempList As New List(Of ObjectDatas)(lst.ToList())
         tempList.Sort()
-        Dim newlist As New ObservableCollection(Of ObjectDatas)(tempList)
-        Return newlist
+        Return New ObservableCollection(Of ObjectDatas)(tempList)
     End Function
 
     Private Sub tvProperties_SelectedItemChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles tvProperties.SelectedItemChanged
@@ -1712,9 +1706,7 @@ Partial Public Class RefWindow
                                 Dim dictObj As DBObject = act.GetObject(obj.GetAt("ACAD_IMAGE_DICT"), OpenMode.ForWrite)
                                 Dim dSet As DBDictionary = dictObj
                                 For Each DE As DBDictionaryEntry In dSet
-                                    Dim gd As New ObjectId()
-                                    gd = DE.Value
-                                    Dim RasterImage As DBObject = act.GetObject(gd, OpenMode.ForWrite)
+                                    Dim RasterImage As DBObject = act.GetObject(DE.Value, OpenMode.ForWrite)
 
                                     If TypeOf RasterImage Is RasterImageDef Then
 
@@ -1783,8 +1775,7 @@ Partial Public Class RefWindow
                                             ' A TrueType style has no file name, so the name is
                                             ' derived from its typeface as in getFont.
                                             If tempFileName.Length = 0 Then
-                                                Dim tempFont As FontDescriptor = textst.Font
-                                                tempFileName = FontHelper.getFontFileName(tempFont.TypeFace)
+                                                tempFileName = FontHelper.getFontFileName(textst.Font.TypeFace)
                                             End If
                                             If IO.Path.GetFileName(tempFileName) = Sitem.FileName And textst.Name = Sitem.ReferenceName Then '"ReferenceName"
                                                 textst.FileName = getFullPath(Sitem.SavedPath, Sitem.FileName)  '"FileName"
@@ -1919,9 +1910,7 @@ SecondDoubleCycleNext:
     'F1 
     Private Sub UserControl_KeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = Key.F1 Then
-            Dim file As String = "zaldelix.chm"
-            Dim Helptopic As String = "REFMANAGER"
-            FromZRX.zcedHelp(file, Helptopic, 0)
+            FromZRX.zcedHelp("zaldelix.chm", "REFMANAGER", 0)
         End If
     End Sub
 
@@ -2090,7 +2079,6 @@ SecondDoubleCycleNext:
             If itemP.Parent Is selectedNode Then
                 removeList.Add(itemP)
                 If itemP.DisplayName = FromZRX.LoadRes(273, "Xrefs") Then '"Xrefs"
-                    Dim amp = itemP.Parent
                     RemoveTreeNodeList(itemP, removeList)
                 End If
             End If
