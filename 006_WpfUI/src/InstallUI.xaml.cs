@@ -63,7 +63,7 @@ namespace WpfUI
 
             this.KeyDown += new KeyEventHandler(WndKeyDown);
 
-            this.Closing += new CancelEventHandler(DoMoreWork);
+            this.Closing += new CancelEventHandler(InstallUI_Closing);
 
             m_slider = (Storyboard)this.Resources["IntroductionBoard"];
             // The timer is static and shared, so every constructed window adds another Tick
@@ -102,7 +102,7 @@ namespace WpfUI
             m_slider.Begin();
         }
 
-        private void DoMoreWork(object sender, CancelEventArgs e)
+        private void InstallUI_Closing(object sender, CancelEventArgs e)
         {
             // The preferred interface style is saved only when the ZALDELIX bit succeeded. A null
             // check state on the Ribbon button saves the classic style.
@@ -438,16 +438,14 @@ namespace WpfUI
 
         private void Btn_Deploy_Click(object sender, RoutedEventArgs e)
         {
-            string path_deploy = System.Windows.Forms.Application.StartupPath + "\\Deployment.exe";
-            System.Diagnostics.Process.Start(path_deploy); 
+            System.Diagnostics.Process.Start(System.Windows.Forms.Application.StartupPath + "\\Deployment.exe"); 
         }
 
         private void Btn_Browse_Click(object sender, RoutedEventArgs e)
         {
             System.Windows.Forms.FolderBrowserDialog dlg = new System.Windows.Forms.FolderBrowserDialog();
 
-            System.Windows.Forms.DialogResult result = dlg.ShowDialog();
-            if (result == System.Windows.Forms.DialogResult.Cancel)
+            if (dlg.ShowDialog() == System.Windows.Forms.DialogResult.Cancel)
             {
                 return;
             }
@@ -496,9 +494,9 @@ namespace WpfUI
         public object Convert(object[] values, Type targetType, object parameter, CultureInfo culture)
         {
             Double value = System.Convert.ToDouble(values[0]);
-            Double maximun = System.Convert.ToDouble(values[1]);
+            Double maximum = System.Convert.ToDouble(values[1]);
             // P0 formats the ratio as a whole percentage. For example, 45 of 180 gives 25 percent.
-            return String.Format("{0:P0}", value / maximun);
+            return String.Format("{0:P0}", value / maximum);
         }
 
         public object[] ConvertBack(object value, Type[] targetTypes, object parameter, CultureInfo culture)
@@ -522,7 +520,7 @@ namespace WpfUI
 
         public ImageBrush ImgBkGrd
         {
-            get { return (ImageBrush)m_imgBkGrd; }
+            get { return m_imgBkGrd; }
             set { m_imgBkGrd = value; }
         }
 

@@ -56,8 +56,8 @@ namespace WpfUI
         private System.Windows.Media.Color m_ColorDisBtnFG;
         private System.Windows.Media.Color m_ColorVernumFG;
         private System.Windows.Media.Color m_ColorCopyRightFG;
-        private System.Windows.Media.Color m_CorlorProgressBarFG;
-        private System.Windows.Media.Color m_CorlorProgressBarFG2;
+        private System.Windows.Media.Color m_ColorProgressBarFG;
+        private System.Windows.Media.Color m_ColorProgressBarFG2;
 
 
         /// <summary>
@@ -122,8 +122,7 @@ namespace WpfUI
                 {
                     if ((fInfo.Name != "..") && (fInfo.Name != "."))
                     {
-                        BitmapImage b = new BitmapImage(new Uri(fInfo.FullName));
-                        imageList.Add(b);
+                        imageList.Add(new BitmapImage(new Uri(fInfo.FullName)));
                     }
                 }
             }
@@ -136,13 +135,10 @@ namespace WpfUI
         public static string GetImageFullPath(string imagename)
         {
             string strImagePath = System.Windows.Forms.Application.StartupPath + "\\Images\\";
-            string fullpath = strImagePath + imagename;
-            return fullpath;
+            return strImagePath + imagename;
         }
         private System.Windows.Media.Color GetColorFromImg(string FileName)
         {
-            System.Windows.Media.Color imgColor;
-
             // GDI+ opens the file here, so a missing or unreadable file throws out of the
             // constructor.
             Bitmap ImgBmp = new Bitmap(FileName);
@@ -151,8 +147,7 @@ namespace WpfUI
             System.Drawing.Color c = ImgBmp.GetPixel(0, 0);
             // Alpha is dropped and FromRgb makes the colour opaque. For example, a pixel with
             // alpha 128 and RGB (10, 20, 30) becomes (255, 10, 20, 30).
-            imgColor = System.Windows.Media.Color.FromRgb(c.R, c.G, c.B);
-            return imgColor;
+            return System.Windows.Media.Color.FromRgb(c.R, c.G, c.B);
         }
         private ZwRes()
         {
@@ -206,8 +201,8 @@ namespace WpfUI
                 m_ColorCopyRightFG = this.GetColorFromImg(strImagePath + @"FG_Copyright.png");
                 m_ColorDisBtnFG = this.GetColorFromImg(strImagePath + @"FG_DisableBtn.png");
                 m_ColorVernumFG = this.GetColorFromImg(strImagePath + @"FG_Vernum.png");
-                m_CorlorProgressBarFG = this.GetColorFromImg(strImagePath + @"FG_ProgressBar.png");
-                m_CorlorProgressBarFG2 = this.GetColorFromImg(strImagePath + @"FG_ProgressBar2.png");
+                m_ColorProgressBarFG = this.GetColorFromImg(strImagePath + @"FG_ProgressBar.png");
+                m_ColorProgressBarFG2 = this.GetColorFromImg(strImagePath + @"FG_ProgressBar2.png");
                 // m_bmList is static but is assigned here, so it is only populated once an
                 // instance has been constructed.
                 m_bmList = ZwRes.GetBitMapList();
@@ -264,8 +259,8 @@ namespace WpfUI
         public System.Windows.Media.Color ColorDisBtnFG { get { return m_ColorDisBtnFG; } }
         public System.Windows.Media.Color ColorVernumFG { get { return m_ColorVernumFG; } }
         public System.Windows.Media.Color ColorCopyRightFG { get { return m_ColorCopyRightFG; } }
-        public System.Windows.Media.Color ColorProgressBarFG { get { return m_CorlorProgressBarFG; } }
-        public System.Windows.Media.Color ColorProgressBarFG2 { get { return m_CorlorProgressBarFG2; } }
+        public System.Windows.Media.Color ColorProgressBarFG { get { return m_ColorProgressBarFG; } }
+        public System.Windows.Media.Color ColorProgressBarFG2 { get { return m_ColorProgressBarFG2; } }
         public static System.Windows.Media.Brush BrushBtnNormalFG { get { return m_brushBtnNormalFG; } }
         public static System.Windows.Media.Brush BrushEditBoxBG { get { return m_brushEditBoxBG; } }
 
