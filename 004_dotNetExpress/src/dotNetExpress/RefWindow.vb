@@ -403,7 +403,7 @@ Partial Public Class RefWindow
     ''' </summary>
     Private Sub BuilditemTreeList(ByRef itemTreeList As ObservableCollection(Of PropertyNodeItem))
         Dim typeNameList As New List(Of String)
-        Dim tempInt As Integer
+        Dim nodeID As Integer
         Dim tempFilenameList As New List(Of String)
         Dim tempAllList As New ObservableCollection(Of ObjectDatas)
         Dim eachDatas As ObjectDatas
@@ -419,7 +419,7 @@ Partial Public Class RefWindow
             End If
         Next
 
-        tempInt = 1
+        nodeID = 1
         Dim xrefItem = New PropertyNodeItem()
         xrefItem.DisplayName = FromZRX.LoadRes(400, "View References")
         xrefItem.ID = 1
@@ -428,24 +428,24 @@ Partial Public Class RefWindow
         xrefItem.Parent = baseItem
         xrefItem.IsExpanded = True
         itemTreeList.Add(xrefItem)
-        tempInt += 1
+        nodeID += 1
         For Each typeName As String In typeNameList
             Dim typeItem = New PropertyNodeItem()
             typeItem.DisplayName = typeName
-            typeItem.ID = tempInt
+            typeItem.ID = nodeID
             typeItem.Parent = xrefItem
             typeItem.IsExpanded = True
             itemTreeList.Add(typeItem)
-            tempInt += 1
+            nodeID += 1
             For Each datas As ObjectDatas In tempAllList
                 If datas.Type = typeName Then
                     Dim fileItem = New PropertyNodeItem()
                     fileItem.DisplayName = datas.FileName     'FileName
-                    fileItem.ID = tempInt
+                    fileItem.ID = nodeID
                     fileItem.Parent = typeItem
                     fileItem.IsExpanded = True
                     itemTreeList.Add(fileItem)
-                    tempInt += 1
+                    nodeID += 1
                 End If
             Next
         Next
@@ -1973,7 +1973,7 @@ SecondDoubleCycleNext:
     End Sub
 
 
-    Private Sub CollaseAll_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub CollapseAll_Click(sender As Object, e As RoutedEventArgs)
         Dim _item As Object
         For Each _item In tvProperties.Items
             ' Get the TreeViewItem associated with the current item
