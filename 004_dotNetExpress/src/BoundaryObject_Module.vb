@@ -272,7 +272,7 @@ Module BoundaryObject_Module
                                 Dim pt3dBottomRight As Point3d = New Point3d(acExtBlk.MaxPoint.X, acExtBlk.MaxPoint.Y, 0)
                                 Dim pt2dTopLeft As Point3d = New Point3d(acExtBlk.MinPoint.X, acExtBlk.MinPoint.Y, 0)
                                 Dim pt2dTopRight As Point3d = New Point3d(pt3dBottomRight.X, pt2dTopLeft.Y, 0)
-                                Dim pt2dTopBottom As Point3d = New Point3d(pt2dTopLeft.X, pt3dBottomRight.Y, 0)
+                                Dim pt2dBottomLeft As Point3d = New Point3d(pt2dTopLeft.X, pt3dBottomRight.Y, 0)
 
                                 Dim CurPolyLine As Polyline = New Polyline()
                                 ' RotateUCS works relative to the current UCS. Afterwards the UCS
@@ -283,12 +283,12 @@ Module BoundaryObject_Module
                                 pt3dBottomRight = pt3dBottomRight.TransformBy(Application.DocumentManager.MdiActiveDocument.Editor.CurrentUserCoordinateSystem.Inverse())
                                 pt2dTopRight = pt2dTopRight.TransformBy(Application.DocumentManager.MdiActiveDocument.Editor.CurrentUserCoordinateSystem.Inverse())
                                 pt2dTopLeft = pt2dTopLeft.TransformBy(Application.DocumentManager.MdiActiveDocument.Editor.CurrentUserCoordinateSystem.Inverse())
-                                pt2dTopBottom = pt2dTopBottom.TransformBy(Application.DocumentManager.MdiActiveDocument.Editor.CurrentUserCoordinateSystem.Inverse())
+                                pt2dBottomLeft = pt2dBottomLeft.TransformBy(Application.DocumentManager.MdiActiveDocument.Editor.CurrentUserCoordinateSystem.Inverse())
                                 '设置矩形四个顶点
                                 CurPolyLine.AddVertexAt(0, New Point2d(pt2dTopLeft.X, pt2dTopLeft.Y), 0, 0, 0)
                                 CurPolyLine.AddVertexAt(1, New Point2d(pt2dTopRight.X, pt2dTopRight.Y), 0, 0, 0)
                                 CurPolyLine.AddVertexAt(2, New Point2d(pt3dBottomRight.X, pt3dBottomRight.Y), 0, 0, 0)
-                                CurPolyLine.AddVertexAt(3, New Point2d(pt2dTopBottom.X, pt2dTopBottom.Y), 0, 0, 0)
+                                CurPolyLine.AddVertexAt(3, New Point2d(pt2dBottomLeft.X, pt2dBottomLeft.Y), 0, 0, 0)
                                 '闭合多段线
                                 CurPolyLine.Closed = True
                                 ' The rectangle is never added to the drawing; only its extents
