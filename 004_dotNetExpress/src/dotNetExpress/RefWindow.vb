@@ -1304,11 +1304,10 @@ Partial Public Class RefWindow
                 End If
             Else
                 Dim HostApp As HostApplicationServices = HostApplicationServices.Current
-                Dim exFileName As String = FileName
                 Try
                     ' The search uses the file name only and a new empty database rather than the
                     ' host.
-                    HostApp.FindFile(exFileName, New Database(), FindFileHint.EmbeddedImageFile)
+                    HostApp.FindFile(FileName, New Database(), FindFileHint.EmbeddedImageFile)
                     ' Second searhing file with relative path from current drawing.
                     status = FromZRX.LoadRes(278, "Found in different location")
 
@@ -1703,8 +1702,7 @@ Partial Public Class RefWindow
                         Select Case Sitem.Type
                             Case FromZRX.LoadRes(268, "Images") 'Images
                                 Dim obj As DBDictionary = act.GetObject(dwg.NamedObjectsDictionaryId, OpenMode.ForRead, False)
-                                Dim dictObj As DBObject = act.GetObject(obj.GetAt("ACAD_IMAGE_DICT"), OpenMode.ForWrite)
-                                Dim dSet As DBDictionary = dictObj
+                                Dim dSet As DBDictionary = act.GetObject(obj.GetAt("ACAD_IMAGE_DICT"), OpenMode.ForWrite)
                                 For Each DE As DBDictionaryEntry In dSet
                                     Dim RasterImage As DBObject = act.GetObject(DE.Value, OpenMode.ForWrite)
 
