@@ -21,7 +21,7 @@ Partial Public Class RefWindow
     ''' root and ID 1 to "All Drawings". The tree is rebuilt by matching Parent.ID, so each stored
     ''' node must get a distinct value from here.
     ''' </summary>
-    Private n As Integer = 1   'id number
+    Private nextNodeID As Integer = 1   'id number
     Private selectedTreeViewItem As TreeViewItem
 
 
@@ -258,18 +258,18 @@ Partial Public Class RefWindow
     End Sub
 
     ''' <summary>
-    ''' "All Drawings" takes ID 1 only if n is still 1; after this n is 2.
+    ''' "All Drawings" takes ID 1 only if nextNodeID is still 1; after this nextNodeID is 2.
     ''' </summary>
     Public Sub InitTreeView()
         Dim tRootItem As New PropertyNodeItem()
         tRootItem.ID = 0
         Dim propItemAllDrawing = New PropertyNodeItem()
         propItemAllDrawing.DisplayName = FromZRX.LoadRes(265, "All Drawings")
-        propItemAllDrawing.ID = n
+        propItemAllDrawing.ID = nextNodeID
         propItemAllDrawing.Parent = tRootItem
         propItemAllDrawing.IsExpanded = True
         treeViewItems.Add(propItemAllDrawing)
-        n += 1      ': n = 2
+        nextNodeID += 1      ': nextNodeID = 2
     End Sub
     ''' <summary>
     ''' Builds a fresh node tree from treeViewItems on every call and rebinds the TreeView. In the
@@ -373,13 +373,13 @@ Partial Public Class RefWindow
                     If datas.ReferenceName = eachItem.DisplayName And Not datas.status = FromZRX.LoadRes(276, "Not Found") AndAlso datas.IsLoaded Then
                         Dim newItem = New PropertyNodeItem()
                         newItem.DisplayName = FromZRX.LoadRes(412, "Circular reference")
-                        newItem.ID = n
+                        newItem.ID = nextNodeID
                         newItem.Parent = eachItem
                         eachItem.Children.Add(newItem)
                         newPList.Add(newItem)
                         treeViewItems.Add(newItem)  'allitems
                         datas.IsCircle = True
-                        n += 1
+                        nextNodeID += 1
                     End If
                 Next
 
@@ -398,12 +398,12 @@ Partial Public Class RefWindow
     ''' <summary>
     ''' Builds the flat list for the references view: a root with ID 1 under a dummy ID 0, one node
     ''' per type in order of first appearance, then one node per file name. These IDs are local and
-    ''' restart at 1, independent of n, so the XAML triggers on ID 1 and Parent.ID 1 also apply to
+    ''' restart at 1, independent of nextNodeID, so the XAML triggers on ID 1 and Parent.ID 1 also apply to
     ''' this root and its type nodes.
     ''' </summary>
     Private Sub BuilditemTreeList(ByRef itemTreeList As ObservableCollection(Of PropertyNodeItem))
         Dim typeNameList As New List(Of String)
-        Dim tempInt As Integer
+        Dim nodeID As Integer
         Dim tempFilenameList As New List(Of String)
         Dim tempAllList As New ObservableCollection(Of ObjectDatas)
         Dim eachDatas As ObjectDatas
@@ -419,7 +419,7 @@ Partial Public Class RefWindow
             End If
         Next
 
-        tempInt = 1
+        nodeID = 1
         Dim xrefItem = New PropertyNodeItem()
         xrefItem.DisplayName = FromZRX.LoadRes(400, "View References")
         xrefItem.ID = 1
@@ -428,24 +428,24 @@ Partial Public Class RefWindow
         xrefItem.Parent = baseItem
         xrefItem.IsExpanded = True
         itemTreeList.Add(xrefItem)
-        tempInt += 1
+        nodeID += 1
         For Each typeName As String In typeNameList
             Dim typeItem = New PropertyNodeItem()
             typeItem.DisplayName = typeName
-            typeItem.ID = tempInt
+            typeItem.ID = nodeID
             typeItem.Parent = xrefItem
             typeItem.IsExpanded = True
             itemTreeList.Add(typeItem)
-            tempInt += 1
+            nodeID += 1
             For Each datas As ObjectDatas In tempAllList
                 If datas.Type = typeName Then
                     Dim fileItem = New PropertyNodeItem()
                     fileItem.DisplayName = datas.FileName     'FileName
-                    fileItem.ID = tempInt
+                    fileItem.ID = nodeID
                     fileItem.Parent = typeItem
                     fileItem.IsExpanded = True
                     itemTreeList.Add(fileItem)
-                    tempInt += 1
+                    nodeID += 1
                 End If
             Next
         Next
@@ -497,9 +497,7 @@ Partial Public Class RefWindow
     ''' </summary>
     Private Sub AddDrawing_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles AddDrawing.Click
         Dim OpenFile As New EvnoTec.ZaldeLix.Windows.OpenFileDialog(FromZRX.LoadRes(306, "Reference Manager"), vbNullString, "dwg", "", EvnoTec.ZaldeLix.Windows.OpenFileDialog.OpenFileDialogFlags.AllowMultiple)
-        Dim dlgResult As System.Windows.Forms.DialogResult
-        dlgResult = OpenFile.ShowDialog
-        If dlgResult.ToString = "OK" Then
+        If OpenFile.ShowDialog.ToString = "OK" Then
 
             Me.Cursor = System.Windows.Input.Cursors.Wait
             Dim autoAdd As Boolean = False
@@ -551,9 +549,7 @@ Partial Public Class RefWindow
         SaveDlg.RestoreDirectory = (True)
         SaveDlg.Title = FromZRX.LoadRes(401, "Export Report")
 
-        Dim TheDiaResule As System.Windows.Forms.DialogResult
-        TheDiaResule = SaveDlg.ShowDialog
-        If TheDiaResule.ToString() = "OK" Then
+        If SaveDlg.ShowDialog.ToString() = "OK" Then
 
             Dim filename As String = SaveDlg.FileName
             If SaveDlg.FilterIndex = 1 Then  'csv file
@@ -736,7 +732,7 @@ Partial Public Class RefWindow
     ''' Reads one drawing and records its references. All new nodes and rows go into temporary lists
     ''' and are merged only after the transaction commits. A drawing that fails to open therefore
     ''' leaves treeViewItems, AllList, SubXrefList and AddedFiles unchanged; the IDs already taken
-    ''' from n are simply skipped.
+    ''' from nextNodeID are simply skipped.
     ''' </summary>
     Public Sub ProcessRefManager(DrawingName As String, ByRef SubXrefList As ObservableCollection(Of ObjectDatas))
         ' AddedFiles holds upper-cased paths, so a drawing reached again with different letter
@@ -750,11 +746,11 @@ Partial Public Class RefWindow
 
         Dim drawItem As New PropertyNodeItem()    'new drawing tree node item
         drawItem.DisplayName = DrawingName '"FileName"
-        drawItem.ID = n ' 2 + 1 + findex
+        drawItem.ID = nextNodeID ' 2 + 1 + findex
         drawItem.Parent = treeViewItems(0)
         drawItem.FullPathStr = DrawingName
         tempItems.Add(drawItem)
-        n += 1
+        nextNodeID += 1
 
         ' No default content and no document: the file is read into a side database.
         Dim dest As New Database(False, True)
@@ -779,10 +775,10 @@ Partial Public Class RefWindow
                 If dbd.Contains("ACAD_IMAGE_DICT") Then
                     Dim Image_Item As New PropertyNodeItem()
                     Image_Item.DisplayName = FromZRX.LoadRes(268, "Images")
-                    Image_Item.ID = n
+                    Image_Item.ID = nextNodeID
                     Image_Item.Parent = drawItem
                     tempItems.Add(Image_Item)
-                    n += 1
+                    nextNodeID += 1
 
                     'divergence
                     Dim xrefList As List(Of PropertyNodeItem) = connectTreeItems(DrawingName)
@@ -792,10 +788,10 @@ Partial Public Class RefWindow
                     For Each Xref As PropertyNodeItem In xrefList
                         Dim divImageItem As New PropertyNodeItem()
                         divImageItem.DisplayName = FromZRX.LoadRes(268, "Images")
-                        divImageItem.ID = n
+                        divImageItem.ID = nextNodeID
                         divImageItem.Parent = Xref
                         tempItems.Add(divImageItem)
-                        n += 1
+                        nextNodeID += 1
 
                     Next
 
@@ -818,10 +814,10 @@ Partial Public Class RefWindow
                             'add PlotConfig parent
                             Dim PConItem As New PropertyNodeItem()
                             PConItem.DisplayName = FromZRX.LoadRes(269, "Plot Configurations")  'Plot Configurations
-                            PConItem.ID = n
+                            PConItem.ID = nextNodeID
                             PConItem.Parent = drawItem
                             tempItems.Add(PConItem)
-                            n += 1
+                            nextNodeID += 1
                             PConAdded = True
                         End If
                         getPlotConfigStyle(configName, layoutName, dest, HostVersion, HostDrawing, tmpXrefDatas, "Con")
@@ -833,10 +829,10 @@ Partial Public Class RefWindow
                         If PStyleAdded = False Then
                             Dim PStyleItem As New PropertyNodeItem()
                             PStyleItem.DisplayName = FromZRX.LoadRes(270, "Plot Styles")    'Plot Styles
-                            PStyleItem.ID = n
+                            PStyleItem.ID = nextNodeID
                             PStyleItem.Parent = drawItem
                             tempItems.Add(PStyleItem)
-                            n += 1
+                            nextNodeID += 1
                             PStyleAdded = True
                         End If
 
@@ -850,20 +846,20 @@ Partial Public Class RefWindow
                 If Not TextStyleTable Is Nothing Then
                     Dim Font_Item As New PropertyNodeItem()
                     Font_Item.DisplayName = FromZRX.LoadRes(271, "Fonts")    'Fonts
-                    Font_Item.ID = n
+                    Font_Item.ID = nextNodeID
                     Font_Item.Parent = drawItem
                     tempItems.Add(Font_Item)
-                    n += 1
+                    nextNodeID += 1
 
                     'divergence -- Font to all sub tree Node
                     Dim xrefList As List(Of PropertyNodeItem) = connectTreeItems(DrawingName)
                     For Each Xref As PropertyNodeItem In xrefList
                         Dim divFontItem As New PropertyNodeItem()
                         divFontItem.DisplayName = FromZRX.LoadRes(271, "Fonts")    'Fonts
-                        divFontItem.ID = n
+                        divFontItem.ID = nextNodeID
                         divFontItem.Parent = Xref
                         tempItems.Add(divFontItem)
-                        n += 1
+                        nextNodeID += 1
 
                     Next
 
@@ -878,10 +874,10 @@ Partial Public Class RefWindow
                                 'Fonts - Shapes
                                 Dim shapeFont As New PropertyNodeItem()
                                 shapeFont.DisplayName = FromZRX.LoadRes(272, "Shapes")    'Shapes
-                                shapeFont.ID = n
+                                shapeFont.ID = nextNodeID
                                 shapeFont.Parent = drawItem
                                 tempItems.Add(shapeFont)
-                                n += 1
+                                nextNodeID += 1
                                 shapeState = False  'For add Shape once 
                             End If
                             getShape(HostVersion, HostDrawing, dest, textStyleR, tmpXrefDatas)
@@ -911,10 +907,10 @@ Partial Public Class RefWindow
                 ' xref.
                 If xrefGraph.NumNodes > 1 Then
                     NewPItem.DisplayName = FromZRX.LoadRes(273, "Xrefs")    'Xrefs
-                    NewPItem.ID = n
+                    NewPItem.ID = nextNodeID
                     NewPItem.Parent = drawItem
                     tempItems.Add(NewPItem)
-                    n += 1
+                    nextNodeID += 1
 
                     'xrefs Divergence
                     'add xrefs for all drawing name item
@@ -922,10 +918,10 @@ Partial Public Class RefWindow
                     For Each PXItem As PropertyNodeItem In xreflist
                         Dim sameNode = New PropertyNodeItem()
                         sameNode.DisplayName = FromZRX.LoadRes(273, "Xrefs") 'Xrefs 
-                        sameNode.ID = n
+                        sameNode.ID = nextNodeID
                         sameNode.Parent = PXItem
                         tempItems.Add(sameNode)
-                        n += 1
+                        nextNodeID += 1
                     Next
 
                 End If
@@ -973,8 +969,7 @@ Partial Public Class RefWindow
             AddedFiles.Add(DrawingName.ToUpper()) '"FileName"
 
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
-            Dim errmsg As String = FromZRX.LoadRes(306, "Reference Manager")
-            MsgBox(DrawingName & FromZRX.LoadRes(274, " is failed to open!") + vbNewLine + FromZRX.LoadRes(275, " It might be using."), , errmsg)
+            MsgBox(DrawingName & FromZRX.LoadRes(274, " is failed to open!") + vbNewLine + FromZRX.LoadRes(275, " It might be using."), , FromZRX.LoadRes(306, "Reference Manager"))
         End Try
     End Sub
 
@@ -988,7 +983,7 @@ Partial Public Class RefWindow
         Dim filePath As String = ""
 
         ' Get the current document and database
-        Dim doc As HostApplicationServices = HostApplicationServices.Current
+        Dim HostApp As HostApplicationServices = HostApplicationServices.Current
         Dim zcApp As ZALDELIX.ZcadApplication = EvnoTec.ZaldeLix.ApplicationServices.Application.ZcadApplication
 
         Dim findFileName As String = ""
@@ -1002,14 +997,14 @@ Partial Public Class RefWindow
         Try
             ' FindFile throws when nothing matches. The empty catch leaves filePath as "", which
             ' drives the next step.
-            filePath = IO.Path.GetDirectoryName(doc.FindFile(findFileName, NewDB, FindFileHint.Default))
+            filePath = IO.Path.GetDirectoryName(HostApp.FindFile(findFileName, NewDB, FindFileHint.Default))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
         End Try
 
         ' Second searhing file with relative path from current drawing.
         If filePath = "" Then
             Try
-                filePath = IO.Path.GetDirectoryName(doc.FindFile(FileName, NewDB, FindFileHint.Default))
+                filePath = IO.Path.GetDirectoryName(HostApp.FindFile(FileName, NewDB, FindFileHint.Default))
             Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
 
             End Try
@@ -1048,12 +1043,12 @@ Partial Public Class RefWindow
         Dim ReferenceName As String = IO.Path.GetFileNameWithoutExtension(onlyFileName)
 
         ' Get the current document and database
-        Dim doc As HostApplicationServices = HostApplicationServices.Current
+        Dim HostApp As HostApplicationServices = HostApplicationServices.Current
         Dim filePath As String = ""
 
         ' First searching file with absolute path from ACAD config.
         Try
-            filePath = IO.Path.GetDirectoryName(doc.FindFile(FileName, NewDB, FindFileHint.Default))
+            filePath = IO.Path.GetDirectoryName(HostApp.FindFile(FileName, NewDB, FindFileHint.Default))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
         End Try
 
@@ -1189,12 +1184,12 @@ Partial Public Class RefWindow
 
         Dim newPitem = New PropertyNodeItem()
         newPitem.DisplayName = ReferenceName
-        newPitem.ID = n
+        newPitem.ID = nextNodeID
         newPitem.Parent = Pnode
         ' With no found folder this is just the file name, which matches no added drawing.
         newPitem.FullPathStr = getFullPath(filePath, FileName)
         newItems.Add(newPitem)
-        n += 1
+        nextNodeID += 1
 
         If AddedFiles.Contains(newPitem.FullPathStr.ToUpper()) Then '"FullPathStr"
             newdata.IsLoaded = True
@@ -1230,11 +1225,11 @@ Partial Public Class RefWindow
             If PXid <> 0 Then
                 Dim subPItem = New PropertyNodeItem()
                 subPItem.DisplayName = ReferenceName
-                subPItem.ID = n
+                subPItem.ID = nextNodeID
                 subPItem.Parent = Pitem
                 subPItem.FullPathStr = getFullPath(filePath, FileName)
                 newItems.Add(subPItem)
-                n += 1
+                nextNodeID += 1
             End If
         Next
 
@@ -1254,7 +1249,7 @@ Partial Public Class RefWindow
     'add CopyNode for all treeview, added node has no Children, only add treeViewItems.
     Private Sub AddCopyNode(existId As Double, pSubNode As PropertyNodeItem, ByRef tempTreeViewItems As ObservableCollection(Of PropertyNodeItem))
         ' Recursion follows the original child IDs, and the copies are not in treeViewItems yet,
-        ' so it never walks into its own output. Every copy takes a fresh ID from n.
+        ' so it never walks into its own output. Every copy takes a fresh ID from nextNodeID.
         For Each tpitem As PropertyNodeItem In treeViewItems
             If tpitem.Parent.ID = existId Then
                 Dim newNode = New PropertyNodeItem()
@@ -1262,8 +1257,8 @@ Partial Public Class RefWindow
                 newNode.FullPathStr = tpitem.FullPathStr
                 newNode.IsExpanded = False
                 newNode.Parent = pSubNode
-                newNode.ID = n
-                n += 1
+                newNode.ID = nextNodeID
+                nextNodeID += 1
                 tempTreeViewItems.Add(newNode)
                 AddCopyNode(tpitem.ID, newNode, tempTreeViewItems)
             End If
@@ -1309,11 +1304,10 @@ Partial Public Class RefWindow
                 End If
             Else
                 Dim HostApp As HostApplicationServices = HostApplicationServices.Current
-                Dim exFileName As String = FileName
                 Try
                     ' The search uses the file name only and a new empty database rather than the
                     ' host.
-                    HostApp.FindFile(exFileName, New Database(), FindFileHint.EmbeddedImageFile)
+                    HostApp.FindFile(FileName, New Database(), FindFileHint.EmbeddedImageFile)
                     ' Second searhing file with relative path from current drawing.
                     status = FromZRX.LoadRes(278, "Found in different location")
 
@@ -1369,8 +1363,7 @@ Partial Public Class RefWindow
     Private Function SortList(lst As ObservableCollection(Of ObjectDatas)) As ObservableCollection(Of ObjectDatas)
         Dim tempList As New List(Of ObjectDatas)(lst.ToList())
         tempList.Sort()
-        Dim newlist As New ObservableCollection(Of ObjectDatas)(tempList)
-        Return newlist
+        Return New ObservableCollection(Of ObjectDatas)(tempList)
     End Function
 
     Private Sub tvProperties_SelectedItemChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles tvProperties.SelectedItemChanged
@@ -1709,12 +1702,9 @@ Partial Public Class RefWindow
                         Select Case Sitem.Type
                             Case FromZRX.LoadRes(268, "Images") 'Images
                                 Dim obj As DBDictionary = act.GetObject(dwg.NamedObjectsDictionaryId, OpenMode.ForRead, False)
-                                Dim dictObj As DBObject = act.GetObject(obj.GetAt("ACAD_IMAGE_DICT"), OpenMode.ForWrite)
-                                Dim dSet As DBDictionary = dictObj
+                                Dim dSet As DBDictionary = act.GetObject(obj.GetAt("ACAD_IMAGE_DICT"), OpenMode.ForWrite)
                                 For Each DE As DBDictionaryEntry In dSet
-                                    Dim gd As New ObjectId()
-                                    gd = DE.Value
-                                    Dim RasterImage As DBObject = act.GetObject(gd, OpenMode.ForWrite)
+                                    Dim RasterImage As DBObject = act.GetObject(DE.Value, OpenMode.ForWrite)
 
                                     If TypeOf RasterImage Is RasterImageDef Then
 
@@ -1783,8 +1773,7 @@ Partial Public Class RefWindow
                                             ' A TrueType style has no file name, so the name is
                                             ' derived from its typeface as in getFont.
                                             If tempFileName.Length = 0 Then
-                                                Dim tempFont As FontDescriptor = textst.Font
-                                                tempFileName = FontHelper.getFontFileName(tempFont.TypeFace)
+                                                tempFileName = FontHelper.getFontFileName(textst.Font.TypeFace)
                                             End If
                                             If IO.Path.GetFileName(tempFileName) = Sitem.FileName And textst.Name = Sitem.ReferenceName Then '"ReferenceName"
                                                 textst.FileName = getFullPath(Sitem.SavedPath, Sitem.FileName)  '"FileName"
@@ -1919,9 +1908,7 @@ SecondDoubleCycleNext:
     'F1 
     Private Sub UserControl_KeyUp(sender As Object, e As System.Windows.Input.KeyEventArgs)
         If e.Key = Key.F1 Then
-            Dim file As String = "zaldelix.chm"
-            Dim Helptopic As String = "REFMANAGER"
-            FromZRX.zcedHelp(file, Helptopic, 0)
+            FromZRX.zcedHelp("zaldelix.chm", "REFMANAGER", 0)
         End If
     End Sub
 
@@ -1984,7 +1971,7 @@ SecondDoubleCycleNext:
     End Sub
 
 
-    Private Sub CollaseAll_Click(sender As Object, e As RoutedEventArgs)
+    Private Sub CollapseAll_Click(sender As Object, e As RoutedEventArgs)
         Dim _item As Object
         For Each _item In tvProperties.Items
             ' Get the TreeViewItem associated with the current item
@@ -2090,7 +2077,6 @@ SecondDoubleCycleNext:
             If itemP.Parent Is selectedNode Then
                 removeList.Add(itemP)
                 If itemP.DisplayName = FromZRX.LoadRes(273, "Xrefs") Then '"Xrefs"
-                    Dim amp = itemP.Parent
                     RemoveTreeNodeList(itemP, removeList)
                 End If
             End If
@@ -2117,7 +2103,7 @@ SecondDoubleCycleNext:
         AllList = New ObservableCollection(Of ObjectDatas)()
         ' Must be back at 1 before InitTreeView, so that "All Drawings" gets ID 1 again. The
         ' Parent.ID = 1 drawing tests and the XAML menu triggers depend on it.
-        n = 1
+        nextNodeID = 1
         Me.ExpReport.IsEnabled = False
         Me.editPaths.IsEnabled = False
         Me.findAndreplace.IsEnabled = False
