@@ -658,7 +658,7 @@ internal partial class Module1
         return result;
     }
 
-    // std::map with int keys and 8-byte values (Module1.6).
+    // std::map with int keys and 8-byte values (Module1.Publishing.cs).
     internal static unsafe gbj._Node* vty(gbd* a, int* _Keyval) => (gbj._Node*)RbFind(a, *_Keyval, false);
 
     internal static unsafe gbj._Node* vvh(uint count, int unused) => (gbj._Node*)RbAllocateNodes(count);
