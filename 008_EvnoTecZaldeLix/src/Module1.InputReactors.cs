@@ -540,7 +540,7 @@ unsafe internal partial class Module1
 
     internal static unsafe void* AllocateMemory(uint size)
     {
-        return yec(size);
+        return Allocate(size);
     }
 
     internal static unsafe void FreeMemory(void* p)

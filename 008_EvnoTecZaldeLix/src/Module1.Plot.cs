@@ -98,14 +98,14 @@ internal partial class Module1
     internal static unsafe dqj* trs(dqj* self, int index, ZcPlDSDEntry* value)
     {
         ZcPlDSDEntry copy = default;
-        ygi(&copy, value);
+        CopyConstructDsdEntry(&copy, value);
         int length = *(int*)((nint)self + 8);
         if (length >= *(int*)((nint)self + 4))
             tsa(self, length + Math.Max(*(int*)((nint)self + 12), 1));
         ZcPlDSDEntry* buffer = *(ZcPlDSDEntry**)((nint)self + 16);
         for (int i = length; i > index; i--)
-            ygk((ZcPlDSDEntry*)((nint)buffer + i * 8), (ZcPlDSDEntry*)((nint)buffer + (i - 1) * 8));
-        ygk((ZcPlDSDEntry*)((nint)buffer + index * 8), &copy);
+            AssignDsdEntry((ZcPlDSDEntry*)((nint)buffer + i * 8), (ZcPlDSDEntry*)((nint)buffer + (i - 1) * 8));
+        AssignDsdEntry((ZcPlDSDEntry*)((nint)buffer + index * 8), &copy);
         *(int*)((nint)self + 8) = length + 1;
         DestroyDsdEntry(&copy);
         return self;

@@ -623,7 +623,7 @@ internal partial class Module1
 
 	internal static unsafe void* tnu(uint size)
 	{
-		return yec(size);
+		return Allocate(size);
 	}
 
 	/// <summary>
@@ -882,7 +882,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same assignment rules as tde, but entries are copied one at a time with ygk in 8-byte steps.
+	/// Same assignment rules as tde, but entries are copied one at a time with AssignDsdEntry in 8-byte steps.
 	/// </summary>
 	internal static unsafe dqj* trq(dqj* self, dqj* source)
 	{
@@ -925,7 +925,7 @@ internal partial class Module1
 					do
 					{
 						count = count - 1u;
-						ygk(destination, sourceEntry);
+						AssignDsdEntry(destination, sourceEntry);
 						destination = (ZcPlDSDEntry*)((nint)destination + 8);
 						sourceEntry = (ZcPlDSDEntry*)((nint)sourceEntry + 8);
 					}
@@ -943,7 +943,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Removes one entry by shifting later entries left with ygk. An empty array or an out-of-range
+	/// Removes one entry by shifting later entries left with AssignDsdEntry. An empty array or an out-of-range
 	/// index leaves it unchanged. For example, length 5 with index 1 moves 3 entries and leaves
 	/// length 4.
 	/// </summary>
@@ -978,7 +978,7 @@ internal partial class Module1
 						do
 						{
 							count = count - 1u;
-							ygk(destination, source);
+							AssignDsdEntry(destination, source);
 							destination = (ZcPlDSDEntry*)((nint)destination + 8);
 							source = (ZcPlDSDEntry*)((nint)source + 8);
 						}
@@ -1019,7 +1019,7 @@ internal partial class Module1
 			do
 			{
 				count = count - 1u;
-				ygk(destination, source);
+				AssignDsdEntry(destination, source);
 				destination = (ZcPlDSDEntry*)((nint)destination + 8);
 				source = (ZcPlDSDEntry*)((nint)source + 8);
 			}
@@ -1046,7 +1046,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Copies 8-byte entries forward one at a time with ygk.
+	/// Copies 8-byte entries forward one at a time with AssignDsdEntry.
 	/// </summary>
 	internal static unsafe void trz(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
@@ -1056,7 +1056,7 @@ internal partial class Module1
 			do
 			{
 				nCount = nCount - 1u;
-				ygk((ZcPlDSDEntry*)(offset + (nint)pSource), pSource);
+				AssignDsdEntry((ZcPlDSDEntry*)(offset + (nint)pSource), pSource);
 				pSource = (ZcPlDSDEntry*)((nint)pSource + 8);
 			}
 			while (nCount != 0u);
@@ -1064,7 +1064,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same resize rules as tdi, with 8-byte entries copied by ygk.
+	/// Same resize rules as tdi, with 8-byte entries copied by AssignDsdEntry.
 	/// </summary>
 	internal static unsafe dqj* tsa(dqj* self, int newLength)
 	{
@@ -1091,7 +1091,7 @@ internal partial class Module1
 					do
 					{
 						count = count - 1u;
-						ygk(destination, source);
+						AssignDsdEntry(destination, source);
 						destination = (ZcPlDSDEntry*)((nint)destination + 8);
 						source = (ZcPlDSDEntry*)((nint)source + 8);
 					}

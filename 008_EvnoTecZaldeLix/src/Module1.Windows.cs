@@ -30,7 +30,7 @@ internal partial class Module1
     }
 
     /// <summary>The run-time class of the API's palettes.</summary>
-    internal static unsafe CRuntimeClass* wyc()
+    internal static unsafe CRuntimeClass* PaletteRuntimeClass()
     {
         if (s_paletteClass == null)
             s_paletteClass = NewRuntimeClass("MgPaletteImp", sizeof(MgPaletteImp));
@@ -117,7 +117,7 @@ internal partial class Module1
         if (s_paletteVtbl == null)
         {
             s_paletteVtbl = (ZcUiPaletteVtbl*)@new((ulong)sizeof(ZcUiPaletteVtbl));
-            s_paletteVtbl->runtimeClass = wyc();
+            s_paletteVtbl->runtimeClass = PaletteRuntimeClass();
             s_paletteVtbl->destroyed = (delegate*<void*, void>)&PaletteDestroyed;
         }
         MgPaletteImp* palette = (MgPaletteImp*)@new((ulong)sizeof(MgPaletteImp));

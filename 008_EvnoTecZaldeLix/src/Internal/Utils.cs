@@ -19,7 +19,7 @@ namespace EvnoTec.ZaldeLix.Internal
             // If there is no drawing view, nothing happens and no error is raised.
             if (cview != null)
             {
-                Module1.yep((CWnd*) cview);
+                Module1.SetFocus((CWnd*) cview);
             }
         }
 	}

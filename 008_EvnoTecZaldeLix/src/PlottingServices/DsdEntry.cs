@@ -21,7 +21,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 
 		/// <summary> A new, empty entry that this wrapper owns.
 		/// </summary>
-		public unsafe DsdEntry() : this(new IntPtr(Module1.ConstructDsdEntry((ZcPlDSDEntry*)Module1.yec(8u))), true)
+		public unsafe DsdEntry() : this(new IntPtr(Module1.ConstructDsdEntry((ZcPlDSDEntry*)Module1.Allocate(8u))), true)
 		{
 		}
 		
@@ -29,23 +29,23 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			// Copies this entry's native data into the caller's native object. The caller owns the
 			// target, which must already exist.
-			Module1.ygk((ZcPlDSDEntry*)((sbyte*)unmanagedPointer.ToPointer()), GetImpObj());
+			Module1.AssignDsdEntry((ZcPlDSDEntry*)((sbyte*)unmanagedPointer.ToPointer()), GetImpObj());
 		}
 
 		public unsafe static DsdEntry CopyFromUnmanagedObject(IntPtr unmanagedPointer)
 		{
 			// Allocates native memory for the new entry before copy-constructing into it.
-			void* ptr = Module1.yec(8u);
+			void* ptr = Module1.Allocate(8u);
 			ZcPlDSDEntry* ptr2;
 			try
 			{
-				ptr2 = Module1.ygi((ZcPlDSDEntry*)ptr, (ZcPlDSDEntry*)((sbyte*)unmanagedPointer.ToPointer()));
+				ptr2 = Module1.CopyConstructDsdEntry((ZcPlDSDEntry*)ptr, (ZcPlDSDEntry*)((sbyte*)unmanagedPointer.ToPointer()));
 			}
 			catch
 			{
 				// If the native copy throws, the raw allocation is released before rethrowing, so
 				// a failed copy does not leak memory.
-				Module1.___CxxCallUnwindDelDtor((delegate*<void*, void>)(&Module1.riz), ptr);
+				Module1.___CxxCallUnwindDelDtor((delegate*<void*, void>)(&Module1.Free), ptr);
 				throw;
 			}
 			IntPtr unmanagedPointer2 = new IntPtr(ptr2);
@@ -60,7 +60,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			get
 			{
-				return new string(Module1.ygl(GetImpObj()));
+				return new string(Module1.DsdEntryDwgName(GetImpObj()));
 			}
 		}
 
@@ -70,7 +70,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			get
 			{
-				return new string(Module1.ygn(GetImpObj()));
+				return new string(Module1.DsdEntryLayout(GetImpObj()));
 			}
 		}
 
@@ -80,7 +80,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			get
 			{
-				return new string(Module1.ygp(GetImpObj()));
+				return new string(Module1.DsdEntryTitle(GetImpObj()));
 			}
 		}
 
@@ -88,7 +88,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			get
 			{
-				return new string(Module1.ygr(GetImpObj()));
+				return new string(Module1.DsdEntryNps(GetImpObj()));
 			}
 		}
 
@@ -96,7 +96,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices
 		{
 			get
 			{
-				return new string(Module1.ygt(GetImpObj()));
+				return new string(Module1.DsdEntryNpsSourceDwg(GetImpObj()));
 			}
 		}
 		

@@ -77,13 +77,13 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
             // Each entry is copied into its own 8-byte block owned by its wrapper (autoDelete
             // true), so the array holds separate copies that must be disposed. A failed copy frees
             // its block before rethrowing.
-            void* ptr = Module1.yec( 8/*sizeof( AcPlDSDEntry )*/ );
+            void* ptr = Module1.Allocate( 8/*sizeof( AcPlDSDEntry )*/ );
 
             try {
-              ZcPlDSDEntry* retVal = Module1.ygi( (ZcPlDSDEntry*) ptr, (ZcPlDSDEntry*) ( i * 8 /* sizeof( AcPlDSDEntry *) */ + *(nint*) ( (nint) GetImpObj() + 16 ) ) );
+              ZcPlDSDEntry* retVal = Module1.CopyConstructDsdEntry( (ZcPlDSDEntry*) ptr, (ZcPlDSDEntry*) ( i * 8 /* sizeof( AcPlDSDEntry *) */ + *(nint*) ( (nint) GetImpObj() + 16 ) ) );
               array.SetValue( new DsdEntry( new IntPtr( retVal ), true ), ( int ) ( i + size ) );
             } catch {
-              Module1.___CxxCallUnwindDelDtor( &Module1.riz, ptr );
+              Module1.___CxxCallUnwindDelDtor( &Module1.Free, ptr );
               throw;
             }
         }
@@ -110,7 +110,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
       set {
         if( ( index >= 0 ) && ( index < *(int*) ( (nint) GetImpObj() + 8 ) ) ) {
           ZcPlDSDEntry* ptr = *(ZcPlDSDEntry**) ( (nint) GetImpObj() + 16 );
-          Module1.ygk( (ZcPlDSDEntry*) ( index * 8 /* sizeof( ZcPlDSDEntry * ) */ + (nint) ptr ), ( (DsdEntry) value ).GetImpObj() );
+          Module1.AssignDsdEntry( (ZcPlDSDEntry*) ( index * 8 /* sizeof( ZcPlDSDEntry * ) */ + (nint) ptr ), ( (DsdEntry) value ).GetImpObj() );
         } else {
           throw new System.ArgumentOutOfRangeException();
         }

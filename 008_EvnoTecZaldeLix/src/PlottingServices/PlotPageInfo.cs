@@ -16,13 +16,13 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     /// <summary>
     /// Every count is read fresh from the native object on each call. Nothing is cached.
     /// </summary>
-    public unsafe int EntityCount { get { return Module1.yii( GetImpObj() ); } }
-    public unsafe int RasterCount { get { return Module1.yij( GetImpObj() ); } }
-    public unsafe int OleObjectCount { get { return Module1.yik( GetImpObj() ); } }
-    public unsafe int GradientCount { get { return Module1.yil( GetImpObj() ); } }
+    public unsafe int EntityCount { get { return Module1.PlotPageInfoEntityCount( GetImpObj() ); } }
+    public unsafe int RasterCount { get { return Module1.PlotPageInfoRasterCount( GetImpObj() ); } }
+    public unsafe int OleObjectCount { get { return Module1.PlotPageInfoOleObjectCount( GetImpObj() ); } }
+    public unsafe int GradientCount { get { return Module1.PlotPageInfoGradientCount( GetImpObj() ); } }
     /// <summary>
     /// Returned as a raw int, not an enum.
     /// </summary>
-    public unsafe int ShadedViewportType { get { return Module1.yim( GetImpObj() ); } }
+    public unsafe int ShadedViewportType { get { return Module1.PlotPageInfoShadedViewportType( GetImpObj() ); } }
   }
 }

@@ -182,8 +182,8 @@ namespace EvnoTec.ZaldeLix.Windows
                                 {
                                     // The same handle is applied twice, with 1 and with 0. Nothing
                                     // here destroys the handle from GetHicon.
-                                    Module1.xzs(this.GetWnd(), ptr, 1);
-                                    Module1.xzs(this.GetWnd(), ptr, 0);
+                                    Module1.CWnd_SetIcon(this.GetWnd(), ptr, 1);
+                                    Module1.CWnd_SetIcon(this.GetWnd(), ptr, 0);
                                 }
                             }
                         }
@@ -221,7 +221,7 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                 // Location and Size pass different flag values, 21 and 22, to the same call. Each
                 // one changes only its own value.
-                Module1.ykm(this.GetWnd(), null, value.X, value.Y, 0, 0, 21U);
+                Module1.CWnd_SetWindowPos(this.GetWnd(), null, value.X, value.Y, 0, 0, 21U);
             }
         }
 
@@ -239,7 +239,7 @@ namespace EvnoTec.ZaldeLix.Windows
             }
             set
             {
-                Module1.ykm(this.GetWnd(), null, 0, 0, value.Width, value.Height, 22U);
+                Module1.CWnd_SetWindowPos(this.GetWnd(), null, 0, 0, value.Width, value.Height, 22U);
             }
         }
 
@@ -258,10 +258,10 @@ namespace EvnoTec.ZaldeLix.Windows
                 if (value)
                 {
                     // Only true and false are handled, and each maps to a different numeric code.
-                    Module1.ymf(this.GetWnd(), 5);
+                    Module1.CWnd_ShowWindow(this.GetWnd(), 5);
                     return;
                 }
-                Module1.ymf(this.GetWnd(), 0);
+                Module1.CWnd_ShowWindow(this.GetWnd(), 0);
             }
         }
 
@@ -290,17 +290,17 @@ namespace EvnoTec.ZaldeLix.Windows
                 this.GetWnd();
                 if (value == Window.State.Maximized)
                 {
-                    Module1.ymf(this.GetWnd(), 3);
+                    Module1.CWnd_ShowWindow(this.GetWnd(), 3);
                     return;
                 }
                 if (value == Window.State.Minimized)
                 {
-                    Module1.ymf(this.GetWnd(), 6);
+                    Module1.CWnd_ShowWindow(this.GetWnd(), 6);
                     return;
                 }
                 // Any value other than Maximized or Minimized, including values outside the enum,
                 // restores the window to Normal.
-                Module1.ymf(this.GetWnd(), 1);
+                Module1.CWnd_ShowWindow(this.GetWnd(), 1);
             }
         }
 

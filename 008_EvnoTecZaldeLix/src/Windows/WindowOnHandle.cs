@@ -18,12 +18,12 @@ namespace EvnoTec.ZaldeLix.Windows
 		}
 
 		/// <summary>
-		/// Here the wrapped pointer is a window handle, not a CWnd, so it is converted through ycn
+		/// Here the wrapped pointer is a window handle, not a CWnd, so it is converted through CWnd_FromHandle
 		/// on every call.
 		/// </summary>
 		internal override unsafe CWnd* GetWnd()
 		{
-			return Module1.ycn((HWND__*)base.UnmanagedObject.ToPointer());
+			return Module1.CWnd_FromHandle((HWND__*)base.UnmanagedObject.ToPointer());
 		}
 
 		[HandleProcessCorruptedStateExceptions]

@@ -30,17 +30,17 @@ namespace EvnoTec.ZaldeLix.Windows
 		}
 
 		/// <summary>
-		/// Scans indices 0 to ykg(pSet)-1 and throws ArgumentOutOfRangeException when pPal is not
+		/// Scans indices 0 to CZdUiPaletteSet_ItemCount(pSet)-1 and throws ArgumentOutOfRangeException when pPal is not
 		/// found in the set.
 		/// </summary>
 		internal unsafe Palette(PaletteSet set, CZdUiPalette* pPal)
 		{
 			m_PSset = set;
 			CZdUiPaletteSet* pSet = (CZdUiPaletteSet*)(void*)set.GetImpObj();
-			int pcount = Module1.ykg(pSet);
+			int pcount = Module1.CZdUiPaletteSet_ItemCount(pSet);
 			for (int i = 0; i < pcount; i++)
 			{
-				if ((void*)Module1.ykh(pSet, i) == (void*)pPal)
+				if ((void*)Module1.CZdUiPaletteSet_GetPalette(pSet, i) == (void*)pPal)
 				{
 					m_Iindex = i;
 					return;
@@ -55,7 +55,7 @@ namespace EvnoTec.ZaldeLix.Windows
 			// If the set's contents shift after construction, the stored index can resolve to a
 			// different palette. AfxDynamicDownCast yields null when the object is not of the
 			// requested class.
-			return (MgPaletteImp*)(void*)Module1.AfxDynamicDownCast(Module1.wyc(), (CObject*)(void*)Module1.ykh(pSet, m_Iindex));
+			return (MgPaletteImp*)(void*)Module1.AfxDynamicDownCast(Module1.PaletteRuntimeClass(), (CObject*)(void*)Module1.CZdUiPaletteSet_GetPalette(pSet, m_Iindex));
 		}
 	}
 	internal class PaletteHwndSource : HwndSource

@@ -17,11 +17,11 @@ namespace ZaldeLix.Host
 
         public static void zcplPlotReactorMgrRemoveReactor(ZcPlPlotReactor* reactor) { PlotReactors.Plot.Remove((IntPtr)reactor); }
 
-        public static int yii(ZcPlPlotPageInfo* page) => page->entityCount;
-        public static int yij(ZcPlPlotPageInfo* page) => page->rasterCount;
-        public static int yik(ZcPlPlotPageInfo* page) => page->oleObjectCount;
-        public static int yil(ZcPlPlotPageInfo* page) => page->gradientCount;
-        public static int yim(ZcPlPlotPageInfo* page) => page->shadedViewportType;
+        public static int PlotPageInfoEntityCount(ZcPlPlotPageInfo* page) => page->entityCount;
+        public static int PlotPageInfoRasterCount(ZcPlPlotPageInfo* page) => page->rasterCount;
+        public static int PlotPageInfoOleObjectCount(ZcPlPlotPageInfo* page) => page->oleObjectCount;
+        public static int PlotPageInfoGradientCount(ZcPlPlotPageInfo* page) => page->gradientCount;
+        public static int PlotPageInfoShadedViewportType(ZcPlPlotPageInfo* page) => page->shadedViewportType;
 
         // ---- sheet-set descriptions: a native DSD or entry holds a GC handle to its record ----
 
@@ -34,25 +34,25 @@ namespace ZaldeLix.Host
         }
 
         public static ZcPlDSDData* ConstructDsdData(ZcPlDSDData* place) { Place(place, new DsdRecord()); return place; }
-        public static ZcPlDSDData* yeq(ZcPlDSDData* place, ZcPlDSDData* source) { Place(place, DsdRecord.From(source).Copy()); return place; }
+        public static ZcPlDSDData* CopyConstructDsdData(ZcPlDSDData* place, ZcPlDSDData* source) { Place(place, DsdRecord.From(source).Copy()); return place; }
 
-        public static ZcPlDSDData* yer(ZcPlDSDData* target, ZcPlDSDData* source)
+        public static ZcPlDSDData* AssignDsdData(ZcPlDSDData* target, ZcPlDSDData* source)
         {
             if (target != source)
                 Replace(target, DsdRecord.From(source).Copy());
             return target;
         }
 
-        public static char* yes(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("ProjectPath", r.ProjectPath); }
-        public static char* yeu(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("DestinationName", r.DestinationName); }
-        public static char* yfa(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("Password", r.Password); }
-        public static char* yfi(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("SheetSetName", r.SheetSetName); }
-        public static char* yfs(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("SelectionSetName", r.SelectionSetName); }
-        public static char* yfu(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("CategoryName", r.CategoryName); }
-        public static char* yfw(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("LogFilePath", r.LogFilePath); }
+        public static char* DsdDataProjectPath(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("ProjectPath", r.ProjectPath); }
+        public static char* DsdDataDestinationName(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("DestinationName", r.DestinationName); }
+        public static char* DsdDataPassword(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("Password", r.Password); }
+        public static char* DsdDataSheetSetName(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("SheetSetName", r.SheetSetName); }
+        public static char* DsdDataSelectionSetName(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("SelectionSetName", r.SelectionSetName); }
+        public static char* DsdDataCategoryName(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("CategoryName", r.CategoryName); }
+        public static char* DsdDataLogFilePath(ZcPlDSDData* d) { DsdRecord r = DsdRecord.From(d); return r.Text("LogFilePath", r.LogFilePath); }
 
         /// <summary>Fills an entry array with copies of the DSD's sheets.</summary>
-        public static void yew(ZcPlDSDData* d, ZcPlDSDEntryArray* entries)
+        public static void DsdDataGetEntries(ZcPlDSDData* d, ZcPlDSDEntryArray* entries)
         {
             DsdRecord r = DsdRecord.From(d);
             if (entries->physicalLength < r.Entries.Count)
@@ -71,7 +71,7 @@ namespace ZaldeLix.Host
         }
 
         /// <summary>Makes the DSD's sheets copies of an entry array's entries.</summary>
-        public static void yex(ZcPlDSDData* d, ZcPlDSDEntryArray* entries)
+        public static void DsdDataSetEntries(ZcPlDSDData* d, ZcPlDSDEntryArray* entries)
         {
             DsdRecord r = DsdRecord.From(d);
             r.Entries.Clear();
@@ -79,28 +79,28 @@ namespace ZaldeLix.Host
                 r.Entries.Add(DsdEntryRecord.From(entries->buffer + i).Copy());
         }
 
-        public static ZcPlDSDEntry.SheetType yey(ZcPlDSDData* d) => DsdRecord.From(d).SheetType;
-        public static void yez(ZcPlDSDData* d, ZcPlDSDEntry.SheetType value) { DsdRecord.From(d).SheetType = value; }
-        public static uint yfe(ZcPlDSDData* d) => DsdRecord.From(d).MajorVersion;
-        public static void yff(ZcPlDSDData* d, uint value) { DsdRecord.From(d).MajorVersion = value; }
-        public static uint yfg(ZcPlDSDData* d) => DsdRecord.From(d).MinorVersion;
-        public static void yfh(ZcPlDSDData* d, uint value) { DsdRecord.From(d).MinorVersion = value; }
-        public static uint yfk(ZcPlDSDData* d) => DsdRecord.From(d).NoOfCopies;
-        public static void yfl(ZcPlDSDData* d, uint value) { DsdRecord.From(d).NoOfCopies = value; }
-        public static bool yfn(ZcPlDSDData* d) => DsdRecord.From(d).IsSheetSet;
-        public static void yfm(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IsSheetSet = value; }
-        public static bool yfo(ZcPlDSDData* d) => DsdRecord.From(d).IsHomogeneous;
-        public static void yfp(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IsHomogeneous = value; }
-        public static bool yfq(ZcPlDSDData* d) => DsdRecord.From(d).PlotStampOn;
-        public static void yfr(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PlotStampOn = value; }
-        public static bool yga(ZcPlDSDData* d) => DsdRecord.From(d).IncludeLayerInfo;
-        public static void ygb(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IncludeLayerInfo = value; }
-        public static bool ygc(ZcPlDSDData* d) => DsdRecord.From(d).PromptForDwfName;
-        public static void ygd(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PromptForDwfName = value; }
-        public static bool yge(ZcPlDSDData* d) => DsdRecord.From(d).PwdProtectPublishedDwf;
-        public static void ygf(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PwdProtectPublishedDwf = value; }
-        public static bool ygg(ZcPlDSDData* d) => DsdRecord.From(d).PromptForPassword;
-        public static void ygh(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PromptForPassword = value; }
+        public static ZcPlDSDEntry.SheetType DsdDataSheetType(ZcPlDSDData* d) => DsdRecord.From(d).SheetType;
+        public static void DsdDataSetSheetType(ZcPlDSDData* d, ZcPlDSDEntry.SheetType value) { DsdRecord.From(d).SheetType = value; }
+        public static uint DsdDataMajorVersion(ZcPlDSDData* d) => DsdRecord.From(d).MajorVersion;
+        public static void DsdDataSetMajorVersion(ZcPlDSDData* d, uint value) { DsdRecord.From(d).MajorVersion = value; }
+        public static uint DsdDataMinorVersion(ZcPlDSDData* d) => DsdRecord.From(d).MinorVersion;
+        public static void DsdDataSetMinorVersion(ZcPlDSDData* d, uint value) { DsdRecord.From(d).MinorVersion = value; }
+        public static uint DsdDataNoOfCopies(ZcPlDSDData* d) => DsdRecord.From(d).NoOfCopies;
+        public static void DsdDataSetNoOfCopies(ZcPlDSDData* d, uint value) { DsdRecord.From(d).NoOfCopies = value; }
+        public static bool DsdDataIsSheetSet(ZcPlDSDData* d) => DsdRecord.From(d).IsSheetSet;
+        public static void DsdDataSetIsSheetSet(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IsSheetSet = value; }
+        public static bool DsdDataIsHomogeneous(ZcPlDSDData* d) => DsdRecord.From(d).IsHomogeneous;
+        public static void DsdDataSetIsHomogeneous(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IsHomogeneous = value; }
+        public static bool DsdDataPlotStampOn(ZcPlDSDData* d) => DsdRecord.From(d).PlotStampOn;
+        public static void DsdDataSetPlotStampOn(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PlotStampOn = value; }
+        public static bool DsdDataIncludeLayerInfo(ZcPlDSDData* d) => DsdRecord.From(d).IncludeLayerInfo;
+        public static void DsdDataSetIncludeLayerInfo(ZcPlDSDData* d, bool value) { DsdRecord.From(d).IncludeLayerInfo = value; }
+        public static bool DsdDataPromptForDwfName(ZcPlDSDData* d) => DsdRecord.From(d).PromptForDwfName;
+        public static void DsdDataSetPromptForDwfName(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PromptForDwfName = value; }
+        public static bool DsdDataPwdProtectPublishedDwf(ZcPlDSDData* d) => DsdRecord.From(d).PwdProtectPublishedDwf;
+        public static void DsdDataSetPwdProtectPublishedDwf(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PwdProtectPublishedDwf = value; }
+        public static bool DsdDataPromptForPassword(ZcPlDSDData* d) => DsdRecord.From(d).PromptForPassword;
+        public static void DsdDataSetPromptForPassword(ZcPlDSDData* d, bool value) { DsdRecord.From(d).PromptForPassword = value; }
 
         public static ZcPlDSDEntry* ConstructDsdEntry(ZcPlDSDEntry* place) { Place(place, new DsdEntryRecord()); return place; }
 
@@ -111,20 +111,20 @@ namespace ZaldeLix.Host
             *(IntPtr*)entry = IntPtr.Zero;
         }
 
-        public static ZcPlDSDEntry* ygi(ZcPlDSDEntry* place, ZcPlDSDEntry* source) { Place(place, DsdEntryRecord.From(source).Copy()); return place; }
+        public static ZcPlDSDEntry* CopyConstructDsdEntry(ZcPlDSDEntry* place, ZcPlDSDEntry* source) { Place(place, DsdEntryRecord.From(source).Copy()); return place; }
 
-        public static ZcPlDSDEntry* ygk(ZcPlDSDEntry* target, ZcPlDSDEntry* source)
+        public static ZcPlDSDEntry* AssignDsdEntry(ZcPlDSDEntry* target, ZcPlDSDEntry* source)
         {
             if (target != source)
                 Replace(target, DsdEntryRecord.From(source).Copy());
             return target;
         }
 
-        public static char* ygl(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("DwgName", r.DwgName); }
-        public static char* ygn(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Layout", r.Layout); }
-        public static char* ygp(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Title", r.Title); }
-        public static char* ygr(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Nps", r.Nps); }
-        public static char* ygt(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("NpsSourceDwg", r.NpsSourceDwg); }
+        public static char* DsdEntryDwgName(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("DwgName", r.DwgName); }
+        public static char* DsdEntryLayout(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Layout", r.Layout); }
+        public static char* DsdEntryTitle(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Title", r.Title); }
+        public static char* DsdEntryNps(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("Nps", r.Nps); }
+        public static char* DsdEntryNpsSourceDwg(ZcPlDSDEntry* e) { DsdEntryRecord r = DsdEntryRecord.From(e); return r.Text("NpsSourceDwg", r.NpsSourceDwg); }
 
         // ---- publisher ----
 
@@ -167,7 +167,7 @@ namespace ZaldeLix.Host
         /// <summary>The options dialog over result, which starts as a copy of data; 1 (OK) or 2 (Cancel).</summary>
         public static int zcplShowDwfOptionsDialog(ZcPlDSDData* data, ZcPlPlotConfig* plotConfig, char* title, ZcPlDSDData* result)
         {
-            yer(result, data);
+            AssignDsdData(result, data);
             return HostPublisher.OptionsDialog(result, new string(title));
         }
 
