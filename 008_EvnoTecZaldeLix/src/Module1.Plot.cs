@@ -118,14 +118,14 @@ internal partial class Module1
         if (s_publishReactorVtbl == null)
         {
             ZcPublishReactorVtbl* v = (ZcPublishReactorVtbl*)@new((ulong)sizeof(ZcPublishReactorVtbl));
-            v->aboutToBeginBackgroundPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeforeJobInfo*, void>)&vmm;
-            v->aboutToBeginPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeginJobInfo*, void>)&vmn;
-            v->beginPublishingSheet = (delegate*<ZcPublishReactor*, ZcPublishSheetInfo*, void>)&vmo;
-            v->beginAggregation = (delegate*<ZcPublishReactor*, ZcPublishAggregationInfo*, void>)&vmp;
-            v->aboutToEndPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmq;
-            v->aboutToMoveFile = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmr;
-            v->endPublish = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vms;
-            v->cancelledOrFailedPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&vmt;
+            v->aboutToBeginBackgroundPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeforeJobInfo*, void>)&PublishReactorAboutToBeginBackgroundPublishing;
+            v->aboutToBeginPublishing = (delegate*<ZcPublishReactor*, ZcPublishBeginJobInfo*, void>)&PublishReactorAboutToBeginPublishing;
+            v->beginPublishingSheet = (delegate*<ZcPublishReactor*, ZcPublishSheetInfo*, void>)&PublishReactorBeginPublishingSheet;
+            v->beginAggregation = (delegate*<ZcPublishReactor*, ZcPublishAggregationInfo*, void>)&PublishReactorBeginAggregation;
+            v->aboutToEndPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&PublishReactorAboutToEndPublishing;
+            v->aboutToMoveFile = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&PublishReactorAboutToMoveFile;
+            v->endPublish = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&PublishReactorEndPublish;
+            v->cancelledOrFailedPublishing = (delegate*<ZcPublishReactor*, ZcPublishReactorInfo*, void>)&PublishReactorCancelledOrFailedPublishing;
             s_publishReactorVtbl = v;
         }
         return s_publishReactorVtbl;
@@ -136,10 +136,10 @@ internal partial class Module1
         if (s_dmmReactorVtbl == null)
         {
             ZcDMMReactorVtbl* v = (ZcDMMReactorVtbl*)@new((ulong)sizeof(ZcDMMReactorVtbl));
-            v->beginSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vmx;
-            v->beginEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmy;
-            v->endEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&vmz;
-            v->endSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&vna;
+            v->beginSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&DmmReactorBeginSheet;
+            v->beginEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&DmmReactorBeginEntity;
+            v->endEntity = (delegate*<ZcDMMReactor*, ZcDMMEntityReactorInfo*, void>)&DmmReactorEndEntity;
+            v->endSheet = (delegate*<ZcDMMReactor*, ZcDMMSheetReactorInfo*, void>)&DmmReactorEndSheet;
             s_dmmReactorVtbl = v;
         }
         return s_dmmReactorVtbl;
@@ -150,7 +150,7 @@ internal partial class Module1
         if (s_publishUIReactorVtbl == null)
         {
             ZcPublishUIReactorVtbl* v = (ZcPublishUIReactorVtbl*)@new((ulong)sizeof(ZcPublishUIReactorVtbl));
-            v->initPublishOptionsDialog = (delegate*<ZcPublishUIReactor*, IUnknown**, ZcPublishUIReactorInfo*, void>)&vne;
+            v->initPublishOptionsDialog = (delegate*<ZcPublishUIReactor*, IUnknown**, ZcPublishUIReactorInfo*, void>)&PublishUIReactorInitPublishOptionsDialog;
             s_publishUIReactorVtbl = v;
         }
         return s_publishUIReactorVtbl;
@@ -161,14 +161,14 @@ internal partial class Module1
     {
         *(void**)reactor = vtbl;
         *(int*)((nint)reactor + 8) = 0;
-        vop((fvk*)((nint)reactor + 12));
-        vor((fvk*)((nint)reactor + 12), publisher);
+        PublisherRootInit((PublisherGcRoot*)((nint)reactor + 12));
+        PublisherRootAssign((PublisherGcRoot*)((nint)reactor + 12), publisher);
     }
 
     /// <summary>Frees a Publisher's reactor, which was allocated with AllocHGlobal, and its handle.</summary>
     private static unsafe void FreePublisherReactor(void* reactor)
     {
-        voq((fvk*)((nint)reactor + 12));
+        PublisherRootFree((PublisherGcRoot*)((nint)reactor + 12));
         Marshal.FreeHGlobal((IntPtr)reactor);
     }
 
@@ -218,21 +218,21 @@ internal partial class Module1
         if (s_gsReactorVtbl == null)
         {
             ZcGsReactorVtbl* v = (ZcGsReactorVtbl*)@new((ulong)sizeof(ZcGsReactorVtbl));
-            v->viewWasCreated = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjf;
-            v->viewToBeDestroyed = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&tjg;
-            v->gsToBeUnloaded = (delegate*<CGsReactorImpl*, ZcGsClassFactory*, void>)&tjh;
-            v->configWasModified = (delegate*<CGsReactorImpl*, void>)&tji;
+            v->viewWasCreated = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&GsReactorViewWasCreated;
+            v->viewToBeDestroyed = (delegate*<CGsReactorImpl*, ZcGsView*, void>)&GsReactorViewToBeDestroyed;
+            v->gsToBeUnloaded = (delegate*<CGsReactorImpl*, ZcGsClassFactory*, void>)&GsReactorGsToBeUnloaded;
+            v->configWasModified = (delegate*<CGsReactorImpl*, void>)&GsReactorConfigWasModified;
             s_gsReactorVtbl = v;
         }
         return s_gsReactorVtbl;
     }
 
     /// <summary>Constructs a Manager's GS reactor in place and registers it with the graphics system.</summary>
-    internal static unsafe CGsReactorImpl* tja(CGsReactorImpl* reactor, Manager manager)
+    internal static unsafe CGsReactorImpl* ConstructGsReactor(CGsReactorImpl* reactor, Manager manager)
     {
         *(ZcGsReactorVtbl**)reactor = GsReactorVtbl();
-        tjj((dlq*)((nint)reactor + 8));
-        tjl((dlq*)((nint)reactor + 8), manager);
+        GsManagerRootInit((GsManagerGcRoot*)((nint)reactor + 8));
+        GsManagerRootAssign((GsManagerGcRoot*)((nint)reactor + 8), manager);
         *(int*)((nint)reactor + 12) = 0;
         zcgsAddReactor((ZcGsReactor*)reactor);
         return reactor;
@@ -242,7 +242,7 @@ internal partial class Module1
     internal static unsafe void DestroyGsReactor(CGsReactorImpl* reactor)
     {
         zcgsRemoveReactor((ZcGsReactor*)reactor);
-        tjk((dlq*)((nint)reactor + 8));
+        GsManagerRootFree((GsManagerGcRoot*)((nint)reactor + 8));
         delete(reactor);
     }
 }
@@ -258,7 +258,7 @@ internal unsafe partial struct MgPublishReactor
     internal void SetFlag(int flag)
     {
         fixed (MgPublishReactor* self = &this)
-            Module1.vnz(self, flag);
+            Module1.PublishReactorAddFlag(self, flag);
     }
 }
 
@@ -273,7 +273,7 @@ internal unsafe partial struct MgDwfMetadataManagerReactor
     internal void SetFlag(int flag)
     {
         fixed (MgDwfMetadataManagerReactor* self = &this)
-            Module1.vnq(self, flag);
+            Module1.DmmReactorAddFlag(self, flag);
     }
 }
 
@@ -288,6 +288,6 @@ internal unsafe partial struct MgPublishUIReactor
     internal void SetFlag(int flag)
     {
         fixed (MgPublishUIReactor* self = &this)
-            Module1.vom(self, flag);
+            Module1.PublishUIReactorAddFlag(self, flag);
     }
 }

@@ -457,7 +457,7 @@ internal partial class Module1
 	/// <summary>
 	/// The int at offset 12 is a bit set of pending flags. This ORs one in.
 	/// </summary>
-	internal static unsafe void tjd(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	internal static unsafe void GsReactorAddFlag(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
 	{
 		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) | flag;
 	}
@@ -466,7 +466,7 @@ internal partial class Module1
 	/// Clears the given bits. Returns true only when no flags remain set.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tje(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	internal static unsafe bool GsReactorRemoveFlag(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
 	{
 		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) & ~flag;
 		return (byte)(*(int*)((nint)self + 12) == 0 ? 1 : 0) != 0;
@@ -477,44 +477,44 @@ internal partial class Module1
 	/// is forwarded only while that handle has a live target, so it is dropped after the Manager is
 	/// cleared.
 	/// </summary>
-	internal static unsafe void tjf(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	internal static unsafe void GsReactorViewWasCreated(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
-			tjn((dlq*)manager).viewWasNew(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+			GsManagerRootDeref((GsManagerGcRoot*)manager).viewWasNew(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
 		}
 	}
 
-	internal static unsafe void tjg(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	internal static unsafe void GsReactorViewToBeDestroyed(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
-			tjn((dlq*)manager).ViewToDestroy(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+			GsManagerRootDeref((GsManagerGcRoot*)manager).ViewToDestroy(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
 		}
 	}
 
 	/// <summary>
 	/// Forwarding needs no view, so the event carries EventArgs.Empty.
 	/// </summary>
-	internal static unsafe void tjh(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
+	internal static unsafe void GsReactorGsToBeUnloaded(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
-			tjn((dlq*)manager).GsToUnload(System.EventArgs.Empty);
+			GsManagerRootDeref((GsManagerGcRoot*)manager).GsToUnload(System.EventArgs.Empty);
 		}
 	}
 
-	internal static unsafe void tji(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
+	internal static unsafe void GsReactorConfigWasModified(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
-			tjn((dlq*)manager).ConfWasModi(System.EventArgs.Empty);
+			GsManagerRootDeref((GsManagerGcRoot*)manager).ConfWasModi(System.EventArgs.Empty);
 		}
 	}
 
@@ -523,7 +523,7 @@ internal partial class Module1
 	/// </summary>
 	[System.Diagnostics.DebuggerStepThrough]
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe dlq* tjj(dlq* self)
+	internal static unsafe GsManagerGcRoot* GsManagerRootInit(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
 		*(int*)self = (int)intPtr.ToPointer();
@@ -532,7 +532,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe void tjk(dlq* self)
+	internal static unsafe void GsManagerRootFree(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -542,7 +542,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dlq* tjl(dlq* self, EvnoTec.ZaldeLix.GraphicsSystem.Manager value)
+	internal static unsafe GsManagerGcRoot* GsManagerRootAssign(GsManagerGcRoot* self, EvnoTec.ZaldeLix.GraphicsSystem.Manager value)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -551,7 +551,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjm(dlq* self)
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager GsManagerRootGet(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -559,7 +559,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjn(dlq* self)
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager GsManagerRootDeref(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;

@@ -840,52 +840,52 @@ internal partial class Module1
     /// The publish reactors' notifications. A reactor keeps its event bits at 8 and its Publisher
     /// handle at 12; a notice whose bit is not set is not raised.
     /// </summary>
-    internal static unsafe void vmm(ZcPublishReactor* a, ZcPublishBeforeJobInfo* pInfo)
+    internal static unsafe void PublishReactorAboutToBeginBackgroundPublishing(ZcPublishReactor* a, ZcPublishBeforeJobInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 0))
-            vos((fvk*)((nint)a + 12)).FireAboutToBeginBackgroundPublishing(new AboutToBeginBackgroundPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireAboutToBeginBackgroundPublishing(new AboutToBeginBackgroundPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
     }
 
-    internal static unsafe void vmn(ZcPublishReactor* a, ZcPublishBeginJobInfo* pInfo)
+    internal static unsafe void PublishReactorAboutToBeginPublishing(ZcPublishReactor* a, ZcPublishBeginJobInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 1))
-            vos((fvk*)((nint)a + 12)).FireAboutToBeginPublishing(new AboutToBeginPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, new PlotLogger((IntPtr)pInfo->plotLogger, false), pInfo->jobWillPublishInBackground));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireAboutToBeginPublishing(new AboutToBeginPublishingEventArgs(new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, new PlotLogger((IntPtr)pInfo->plotLogger, false), pInfo->jobWillPublishInBackground));
     }
 
-    internal static unsafe void vmo(ZcPublishReactor* a, ZcPublishSheetInfo* pInfo)
+    internal static unsafe void PublishReactorBeginPublishingSheet(ZcPublishReactor* a, ZcPublishSheetInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 2))
-            vos((fvk*)((nint)a + 12)).FireBeginPublishingSheet(new BeginPublishingSheetEventArgs(new PlotLogger((IntPtr)pInfo->plotLogger, false), new DsdEntry((IntPtr)pInfo->dsdEntry, false), new string(pInfo->uniqueId)));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireBeginPublishingSheet(new BeginPublishingSheetEventArgs(new PlotLogger((IntPtr)pInfo->plotLogger, false), new DsdEntry((IntPtr)pInfo->dsdEntry, false), new string(pInfo->uniqueId)));
     }
 
-    internal static unsafe void vmp(ZcPublishReactor* a, ZcPublishAggregationInfo* pInfo)
+    internal static unsafe void PublishReactorBeginAggregation(ZcPublishReactor* a, ZcPublishAggregationInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 3))
-            vos((fvk*)((nint)a + 12)).FireBeginAggregation(new BeginAggregationEventArgs((IntPtr)pInfo, new string(pInfo->dwfPassword), new string(pInfo->dwfFileName), new PlotLogger((IntPtr)pInfo->plotLogger, false)));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireBeginAggregation(new BeginAggregationEventArgs((IntPtr)pInfo, new string(pInfo->dwfPassword), new string(pInfo->dwfFileName), new PlotLogger((IntPtr)pInfo->plotLogger, false)));
     }
 
-    internal static unsafe void vmq(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    internal static unsafe void PublishReactorAboutToEndPublishing(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 4))
-            vos((fvk*)((nint)a + 12)).FireAboutToEndPublishing(PublishArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireAboutToEndPublishing(PublishArgs(pInfo));
     }
 
-    internal static unsafe void vmr(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    internal static unsafe void PublishReactorAboutToMoveFile(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 5))
-            vos((fvk*)((nint)a + 12)).FireAboutToMoveFile(PublishArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireAboutToMoveFile(PublishArgs(pInfo));
     }
 
-    internal static unsafe void vms(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    internal static unsafe void PublishReactorEndPublish(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 6))
-            vos((fvk*)((nint)a + 12)).FireEndPublish(PublishArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireEndPublish(PublishArgs(pInfo));
     }
 
-    internal static unsafe void vmt(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
+    internal static unsafe void PublishReactorCancelledOrFailedPublishing(ZcPublishReactor* a, ZcPublishReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 7))
-            vos((fvk*)((nint)a + 12)).FireCancelledOrFailedPublishing(PublishArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireCancelledOrFailedPublishing(PublishArgs(pInfo));
     }
 
     private static unsafe bool PublishReactorFlag(void* reactor, int flag) => (*(int*)((nint)reactor + 8) & flag) != 0;
@@ -901,34 +901,34 @@ internal partial class Module1
         new PublishEntityEventArgs((IntPtr)pInfo, (Entity)RXObject.Create((IntPtr)pInfo->entity, false), new PlotLogger((IntPtr)pInfo->plotLogger, false),
             pInfo->isCancelled, new string(pInfo->uniqueEntityId), new ObjectId(new IntPtr(pInfo->effectiveBlockLayerId.m_id)));
 
-    internal static unsafe void vmx(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
+    internal static unsafe void DmmReactorBeginSheet(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 0))
-            vos((fvk*)((nint)a + 12)).FireBeginSheet(SheetArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireBeginSheet(SheetArgs(pInfo));
     }
 
-    internal static unsafe void vmy(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
+    internal static unsafe void DmmReactorBeginEntity(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 1))
-            vos((fvk*)((nint)a + 12)).FireBeginEntity(EntityArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireBeginEntity(EntityArgs(pInfo));
     }
 
-    internal static unsafe void vmz(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
+    internal static unsafe void DmmReactorEndEntity(ZcDMMReactor* a, ZcDMMEntityReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 2))
-            vos((fvk*)((nint)a + 12)).FireEndEntity(EntityArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireEndEntity(EntityArgs(pInfo));
     }
 
-    internal static unsafe void vna(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
+    internal static unsafe void DmmReactorEndSheet(ZcDMMReactor* a, ZcDMMSheetReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 3))
-            vos((fvk*)((nint)a + 12)).FireEndSheet(SheetArgs(pInfo));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireEndSheet(SheetArgs(pInfo));
     }
 
-    internal static unsafe void vne(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
+    internal static unsafe void PublishUIReactorInitPublishOptionsDialog(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
     {
         if (PublishReactorFlag(a, 1 << 0))
-            vos((fvk*)((nint)a + 12)).FireInitPublishOptionsDialog(new PublishUIEventArgs(pUnk, new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
+            PublisherRootGet((PublisherGcRoot*)((nint)a + 12)).FireInitPublishOptionsDialog(new PublishUIEventArgs(pUnk, new DsdData((IntPtr)pInfo->dsdData, false), (IntPtr)pInfo, pInfo->jobWillPublishInBackground));
     }
 
     internal static unsafe void vnf(ZcPublishUIReactor* a, IUnknown** pUnk, ZcPublishUIReactorInfo* pInfo)
@@ -967,38 +967,38 @@ internal partial class Module1
         nfc = nff * 7.0;
     }
 
-    internal static unsafe void vnq(MgDwfMetadataManagerReactor* a, int flag)
+    internal static unsafe void DmmReactorAddFlag(MgDwfMetadataManagerReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vnr(MgDwfMetadataManagerReactor* a, int flag)
+    internal static unsafe bool DmmReactorRemoveFlag(MgDwfMetadataManagerReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
         // Clears the given flag bits and returns true once no flags remain set.
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
-    internal static unsafe void vnz(MgPublishReactor* a, int flag)
+    internal static unsafe void PublishReactorAddFlag(MgPublishReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool voa(MgPublishReactor* a, int flag)
+    internal static unsafe bool PublishReactorRemoveFlag(MgPublishReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
-    internal static unsafe void vom(MgPublishUIReactor* a, int flag)
+    internal static unsafe void PublishUIReactorAddFlag(MgPublishUIReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) | flag;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool von(MgPublishUIReactor* a, int flag)
+    internal static unsafe bool PublishUIReactorRemoveFlag(MgPublishUIReactor* a, int flag)
     {
         *(int*)((nint)a + 8) = *(int*)((nint)a + 8) & ~flag;
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
@@ -1006,17 +1006,17 @@ internal partial class Module1
 
     [SecuritySafeCritical]
     [DebuggerStepThrough]
-    internal static unsafe fvk* vop(fvk* a)
+    internal static unsafe PublisherGcRoot* PublisherRootInit(PublisherGcRoot* a)
     {
-        // Allocates a normal GCHandle with no target. voq must free it, or the handle leaks.
+        // Allocates a normal GCHandle with no target. PublisherRootFree must free it, or the handle leaks.
         IntPtr b = (IntPtr)GCHandle.Alloc(null);
         *(int*)a = (int)b.ToPointer();
-        return (fvk*)a;
+        return a;
     }
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal static unsafe void voq(fvk* a)
+    internal static unsafe void PublisherRootFree(PublisherGcRoot* a)
     {
         IntPtr b = new IntPtr(*(int*)a);
         GCHandle e = (GCHandle)b;
@@ -1027,17 +1027,17 @@ internal partial class Module1
 
     [DebuggerStepThrough]
     [SecurityCritical]
-    internal static unsafe fvk* vor(fvk* a, Publisher t)
+    internal static unsafe PublisherGcRoot* PublisherRootAssign(PublisherGcRoot* a, Publisher t)
     {
         IntPtr b = new IntPtr(*(int*)a);
         GCHandle e = (GCHandle)b;
         // Replaces the object the handle keeps alive; the handle itself stays the same.
         e.Target = t;
-        return (fvk*)a;
+        return a;
     }
 
     [SecuritySafeCritical]
-    internal static unsafe Publisher vos(fvk* a)
+    internal static unsafe Publisher PublisherRootGet(PublisherGcRoot* a)
     {
         IntPtr b = new IntPtr(*(int*)a);
         GCHandle e = (GCHandle)b;

@@ -98,7 +98,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
 
         /// <summary>
         /// Allocates the shared native reactor on first use, then passes flag for the event being
-        /// hooked. The 16-byte buffer is freed here only if tja throws; on success the returned
+        /// hooked. The 16-byte buffer is freed here only if ConstructGsReactor throws; on success the returned
         /// pointer is kept in mpGsRctrImp.
         /// </summary>
         internal unsafe void AddReactor(int flag) {
@@ -106,7 +106,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
                 CGsReactorImpl* pReactorImp = (CGsReactorImpl*)global::Module1.@new(16u); //sizeof(CGsReactorImpl)
                 if (pReactorImp != null) {
                     try {
-                        mpGsRctrImp = global::Module1.tja(pReactorImp, this);
+                        mpGsRctrImp = global::Module1.ConstructGsReactor(pReactorImp, this);
                     }
                     catch (System.Exception) {
                         // Frees the raw allocation before rethrowing so a failed setup does not
@@ -120,7 +120,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
                 }
 
             }
-            global::Module1.tjd(mpGsRctrImp, (int)flag);
+            global::Module1.GsReactorAddFlag(mpGsRctrImp, (int)flag);
         }
 
         /// <summary>
@@ -128,7 +128,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
         /// leaves the GS system and is freed, so the next AddReactor makes a new one.
         /// </summary>
         internal unsafe void RemoveReactor(int flag) {
-            if (mpGsRctrImp != null && global::Module1.tje(mpGsRctrImp, flag)) {
+            if (mpGsRctrImp != null && global::Module1.GsReactorRemoveFlag(mpGsRctrImp, flag)) {
                 global::Module1.DestroyGsReactor(mpGsRctrImp);
                 mpGsRctrImp = null;
             }

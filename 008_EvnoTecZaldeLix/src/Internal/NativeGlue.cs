@@ -45,11 +45,11 @@ internal unsafe struct drh { private fixed byte data[32]; }
 internal unsafe struct yf { private fixed byte data[32]; }
 internal unsafe struct gbd { private fixed byte data[32]; }
 internal unsafe struct fcr { private fixed byte data[32]; }
-internal unsafe struct dlq { private fixed byte data[32]; }
+internal unsafe struct GsManagerGcRoot { private fixed byte data[32]; }
 internal unsafe struct dhx { private fixed byte data[32]; }
 internal unsafe struct ye { private fixed byte data[32]; }
 internal unsafe struct uq { private fixed byte data[32]; }
-internal unsafe struct fvk { private fixed byte data[32]; }
+internal unsafe struct PublisherGcRoot { private fixed byte data[32]; }
 internal unsafe struct avr { private fixed byte data[32]; }
 internal unsafe struct avq { private fixed byte data[32]; }
 internal unsafe struct um { private fixed byte data[32]; }

@@ -430,7 +430,7 @@ namespace EvnoTec.ZaldeLix.Publishing
         /// </summary>
         private unsafe void ZwremovePublishEvent(int Zwflag)
         {
-            if (mPLReactor != null && Module1.voa(mPLReactor, Zwflag))
+            if (mPLReactor != null && Module1.PublishReactorRemoveFlag(mPLReactor, Zwflag))
             {
                 Module1.DestroyPublishReactor(mPLReactor);
                 mPLReactor = null;
@@ -438,7 +438,7 @@ namespace EvnoTec.ZaldeLix.Publishing
         }
         private unsafe void ZwremoveDwfMetadataManagerReactorEvent(int Zwflag)
         {
-            if (mDMMReactor != null && Module1.vnr(mDMMReactor, Zwflag))
+            if (mDMMReactor != null && Module1.DmmReactorRemoveFlag(mDMMReactor, Zwflag))
             {
                 Module1.DestroyDwfMetadataManagerReactor(mDMMReactor);
                 mDMMReactor = null;
@@ -446,7 +446,7 @@ namespace EvnoTec.ZaldeLix.Publishing
         }
         private unsafe void ZwremovePublishUIEvent(int Zwflag)
         {
-            if (mZwpublishUIReactor != null && Module1.von(mZwpublishUIReactor, Zwflag))
+            if (mZwpublishUIReactor != null && Module1.PublishUIReactorRemoveFlag(mZwpublishUIReactor, Zwflag))
             {
                 Module1.DestroyPublishUIReactor(mZwpublishUIReactor);
                 mZwpublishUIReactor = null;
