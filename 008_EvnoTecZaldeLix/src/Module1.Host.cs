@@ -160,8 +160,8 @@ internal partial class Module1
     internal static unsafe ZcPlDSDData* AssignDsdData(ZcPlDSDData* target, ZcPlDSDData* source) => Host.AssignDsdData(target, source);
     internal static unsafe char* DsdDataProjectPath(ZcPlDSDData* data) => Host.DsdDataProjectPath(data);
     internal static unsafe char* DsdDataDestinationName(ZcPlDSDData* data) => Host.DsdDataDestinationName(data);
-    internal static unsafe void DsdDataGetEntries(ZcPlDSDData* data, dqj* entries) => Host.DsdDataGetEntries(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
-    internal static unsafe void DsdDataSetEntries(ZcPlDSDData* data, dqj* entries) => Host.DsdDataSetEntries(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
+    internal static unsafe void DsdDataGetEntries(ZcPlDSDData* data, DsdEntryArray* entries) => Host.DsdDataGetEntries(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
+    internal static unsafe void DsdDataSetEntries(ZcPlDSDData* data, DsdEntryArray* entries) => Host.DsdDataSetEntries(data, (ZaldeLix.Host.ZcPlDSDEntryArray*)entries);
     internal static unsafe ZcPlDSDEntry.SheetType DsdDataSheetType(ZcPlDSDData* data) => Host.DsdDataSheetType(data);
     internal static unsafe void DsdDataSetSheetType(ZcPlDSDData* data, ZcPlDSDEntry.SheetType value) => Host.DsdDataSetSheetType(data, value);
     internal static unsafe char* DsdDataPassword(ZcPlDSDData* data) => Host.DsdDataPassword(data);

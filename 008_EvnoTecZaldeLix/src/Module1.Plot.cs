@@ -55,14 +55,14 @@ internal partial class Module1
         delete(reactor);
     }
 
-    // ---- the sheet-list array (dqj): entries are 8 bytes, constructed over the physical length ----
+    // ---- the sheet-list array (DsdEntryArray): entries are 8 bytes, constructed over the physical length ----
 
     /// <summary>
     /// Allocates a buffer of physical-length entries, each default-constructed. On failure both
     /// lengths are zeroed and false is returned.
     /// </summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool tok(dqj* self)
+    internal static unsafe bool DsdEntryArrayAllocate(DsdEntryArray* self)
     {
         int physicalLength = *(int*)((nint)self + 4);
         ZcPlDSDEntry* buffer = (ZcPlDSDEntry*)@new((ulong)physicalLength * 8);
@@ -80,7 +80,7 @@ internal partial class Module1
 
     /// <summary>Destroys nCount entries of a buffer and frees it. A null buffer is ignored.</summary>
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool tol(dqj* self, ZcPlDSDEntry* pBuf, uint nCount)
+    internal static unsafe bool DsdEntryArrayFree(DsdEntryArray* self, ZcPlDSDEntry* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -95,13 +95,13 @@ internal partial class Module1
     /// Inserts a copy of value at index, moving the later entries up one place. A full array grows
     /// by its grow length first; the value is copied before, as it may lie in the old buffer.
     /// </summary>
-    internal static unsafe dqj* trs(dqj* self, int index, ZcPlDSDEntry* value)
+    internal static unsafe DsdEntryArray* DsdEntryArrayInsertAt(DsdEntryArray* self, int index, ZcPlDSDEntry* value)
     {
         ZcPlDSDEntry copy = default;
         CopyConstructDsdEntry(&copy, value);
         int length = *(int*)((nint)self + 8);
         if (length >= *(int*)((nint)self + 4))
-            tsa(self, length + Math.Max(*(int*)((nint)self + 12), 1));
+            DsdEntryArraySetPhysicalLength(self, length + Math.Max(*(int*)((nint)self + 12), 1));
         ZcPlDSDEntry* buffer = *(ZcPlDSDEntry**)((nint)self + 16);
         for (int i = length; i > index; i--)
             AssignDsdEntry((ZcPlDSDEntry*)((nint)buffer + i * 8), (ZcPlDSDEntry*)((nint)buffer + (i - 1) * 8));

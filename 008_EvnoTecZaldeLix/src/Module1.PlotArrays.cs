@@ -666,9 +666,9 @@ internal partial class Module1
 	/// Runs cleanup, then frees the object itself only when bit 0 of the flags is set. The pointer
 	/// is returned in either case.
 	/// </summary>
-	internal static unsafe void* toa(dqj* self, uint flags)
+	internal static unsafe void* DsdEntryArrayDeletingDestroy(DsdEntryArray* self, uint flags)
 	{
-		toc(self);
+		DsdEntryArrayDestroy(self);
 		if ((flags & 1u) != 0u)
 		{
 			delete((void*)self);
@@ -680,7 +680,7 @@ internal partial class Module1
 	/// Initialises an array header of 8-byte entries. A buffer is allocated only when the starting
 	/// capacity is positive.
 	/// </summary>
-	internal static unsafe dqj* tob(dqj* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe DsdEntryArray* DsdEntryArrayInit(DsdEntryArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(ZcPlDSDEntry**)((nint)self + 16) = null;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -688,14 +688,14 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			tok(self);
+			DsdEntryArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void toc(dqj* self)
+	internal static unsafe void DsdEntryArrayDestroy(DsdEntryArray* self)
 	{
-		tol(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
+		DsdEntryArrayFree(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
 	}
 
 	internal static unsafe drh* tod(drh* self, int initPhysicalLength, int initGrowLength)
@@ -884,7 +884,7 @@ internal partial class Module1
 	/// <summary>
 	/// Same assignment rules as tde, but entries are copied one at a time with AssignDsdEntry in 8-byte steps.
 	/// </summary>
-	internal static unsafe dqj* trq(dqj* self, dqj* source)
+	internal static unsafe DsdEntryArray* DsdEntryArrayAssign(DsdEntryArray* self, DsdEntryArray* source)
 	{
 		if ((nint)self != (nint)source)
 		{
@@ -906,11 +906,11 @@ internal partial class Module1
 					oldBuffer = *(ZcPlDSDEntry**)((nint)self + 16);
 					if (oldBuffer != null)
 					{
-						tol(self, oldBuffer, (uint)physicalLength);
+						DsdEntryArrayFree(self, oldBuffer, (uint)physicalLength);
 						*(ZcPlDSDEntry**)((nint)self + 16) = null;
 					}
 					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
-					if (!tok(self))
+					if (!DsdEntryArrayAllocate(self))
 					{
 						return self;
 					}
@@ -936,9 +936,9 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe int trr(dqj* self, ZcPlDSDEntry* value)
+	internal static unsafe int DsdEntryArrayAppend(DsdEntryArray* self, ZcPlDSDEntry* value)
 	{
-		trs(self, *(int*)((nint)self + 8), value);
+		DsdEntryArrayInsertAt(self, *(int*)((nint)self + 8), value);
 		return *(int*)((nint)self + 8) - 1;
 	}
 
@@ -947,7 +947,7 @@ internal partial class Module1
 	/// index leaves it unchanged. For example, length 5 with index 1 moves 3 entries and leaves
 	/// length 4.
 	/// </summary>
-	internal static unsafe dqj* trt(dqj* self, int index)
+	internal static unsafe DsdEntryArray* DsdEntryArrayRemoveAt(DsdEntryArray* self, int index)
 	{
 		uint count;
 		int length = *(int*)((nint)self + 8);
@@ -996,7 +996,7 @@ internal partial class Module1
 	/// Removes the inclusive range from startIndex to endIndex. The indices are not validated. If
 	/// the range reaches the last entry, the array is simply truncated to startIndex.
 	/// </summary>
-	internal static unsafe dqj* tru(dqj* self, int startIndex, int endIndex)
+	internal static unsafe DsdEntryArray* DsdEntryArrayRemoveSubArray(DsdEntryArray* self, int startIndex, int endIndex)
 	{
 		uint count;
 		ZcPlDSDEntry* destination, source;
@@ -1029,18 +1029,18 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe int trv(dqj* self)
+	internal static unsafe int DsdEntryArrayLength(DsdEntryArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool trw(dqj* self)
+	internal static unsafe bool DsdEntryArrayIsEmpty(DsdEntryArray* self)
 	{
 		return (byte)(*(int*)((nint)self + 8) == 0 ? 1 : 0) != 0;
 	}
 
-	internal static unsafe ZcPlDSDEntry* trx(dqj* self)
+	internal static unsafe ZcPlDSDEntry* DsdEntryArrayBuffer(DsdEntryArray* self)
 	{
 		return *(ZcPlDSDEntry**)((nint)self + 16);
 	}
@@ -1048,7 +1048,7 @@ internal partial class Module1
 	/// <summary>
 	/// Copies 8-byte entries forward one at a time with AssignDsdEntry.
 	/// </summary>
-	internal static unsafe void trz(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void DsdEntryArrayCopyEntries(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount != 0u)
 		{
@@ -1066,7 +1066,7 @@ internal partial class Module1
 	/// <summary>
 	/// Same resize rules as tdi, with 8-byte entries copied by AssignDsdEntry.
 	/// </summary>
-	internal static unsafe dqj* tsa(dqj* self, int newLength)
+	internal static unsafe DsdEntryArray* DsdEntryArraySetPhysicalLength(DsdEntryArray* self, int newLength)
 	{
 		uint count;
 		ZcPlDSDEntry* destination, source, oldBuffer;
@@ -1081,7 +1081,7 @@ internal partial class Module1
 			{
 				*(int*)((nint)self + 8) = newLength;
 			}
-			if (newLength != 0 && tok(self))
+			if (newLength != 0 && DsdEntryArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
@@ -1098,7 +1098,7 @@ internal partial class Module1
 					while (count != 0u);
 				}
 			}
-			tol(self, oldBuffer, oldPhysicalLength);
+			DsdEntryArrayFree(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
@@ -1109,7 +1109,7 @@ internal partial class Module1
 	/// considered.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tsb(dqj* self, int index)
+	internal static unsafe bool DsdEntryArrayIsValidIndex(DsdEntryArray* self, int index)
 	{
 		int isValid;
 		if (index >= 0 && index < *(int*)((nint)self + 8))

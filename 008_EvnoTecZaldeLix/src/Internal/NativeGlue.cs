@@ -33,7 +33,7 @@ internal unsafe struct uo { private fixed byte data[32]; }
 internal unsafe struct gbj { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
 internal unsafe struct feq { private fixed byte data[32]; }
 // The sheet-list array: lengths at 4, 8 and 12 as the 32-bit layout keeps them; the buffer pointer at 16.
-internal unsafe struct dqj { private fixed byte data[32]; }
+internal unsafe struct DsdEntryArray { private fixed byte data[32]; }
 internal unsafe struct gj { private fixed byte data[32]; }
 internal unsafe struct fep { private fixed byte data[32]; }
 internal unsafe struct gbk { private fixed byte data[32]; }

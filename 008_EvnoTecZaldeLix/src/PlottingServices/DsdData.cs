@@ -54,13 +54,13 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public unsafe string ProjectPath { get { return new string( Module1.DsdDataProjectPath( GetImpObj() ) ); } }
     public unsafe string DestinationName { get { return new string( Module1.DsdDataDestinationName( GetImpObj() ) ); } }
     public unsafe DsdEntryCollection GetDsdEntryCollection() {
-      dqj* retVal;
+      DsdEntryArray* retVal;
       // The list block is owned by the returned collection (autoDelete true), so callers must
       // dispose it. If initialisation throws, the block is freed before the exception propagates.
-      dqj* ptr = (dqj*) Module1.@new( (ulong) sizeof( dqj ) );
+      DsdEntryArray* ptr = (DsdEntryArray*) Module1.@new( (ulong) sizeof( DsdEntryArray ) );
 
       try {
-        retVal = ptr != null ? Module1.tob( ptr, 0, 8 ) : null;
+        retVal = ptr != null ? Module1.DsdEntryArrayInit( ptr, 0, 8 ) : null;
       } catch {
         Module1.delete( ptr );
         throw;

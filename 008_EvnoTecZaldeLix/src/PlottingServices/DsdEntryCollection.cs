@@ -39,17 +39,17 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
   [Wrapper( "AcPlDSDEntries" )]
   public partial class DsdEntryCollection : DisposableWrapper, ICollection, IEnumerable, IList {
     /// <summary>
-    /// Runs toc on the list before freeing its memory. Both calls are skipped for a null handle.
+    /// Runs DsdEntryArrayDestroy on the list before freeing its memory. Both calls are skipped for a null handle.
     /// </summary>
     protected override unsafe void DeleteUnmanagedObject() {
-      dqj* ptr = GetImpObj();
+      DsdEntryArray* ptr = GetImpObj();
       if( ptr != null ) {
-        Module1.toc( ptr );
+        Module1.DsdEntryArrayDestroy( ptr );
         Module1.delete( (void*) ptr );
       }
     }
-    internal unsafe dqj* GetImpObj() {
-      return (dqj*) this.UnmanagedObject.ToPointer();
+    internal unsafe DsdEntryArray* GetImpObj() {
+      return (DsdEntryArray*) this.UnmanagedObject.ToPointer();
     }
     public DsdEntryCollection( IntPtr unmanagedPointer, bool autoDelete )
       : base( unmanagedPointer, autoDelete ) {
@@ -58,11 +58,11 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     /// A new, empty list that this wrapper owns.
     /// </summary>
     public unsafe DsdEntryCollection()
-      : this( new IntPtr( Module1.tob( (dqj*) Module1.@new( (ulong) sizeof( dqj ) ), 0, 8 ) ), true ) {
+      : this( new IntPtr( Module1.DsdEntryArrayInit( (DsdEntryArray*) Module1.@new( (ulong) sizeof( DsdEntryArray ) ), 0, 8 ) ), true ) {
     }
     public static unsafe DsdEntryCollection CopyFromUnmanagedObject( IntPtr unmanagedPointer ) {
       DsdEntryCollection ret = new DsdEntryCollection();
-      Module1.trq( ret.GetImpObj(), (dqj*) unmanagedPointer.ToPointer() );
+      Module1.DsdEntryArrayAssign( ret.GetImpObj(), (DsdEntryArray*) unmanagedPointer.ToPointer() );
       return ret;
     }
     public virtual IEnumerator GetEnumerator() { return new DsdEntryCollectionEnumerator( this ); }
@@ -119,17 +119,17 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public virtual unsafe int Add( object /* AcPlDSDEntry* */ value ) {
       // The cast throws InvalidCastException for anything that is not a DsdEntry.
       ZcPlDSDEntry* impObj = ( (DsdEntry) value ).GetImpObj();
-      dqj* ptr = GetImpObj();
+      DsdEntryArray* ptr = GetImpObj();
       // Appends by inserting at the current count, then returns the new last index: growing from 4
       // to 5 entries returns 4.
-      Module1.trs( ptr, *(int*) ( (nint) ptr + 8 ), impObj );
+      Module1.DsdEntryArrayInsertAt( ptr, *(int*) ( (nint) ptr + 8 ), impObj );
       return *(int*) ( (nint) GetImpObj() + 8 ) - 1;
     }
     public virtual unsafe void Clear() {
-      // On an empty list nothing is called, so tru is never handed an end index of -1.
+      // On an empty list nothing is called, so DsdEntryArrayRemoveSubArray is never handed an end index of -1.
       if( ( ( *(int*) ( (nint) GetImpObj() + 8 ) == 0 ) ? 1 : 0 ) == 0 ) {
         int index = *(int*) ( (nint) GetImpObj() + 8 );
-        Module1.tru( GetImpObj(), 0, index - 1 );
+        Module1.DsdEntryArrayRemoveSubArray( GetImpObj(), 0, index - 1 );
       }
     }
     public virtual bool /* Boolean */ Contains( object /* AcPlDSDEntry* */ value ) { return false; }
@@ -137,7 +137,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public virtual unsafe void Insert( int index, object /* AcPlDSDEntry* */ value ) {
       // An index equal to Count is accepted, which places the entry at the end.
       if( index >= 0 && index <= *(int*) ( (nint) GetImpObj() + 8 ) ) {
-        Module1.trs( GetImpObj(), index, ( (DsdEntry) value ).GetImpObj() );
+        Module1.DsdEntryArrayInsertAt( GetImpObj(), index, ( (DsdEntry) value ).GetImpObj() );
       } else {
         throw new System.ArgumentOutOfRangeException();
       }
@@ -148,7 +148,7 @@ namespace EvnoTec.ZaldeLix.PlottingServices {
     public virtual void Remove( object value ) { throw new System.NotSupportedException(); }
     public virtual unsafe void RemoveAt( int index ) {
       if( index >= 0 && index < *(int*) ( (nint) GetImpObj() + 8 ) ) {
-        Module1.trt( GetImpObj(), index );
+        Module1.DsdEntryArrayRemoveAt( GetImpObj(), index );
       } else {
         throw new System.ArgumentOutOfRangeException();
       }
