@@ -1,8 +1,3 @@
-global using NativeObjectIdArray = gj;
-global using NativePoint3dArray = uj;
-global using NativeIntArray = uo;
-global using NativeSubIntArray = uq;
-
 using System;
 using System.Runtime.InteropServices;
 using EvnoTec.ZaldeLix.ApplicationServices;
@@ -51,15 +46,15 @@ internal partial class Module1
             v->endEntsel = (delegate*<void*, Zcad.PromptStatus, ZcDbObjectId*, ZcGePoint3d*, char*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, ZcDbObjectId*, ZcGePoint3d*, char*, void>)&ReactorPromptedForEntity;
             v->beginNentselp = (delegate*<void*, char*, int, int, char*, void>)(delegate*<MgInputContextReactorImp*, char*, int, int, char*, void>)&ReactorPromptingForNestedEntity;
             v->endNentselp = (delegate*<void*, Zcad.PromptStatus, ZcDbObjectId, ZcGePoint3d*, ZcGeMatrix3d*, resbuf*, char*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, ZcDbObjectId, ZcGePoint3d*, ZcGeMatrix3d*, resbuf*, char*, void>)&ReactorPromptedForNestedEntity;
-            v->beginSSGet = (delegate*<void*, char*, int, char*, char*, void*, resbuf*, void>)(delegate*<MgInputContextReactorImp*, char*, int, char*, char*, uj*, resbuf*, void>)&ReactorPromptingForSelection;
-            v->endSSGet = (delegate*<void*, Zcad.PromptStatus, void*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, gj*, void>)&ReactorPromptedForSelection;
+            v->beginSSGet = (delegate*<void*, char*, int, char*, char*, void*, resbuf*, void>)(delegate*<MgInputContextReactorImp*, char*, int, char*, char*, NativePoint3dArray*, resbuf*, void>)&ReactorPromptingForSelection;
+            v->endSSGet = (delegate*<void*, Zcad.PromptStatus, void*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, NativeObjectIdArray*, void>)&ReactorPromptedForSelection;
             v->beginDragSequence = (delegate*<void*, char*, void>)(delegate*<MgInputContextReactorImp*, char*, void>)&ReactorDragging;
             v->endDragSequence = (delegate*<void*, Zcad.PromptStatus, ZcGePoint3d*, ZcGeVector3d*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, ZcGePoint3d*, ZcGeVector3d*, void>)&ReactorDraggingEnded;
             v->beginQuiescentState = (delegate*<void*, void>)(delegate*<MgInputContextReactorImp*, void>)&ReactorEnteringQuiescentState;
             v->endQuiescentState = (delegate*<void*, void>)(delegate*<MgInputContextReactorImp*, void>)&ReactorLeavingQuiescentState;
-            v->ssgetAddFilter = (delegate*<void*, int, ZcEdSelectionSetService*, void*, void*, void>)(delegate*<MgInputContextReactorImp*, int, ZcEdSelectionSetService*, gj*, gj*, void>)&ReactorSelectionAdded;
-            v->ssgetRemoveFilter = (delegate*<void*, int, ZcEdSelectionSetService*, void*, void*, void*, void*, void>)(delegate*<MgInputContextReactorImp*, int, ZcEdSelectionSetService*, gj*, gj*, uo*, uq*, void>)&ReactorSelectionRemoved;
-            v->endSSGetFilter = (delegate*<void*, Zcad.PromptStatus, int, ZcEdSelectionSetService*, void*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, int, ZcEdSelectionSetService*, gj*, void>)&ReactorPromptForSelectionEnding;
+            v->ssgetAddFilter = (delegate*<void*, int, ZcEdSelectionSetService*, void*, void*, void>)(delegate*<MgInputContextReactorImp*, int, ZcEdSelectionSetService*, NativeObjectIdArray*, NativeObjectIdArray*, void>)&ReactorSelectionAdded;
+            v->ssgetRemoveFilter = (delegate*<void*, int, ZcEdSelectionSetService*, void*, void*, void*, void*, void>)(delegate*<MgInputContextReactorImp*, int, ZcEdSelectionSetService*, NativeObjectIdArray*, NativeObjectIdArray*, NativeIntArray*, NativeSubIntArray*, void>)&ReactorSelectionRemoved;
+            v->endSSGetFilter = (delegate*<void*, Zcad.PromptStatus, int, ZcEdSelectionSetService*, void*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, int, ZcEdSelectionSetService*, NativeObjectIdArray*, void>)&ReactorPromptForSelectionEnding;
             v->endEntselFilter = (delegate*<void*, Zcad.PromptStatus, ZcDbObjectId*, ZcGePoint3d*, ZcEdSelectionSetService*, void>)(delegate*<MgInputContextReactorImp*, Zcad.PromptStatus, ZcDbObjectId*, ZcGePoint3d*, ZcEdSelectionSetService*, void>)&ReactorPromptForEntityEnding;
             v->rollover = (delegate*<void*, ZcDbFullSubentPath*, ZcDbFullSubentPath*, void>)(delegate*<MgInputContextReactorImp*, ZcDbFullSubentPath*, ZcDbFullSubentPath*, void>)&ReactorRollover;
             s_inputContextVtbl = v;
@@ -69,72 +64,72 @@ internal partial class Module1
 
     internal static unsafe void ReactorPromptingForPoint(MgInputContextReactorImp* a, ZcGePoint3d* pointIn, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForPoint(new PromptPointOptionsEventArgs(new PromptPointOptions(pointIn, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForPoint(new PromptPointOptionsEventArgs(new PromptPointOptions(pointIn, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForPoint(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcGePoint3d* pointOut, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForPoint(new PromptPointResultEventArgs(new PromptPointResult((int)returnStatus, new string(*pKeyword), (double*)pointOut)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForPoint(new PromptPointResultEventArgs(new PromptPointResult((int)returnStatus, new string(*pKeyword), (double*)pointOut)));
     }
 
     internal static unsafe void ReactorPromptingForAngle(MgInputContextReactorImp* a, ZcGePoint3d* pointIn, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForAngle(new PromptAngleOptionsEventArgs(new PromptAngleOptions(pointIn, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForAngle(new PromptAngleOptionsEventArgs(new PromptAngleOptions(pointIn, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForAngle(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, double* angle, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForAngle(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *angle, *pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForAngle(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *angle, *pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForDistance(MgInputContextReactorImp* a, ZcGePoint3d* pointIn, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForDistance(new PromptDistanceOptionsEventArgs(new PromptDistanceOptions(pointIn, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForDistance(new PromptDistanceOptionsEventArgs(new PromptDistanceOptions(pointIn, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForDistance(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, double* distance, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForDistance(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *distance, *pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForDistance(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *distance, *pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForCorner(MgInputContextReactorImp* a, ZcGePoint3d* firstCorner, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForCorner(new PromptPointOptionsEventArgs(new PromptPointOptions(firstCorner, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForCorner(new PromptPointOptionsEventArgs(new PromptPointOptions(firstCorner, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForCorner(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcGePoint3d* secondCorner, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForCorner(new PromptPointResultEventArgs(new PromptPointResult((int)returnStatus, new string(*pKeyword), (double*)secondCorner)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForCorner(new PromptPointResultEventArgs(new PromptPointResult((int)returnStatus, new string(*pKeyword), (double*)secondCorner)));
     }
 
     internal static unsafe void ReactorPromptingForString(MgInputContextReactorImp* a, char* promptString, int initGetFlags)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForString(new PromptStringOptionsEventArgs(new PromptStringOptions(promptString, initGetFlags)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForString(new PromptStringOptionsEventArgs(new PromptStringOptions(promptString, initGetFlags)));
     }
 
     internal static unsafe void ReactorPromptedForString(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, char* pString)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForString(new PromptStringResultEventArgs(new PromptResult(returnStatus, pString)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForString(new PromptStringResultEventArgs(new PromptResult(returnStatus, pString)));
     }
 
     internal static unsafe void ReactorPromptingForKeyword(MgInputContextReactorImp* a, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForKeyword(new PromptKeywordOptionsEventArgs(new PromptKeywordOptions(promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForKeyword(new PromptKeywordOptionsEventArgs(new PromptKeywordOptions(promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForKeyword(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForKeyword(new PromptStringResultEventArgs(new PromptResult(returnStatus, *pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForKeyword(new PromptStringResultEventArgs(new PromptResult(returnStatus, *pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForInteger(MgInputContextReactorImp* a, int* dfault, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForInteger(new PromptIntegerOptionsEventArgs(new PromptIntegerOptions(dfault, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForInteger(new PromptIntegerOptionsEventArgs(new PromptIntegerOptions(dfault, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorRollover(MgInputContextReactorImp* a, ZcDbFullSubentPath* subEntityPath, ZcDbFullSubentPath* highlightPath)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireRollover(new RolloverEventArgs(subEntityPath, highlightPath));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireRollover(new RolloverEventArgs(subEntityPath, highlightPath));
     }
 
     // ---- point monitors and filters ----
@@ -164,11 +159,11 @@ internal partial class Module1
     /// <summary>The monitor's handlers hear the input point, with the Editor as sender.</summary>
     internal static unsafe void PointMonitorInputPoint(MgPointMonitorImp* a, ZcEdInputPoint_Zrx* input, ZcEdInputPointMonitorResult_Zrx* result)
     {
-        PointMonitorEventHandler handler = PointMonitorRootGet((ye*)((byte*)a + 8L));
+        PointMonitorEventHandler handler = PointMonitorRootGet((PointMonitorGcRoot*)((byte*)a + 8L));
         if (handler == null)
             return;
         using (PointMonitorEventArgs e = new PointMonitorEventArgs(input, result, a))
-            handler(EditorRootGet((avn*)((byte*)a + 12L)), e);
+            handler(EditorRootGet((EditorGcRoot*)((byte*)a + 12L)), e);
     }
 
     /// <summary>The filter's handlers may replace the point; returns nonzero when the next filter decides.</summary>
@@ -179,7 +174,7 @@ internal partial class Module1
             return 1;
         using (PointFilterEventArgs e = new PointFilterEventArgs(input, result, a))
         {
-            handler(EditorRootGet((avn*)((byte*)a + 12L)), e);
+            handler(EditorRootGet((EditorGcRoot*)((byte*)a + 12L)), e);
             return e.CallNext ? 1 : 0;
         }
     }
@@ -264,8 +259,8 @@ internal partial class Module1
     {
         ZcMgJig* a = (ZcMgJig*)@new(24);
         *(ZcEdJigVtbl**)a = EntityJigVtbl();
-        JigRootInit((avq*)((byte*)a + 8L));
-        JigRootAssign((avq*)((byte*)a + 8L), jig);
+        JigRootInit((JigGcRoot*)((byte*)a + 8L));
+        JigRootAssign((JigGcRoot*)((byte*)a + 8L), jig);
         return a;
     }
 
@@ -274,11 +269,11 @@ internal partial class Module1
     {
         ZcMgJig* a = (ZcMgJig*)@new(24);
         *(ZcEdJigVtbl**)a = DrawJigVtbl();
-        JigRootInit((avq*)((byte*)a + 8L));
-        JigRootAssign((avq*)((byte*)a + 8L), jig);
+        JigRootInit((JigGcRoot*)((byte*)a + 8L));
+        JigRootAssign((JigGcRoot*)((byte*)a + 8L), jig);
         ZcMgJigEntity* entity = (ZcMgJigEntity*)@new(16);
         *(ZcGiDrawableVtbl**)entity = JigEntityVtbl();
-        DrawJigRootInit((avr*)((byte*)entity + 8L));
+        DrawJigRootInit((DrawJigGcRoot*)((byte*)entity + 8L));
         *(ZcMgJigEntity**)((byte*)a + 16L) = entity;
         return a;
     }
@@ -307,7 +302,7 @@ internal partial class Module1
 
     // ---- arrays ----
 
-    internal static unsafe ObjectId[] ObjectIdArrayToManaged(gj* array)
+    internal static unsafe ObjectId[] ObjectIdArrayToManaged(NativeObjectIdArray* array)
     {
         if (array == null)
             return new ObjectId[0];
@@ -327,12 +322,12 @@ internal static class ManagedHeapTools
     internal static unsafe void* @new(uint size) => Module1.@new(size);
     internal static unsafe void delete(void* p) => Module1.delete(p);
 
-    private static unsafe Editor EditorOf(void* block, long offset) => Module1.EditorRootGet((avn*)((byte*)block + offset));
+    private static unsafe Editor EditorOf(void* block, long offset) => Module1.EditorRootGet((EditorGcRoot*)((byte*)block + offset));
 
     internal static unsafe MgInputContextReactorImp* ConstructInputContextReactor(MgInputContextReactorImp* imp, Editor editor)
     {
         *(ZcEdInputContextReactorVtbl**)imp = Module1.InputContextVtbl();
-        Module1.EditorRootInit((avn*)((byte*)imp + 8L), editor);
+        Module1.EditorRootInit((EditorGcRoot*)((byte*)imp + 8L), editor);
         return imp;
     }
 
@@ -347,7 +342,7 @@ internal static class ManagedHeapTools
     {
         if (Module1.zcedRemoveInputContextReactor(EditorOf(imp, 8L).Document.GetImpObj(), imp, flag) != 0)
             return false;
-        Module1.EditorRootFree((avn*)((byte*)imp + 8L));
+        Module1.EditorRootFree((EditorGcRoot*)((byte*)imp + 8L));
         delete(imp);
         return true;
     }
@@ -355,8 +350,8 @@ internal static class ManagedHeapTools
     internal static unsafe MgPointMonitorImp* ConstructPointMonitor(MgPointMonitorImp* imp, Editor editor)
     {
         *(ZcEdInputPointMonitorVtbl**)imp = Module1.PointMonitorVtbl();
-        Module1.PointMonitorRootInit((ye*)((byte*)imp + 8L));
-        Module1.EditorRootInit((avn*)((byte*)imp + 12L), editor);
+        Module1.PointMonitorRootInit((PointMonitorGcRoot*)((byte*)imp + 8L));
+        Module1.EditorRootInit((EditorGcRoot*)((byte*)imp + 12L), editor);
         Module1.zcedAddPointMonitor(editor.Document.GetImpObj(), imp);
         return imp;
     }
@@ -366,8 +361,8 @@ internal static class ManagedHeapTools
     internal static unsafe void DestroyPointMonitor(MgPointMonitorImp* imp)
     {
         Module1.zcedRemovePointMonitor(EditorOf(imp, 12L).Document.GetImpObj(), imp);
-        Module1.PointMonitorRootFree((ye*)((byte*)imp + 8L));
-        Module1.EditorRootFree((avn*)((byte*)imp + 12L));
+        Module1.PointMonitorRootFree((PointMonitorGcRoot*)((byte*)imp + 8L));
+        Module1.EditorRootFree((EditorGcRoot*)((byte*)imp + 12L));
         delete(imp);
     }
 
@@ -375,7 +370,7 @@ internal static class ManagedHeapTools
     {
         *(ZcEdInputPointFilterVtbl**)imp = Module1.PointFilterVtbl();
         Module1.PointFilterRootInit(imp);
-        Module1.EditorRootInit((avn*)((byte*)imp + 12L), editor);
+        Module1.EditorRootInit((EditorGcRoot*)((byte*)imp + 12L), editor);
         Module1.zcedAddPointFilter(editor.Document.GetImpObj(), imp);
         return imp;
     }
@@ -384,7 +379,7 @@ internal static class ManagedHeapTools
     {
         Module1.zcedRemovePointFilter(EditorOf(imp, 12L).Document.GetImpObj(), imp);
         Module1.PointFilterRootFree(imp);
-        Module1.EditorRootFree((avn*)((byte*)imp + 12L));
+        Module1.EditorRootFree((EditorGcRoot*)((byte*)imp + 12L));
         delete(imp);
     }
 }
@@ -393,7 +388,7 @@ internal static class ManagedHeapTools
 internal static class NativeHelpers
 {
     /// <summary>A point array: data pointer, then the length at 8.</summary>
-    internal static unsafe Point3d[] ToPoint3dArray(uj* points)
+    internal static unsafe Point3d[] ToPoint3dArray(NativePoint3dArray* points)
     {
         if (points == null)
             return new Point3d[0];

@@ -12,27 +12,27 @@ unsafe internal partial class Module1
     {
         // The reactor keeps the handle slot for its Editor 8 bytes past its start; every prompt
         // callback reads the Editor through that slot and raises the matching managed event.
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForInteger(new PromptIntegerResultEventArgs(new PromptIntegerResult(returnStatus, *retValue, *pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForInteger(new PromptIntegerResultEventArgs(new PromptIntegerResult(returnStatus, *retValue, *pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForDouble(MgInputContextReactorImp* a, double* dfault, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForDouble(new PromptDoubleOptionsEventArgs(new PromptDoubleOptions(dfault, promptString, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForDouble(new PromptDoubleOptionsEventArgs(new PromptDoubleOptions(dfault, promptString, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForDouble(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, double* returnValue, char** pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForDouble(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *returnValue, *pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForDouble(new PromptDoubleResultEventArgs(new PromptDoubleResult(returnStatus, *returnValue, *pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForEntity(MgInputContextReactorImp* a, char* promptString, int initGetFlags, char* pKeywords)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForEntity(new PromptEntityOptionsEventArgs(new PromptEntityOptions(promptString, initGetFlags, pKeywords, true)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForEntity(new PromptEntityOptionsEventArgs(new PromptEntityOptions(promptString, initGetFlags, pKeywords, true)));
     }
 
     internal static unsafe void ReactorPromptedForEntity(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcDbObjectId* entPicked, ZcGePoint3d* pickPoint, char* pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForEntity(new PromptEntityResultEventArgs(new PromptEntityResult(returnStatus, entPicked, pickPoint, pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForEntity(new PromptEntityResultEventArgs(new PromptEntityResult(returnStatus, entPicked, pickPoint, pKeyword)));
     }
 
     internal static unsafe void ReactorPromptingForNestedEntity(MgInputContextReactorImp* a, char* promptString, int pickFlag, int initGetFlags, char* pKeywords)
@@ -40,77 +40,77 @@ unsafe internal partial class Module1
         // The flag is inverted before it reaches the options: a pickFlag of 0 becomes 1 and any
         // nonzero value becomes 0.
         int num = ((pickFlag == 0) ? 1 : 0);
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForNestedEntity(new PromptNestedEntityOptionsEventArgs(new PromptNestedEntityOptions(promptString, num, initGetFlags, pKeywords)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForNestedEntity(new PromptNestedEntityOptionsEventArgs(new PromptNestedEntityOptions(promptString, num, initGetFlags, pKeywords)));
     }
 
     internal static unsafe void ReactorPromptedForNestedEntity(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcDbObjectId entPicked, ZcGePoint3d* pickPoint, ZcGeMatrix3d* xform, resbuf* referenceStack, char* pKeyword)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForNestedEntity(new PromptNestedEntityResultEventArgs(new PromptNestedEntityResult(returnStatus, entPicked, pickPoint, xform, referenceStack, pKeyword)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForNestedEntity(new PromptNestedEntityResultEventArgs(new PromptNestedEntityResult(returnStatus, entPicked, pickPoint, xform, referenceStack, pKeyword)));
     }
 
-    internal static unsafe void ReactorPromptingForSelection(MgInputContextReactorImp* a, char* pPrompt, int initGetFlags, char* pKeywords, char* pSSControls, uj* points, resbuf* entMask)
+    internal static unsafe void ReactorPromptingForSelection(MgInputContextReactorImp* a, char* pPrompt, int initGetFlags, char* pKeywords, char* pSSControls, NativePoint3dArray* points, resbuf* entMask)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptingForSelection(new PromptSelectionOptionsEventArgs(new PromptSelectionOptions(pPrompt, initGetFlags, pKeywords, pSSControls), points, entMask));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptingForSelection(new PromptSelectionOptionsEventArgs(new PromptSelectionOptions(pPrompt, initGetFlags, pKeywords, pSSControls), points, entMask));
     }
 
-    internal static unsafe void ReactorPromptedForSelection(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, gj* ss)
+    internal static unsafe void ReactorPromptedForSelection(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, NativeObjectIdArray* ss)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptedForSelection(new PromptSelectionResultEventArgs(new PromptSelectionResult((int)returnStatus, ss)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptedForSelection(new PromptSelectionResultEventArgs(new PromptSelectionResult((int)returnStatus, ss)));
     }
 
     internal static unsafe void ReactorDragging(MgInputContextReactorImp* a, char* promptString)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireDragging(new DraggingEventArgs(new string(promptString)));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireDragging(new DraggingEventArgs(new string(promptString)));
     }
 
     internal static unsafe void ReactorDraggingEnded(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcGePoint3d* pickPoint, ZcGeVector3d* vec)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireDraggingEnded(new DraggingEndedEventArgs(returnStatus, pickPoint, vec));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireDraggingEnded(new DraggingEndedEventArgs(returnStatus, pickPoint, vec));
     }
 
     internal static unsafe void ReactorEnteringQuiescentState(MgInputContextReactorImp* a)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireEnteringQuiescentState(new EventArgs());
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireEnteringQuiescentState(new EventArgs());
     }
 
     internal static unsafe void ReactorLeavingQuiescentState(MgInputContextReactorImp* a)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireLeavingQuiescentState(new EventArgs());
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireLeavingQuiescentState(new EventArgs());
     }
 
-    internal static unsafe void ReactorSelectionAdded(MgInputContextReactorImp* a, int ssgetFlags, ZcEdSelectionSetService* service, gj* selectionSet, gj* subSelectionSet)
+    internal static unsafe void ReactorSelectionAdded(MgInputContextReactorImp* a, int ssgetFlags, ZcEdSelectionSetService* service, NativeObjectIdArray* selectionSet, NativeObjectIdArray* subSelectionSet)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireSelectionAdded(new SelectionAddedEventArgs(ssgetFlags, service, selectionSet, subSelectionSet));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireSelectionAdded(new SelectionAddedEventArgs(ssgetFlags, service, selectionSet, subSelectionSet));
     }
 
-    internal static unsafe void ReactorSelectionRemoved(MgInputContextReactorImp* a, int ssgetFlags, ZcEdSelectionSetService* service, gj* selectionSet, gj* subSelectionSet, uo* removeIndexes, uq* removeSubentIndexes)
+    internal static unsafe void ReactorSelectionRemoved(MgInputContextReactorImp* a, int ssgetFlags, ZcEdSelectionSetService* service, NativeObjectIdArray* selectionSet, NativeObjectIdArray* subSelectionSet, NativeIntArray* removeIndexes, NativeSubIntArray* removeSubentIndexes)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FireSelectionRemoved(new SelectionRemovedEventArgs(ssgetFlags, service, selectionSet, subSelectionSet, removeIndexes, removeSubentIndexes));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FireSelectionRemoved(new SelectionRemovedEventArgs(ssgetFlags, service, selectionSet, subSelectionSet, removeIndexes, removeSubentIndexes));
     }
 
-    internal static unsafe void ReactorSelectionModeAdded(MgInputContextReactorImp* a, int ssgetFlags, int ssgetMode, ZcEdSelectionSetService* service, gj* selectionSet, resbuf* rbPoints)
-    {
-    }
-
-    internal static unsafe void ReactorSelectionModeRemoved(MgInputContextReactorImp* a, int ssgetFlags, int ssgetMode, ZcEdSelectionSetService* service, gj* selectionSet, resbuf* rbPoints, uo* removeIndexes, uq* removeSubentIndexes)
+    internal static unsafe void ReactorSelectionModeAdded(MgInputContextReactorImp* a, int ssgetFlags, int ssgetMode, ZcEdSelectionSetService* service, NativeObjectIdArray* selectionSet, resbuf* rbPoints)
     {
     }
 
-    internal static unsafe void ReactorPromptForSelectionEnding(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, int ssgetFlags, ZcEdSelectionSetService* service, gj* selectionSet)
+    internal static unsafe void ReactorSelectionModeRemoved(MgInputContextReactorImp* a, int ssgetFlags, int ssgetMode, ZcEdSelectionSetService* service, NativeObjectIdArray* selectionSet, resbuf* rbPoints, NativeIntArray* removeIndexes, NativeSubIntArray* removeSubentIndexes)
     {
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptForSelectionEnding(new PromptForSelectionEndingEventArgs(returnStatus, ssgetFlags, service, selectionSet));
+    }
+
+    internal static unsafe void ReactorPromptForSelectionEnding(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, int ssgetFlags, ZcEdSelectionSetService* service, NativeObjectIdArray* selectionSet)
+    {
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptForSelectionEnding(new PromptForSelectionEndingEventArgs(returnStatus, ssgetFlags, service, selectionSet));
     }
 
     internal static unsafe void ReactorPromptForEntityEnding(MgInputContextReactorImp* a, Zcad.PromptStatus returnStatus, ZcDbObjectId* pickedEntity, ZcGePoint3d* pickedPoint, ZcEdSelectionSetService* service)
     {
         // No keyword is passed, so the result carries none for this ending event.
-        EditorRootDeref((avn*)((byte*)a + 8L)).FirePromptForEntityEnding(new PromptForEntityEndingEventArgs(new PromptEntityResult(returnStatus, pickedEntity, pickedPoint, (char*)null), service));
+        EditorRootDeref((EditorGcRoot*)((byte*)a + 8L)).FirePromptForEntityEnding(new PromptForEntityEndingEventArgs(new PromptEntityResult(returnStatus, pickedEntity, pickedPoint, (char*)null), service));
     }
 
     internal static unsafe void AddPointMonitorHandler(MgPointMonitorImp* a, PointMonitorEventHandler b)
     {
         // The point monitor keeps its handler handle 8 bytes past its start, after its table.
-        ye* root = (ye*)((byte*)a + 8L);
+        PointMonitorGcRoot* root = (PointMonitorGcRoot*)((byte*)a + 8L);
         PointMonitorEventHandler handler = PointMonitorRootGet(root);
         // Delegate.Combine returns a new multicast delegate, so the combined value must be written
         // back into the handle for it to take effect.
@@ -121,7 +121,7 @@ unsafe internal partial class Module1
     [return: global::System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
     internal static unsafe bool RemovePointMonitorHandler(MgPointMonitorImp* a, PointMonitorEventHandler b)
     {
-        ye* root = (ye*)((byte*)a + 8L);
+        PointMonitorGcRoot* root = (PointMonitorGcRoot*)((byte*)a + 8L);
         PointMonitorEventHandler handler = PointMonitorRootGet(root);
         handler = (PointMonitorEventHandler)Delegate.Remove(handler, b);
         PointMonitorRootAssign(root, handler);
@@ -145,7 +145,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecuritySafeCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe avn* EditorRootInit(avn* a)
+    internal static unsafe EditorGcRoot* EditorRootInit(EditorGcRoot* a)
     {
         // A handle to null is allocated up front so later Assign calls can set Target on an
         // existing handle instead of allocating; every Init must be paired with exactly one Free.
@@ -154,7 +154,7 @@ unsafe internal partial class Module1
         return a;
     }
 
-    internal static unsafe avn* EditorRootInit(avn* a, Editor t)
+    internal static unsafe EditorGcRoot* EditorRootInit(EditorGcRoot* a, Editor t)
     {
         IntPtr intPtr = (IntPtr)GCHandle.Alloc(t);
         *(int*)a = (int)intPtr.ToPointer();
@@ -163,7 +163,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void EditorRootFree(avn* a)
+    internal static unsafe void EditorRootFree(EditorGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         // The slot holds a 32-bit GCHandle value; casting it back to GCHandle and calling Free
@@ -176,7 +176,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe avn* EditorRootAssign(avn* a, Editor t)
+    internal static unsafe EditorGcRoot* EditorRootAssign(EditorGcRoot* a, Editor t)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -188,7 +188,7 @@ unsafe internal partial class Module1
     /// Reads the Editor from r and stores it in a's existing handle, so both slots refer to the
     /// same Editor while keeping separate handles.
     /// </summary>
-    internal static unsafe avn* EditorRootAssign(avn* a, avn* r)
+    internal static unsafe EditorGcRoot* EditorRootAssign(EditorGcRoot* a, EditorGcRoot* r)
     {
         Editor editor = Module1.EditorRootGet(r);
         IntPtr intPtr = new IntPtr(*(int*)a);
@@ -198,7 +198,7 @@ unsafe internal partial class Module1
     }
 
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe Editor EditorRootGet(avn* a)
+    internal static unsafe Editor EditorRootGet(EditorGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -206,7 +206,7 @@ unsafe internal partial class Module1
     }
 
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe Editor EditorRootDeref(avn* a)
+    internal static unsafe Editor EditorRootDeref(EditorGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -215,12 +215,12 @@ unsafe internal partial class Module1
 
     internal static unsafe PointMonitorEventHandler GetPointMonitorHandler(yb* a)
     {
-        return Module1.PointMonitorRootGet((ye*)((byte*)a + 8L));
+        return Module1.PointMonitorRootGet((PointMonitorGcRoot*)((byte*)a + 8L));
     }
 
     internal static unsafe void SetPointMonitorHandler(yb* a, PointMonitorEventHandler pRCW)
     {
-        Module1.PointMonitorRootAssign((ye*)((byte*)a + 8L), pRCW);
+        Module1.PointMonitorRootAssign((PointMonitorGcRoot*)((byte*)a + 8L), pRCW);
     }
 
     internal static unsafe void DestroyInputPointMonitor(ZcEdInputPointMonitor* a)
@@ -229,7 +229,7 @@ unsafe internal partial class Module1
 
     [global::System.Diagnostics.DebuggerStepThrough]
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe ye* PointMonitorRootInit(ye* a)
+    internal static unsafe PointMonitorGcRoot* PointMonitorRootInit(PointMonitorGcRoot* a)
     {
         global::System.IntPtr intPtr = (IntPtr)GCHandle.Alloc(null);
         *(int*)a = (int)intPtr.ToPointer();
@@ -238,7 +238,7 @@ unsafe internal partial class Module1
 
     [global::System.Diagnostics.DebuggerStepThrough]
     [global::System.Security.SecurityCritical]
-    internal static unsafe void PointMonitorRootFree(ye* a)
+    internal static unsafe void PointMonitorRootFree(PointMonitorGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -248,7 +248,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe ye* PointMonitorRootAssign(ye* a, PointMonitorEventHandler t)
+    internal static unsafe PointMonitorGcRoot* PointMonitorRootAssign(PointMonitorGcRoot* a, PointMonitorEventHandler t)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -257,7 +257,7 @@ unsafe internal partial class Module1
     }
 
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe PointMonitorEventHandler PointMonitorRootGet(ye* a)
+    internal static unsafe PointMonitorEventHandler PointMonitorRootGet(PointMonitorGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -268,7 +268,7 @@ unsafe internal partial class Module1
     /// Layout of the window array: buffer pointer at 0, capacity at 4, count at 8, grow length at
     /// 12. A zero capacity leaves the buffer unallocated.
     /// </summary>
-    internal static unsafe yf* WindowArrayInit(yf* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe WindowArray* WindowArrayInit(WindowArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((byte*)a + 4L) = initPhysicalLength;
@@ -281,32 +281,32 @@ unsafe internal partial class Module1
         return a;
     }
 
-    internal static unsafe void WindowArrayFree(yf* a)
+    internal static unsafe void WindowArrayFree(WindowArray* a)
     {
         Module1.WindowArrayRelease(a, (HWND__**)(*(int*)a), (uint)(*(int*)((byte*)a + 4L)));
     }
 
-    internal static unsafe HWND__** WindowArrayAt(yf* a, int b)
+    internal static unsafe HWND__** WindowArrayAt(WindowArray* a, int b)
     {
         // Element addresses assume 4-byte handles, so index 3 maps to buffer + 12; no bounds check
         // is made.
         return (HWND__**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int WindowArrayAdd(yf* a, HWND__** value)
+    internal static unsafe int WindowArrayAdd(WindowArray* a, HWND__** value)
     {
-        Module1.qzu(a, *(int*)((byte*)a + 8L), value);
+        Module1.WindowArrayInsertAt(a, *(int*)((byte*)a + 8L), value);
         // Returns the index of the new element, which is the count after the add minus one.
         return *(int*)((byte*)a + 8L) - 1;
     }
 
-    internal static unsafe int WindowArrayCount(yf* a)
+    internal static unsafe int WindowArrayCount(WindowArray* a)
     {
         return *(int*)((byte*)a + 8L);
     }
 
     [return: global::System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool WindowArrayAllocate(yf* a)
+    internal static unsafe bool WindowArrayAllocate(WindowArray* a)
     {
         uint num = (uint)(*(int*)((byte*)a + 4L));
         uint num2;
@@ -334,7 +334,7 @@ unsafe internal partial class Module1
     }
 
     [return: global::System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-    internal static unsafe bool WindowArrayRelease(yf* a, HWND__** pBuf, uint nCount)
+    internal static unsafe bool WindowArrayRelease(WindowArray* a, HWND__** pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -343,7 +343,7 @@ unsafe internal partial class Module1
         return true;
     }
 
-    internal static unsafe yf* WindowArrayResize(yf* a, int b)
+    internal static unsafe WindowArray* WindowArrayResize(WindowArray* a, int b)
     {
         int num = *(int*)((byte*)a + 4L);
         // Same size or a negative size leaves the array unchanged.
@@ -501,39 +501,39 @@ unsafe internal partial class Module1
         jza = jzd * 7d;
     }
 
-    internal static unsafe ZcDbObjectId* ObjectIdArrayAt(gj* a, int b)
+    internal static unsafe ZcDbObjectId* ObjectIdArrayAt(NativeObjectIdArray* a, int b)
     {
         return (ZcDbObjectId*)(b * 4 + *(nint*)a);
     }
 
-    internal static unsafe int ObjectIdArrayLength(gj* a)
+    internal static unsafe int ObjectIdArrayLength(NativeObjectIdArray* a)
     {
         return *(int*)((byte*)a + 8L);
     }
 
-    internal static unsafe ZcGeCurve3d** CurveArrayAt(un* a, int b)
+    internal static unsafe ZcGeCurve3d** CurveArrayAt(CurveArray* a, int b)
     {
         return (ZcGeCurve3d**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int CurveArrayLength(un* a)
+    internal static unsafe int CurveArrayLength(CurveArray* a)
     {
         return *(int*)((byte*)a + 8L);
     }
 
-    internal static unsafe gj* NestedIdArrayAt(ul* a, int b)
+    internal static unsafe NativeObjectIdArray* NestedIdArrayAt(NestedIdArray* a, int b)
     {
         // Nested entries are 16 bytes wide, unlike the 4-byte elements of the other arrays; index
         // 2 maps to buffer + 32.
-        return (gj*)(b * 16 + *(int*)a);
+        return (NativeObjectIdArray*)(b * 16 + *(int*)a);
     }
 
-    internal static unsafe int NestedIdArrayLength(ul* a)
+    internal static unsafe int NestedIdArrayLength(NestedIdArray* a)
     {
         return *(int*)((byte*)a + 8L);
     }
 
-    internal static unsafe int* IntArrayAt(uo* a, int b)
+    internal static unsafe int* IntArrayAt(NativeIntArray* a, int b)
     {
         return (int*)(b * 4 + *(int*)a);
     }
@@ -608,7 +608,7 @@ unsafe internal partial class Module1
     {
         try
         {
-            avq* root = (avq*)((byte*)a + 8L);
+            JigGcRoot* root = (JigGcRoot*)((byte*)a + 8L);
             Jig jig = JigRootGet(root);
             SamplerStatus status = JigRootGet(root).Sampler(jig.Prompts);
             // A keyword entered during sampling takes precedence over the sampler status, and the
@@ -637,18 +637,18 @@ unsafe internal partial class Module1
         }
     }
 
-    internal static unsafe awt* JigDimData(ZcMgJig* a, double dimScale)
+    internal static unsafe DimDataArray* JigDimData(ZcMgJig* a, double dimScale)
     {
         try
         {
-            DynamicDimensionDataCollection data = JigRootGet((avq*)((byte*)a + 8L)).GetDynamicDimensionData(dimScale);
+            DynamicDimensionDataCollection data = JigRootGet((JigGcRoot*)((byte*)a + 8L)).GetDynamicDimensionData(dimScale);
             if (data == null)
             {
                 return null;
             }
             void* unmanaged = data.UnmanagedObject.ToPointer();
             *(int*)((byte*)a + 12L) = (int)unmanaged;
-            return (awt*)unmanaged;
+            return (DimDataArray*)unmanaged;
         }
         catch (System.Exception)
         {
@@ -661,13 +661,13 @@ unsafe internal partial class Module1
         IntPtr worldDraw = new IntPtr((void*)pWd);
         // The native draw context is wrapped without taking ownership (false), since the caller
         // keeps it alive only for this call.
-        return DrawJigRootGet((avr*)((byte*)a + 8L)).WorldDraw((EvnoTec.ZaldeLix.GraphicsInterface.WorldDraw)RXObject.Create(worldDraw, false)) ? 1 : 0;
+        return DrawJigRootGet((DrawJigGcRoot*)((byte*)a + 8L)).WorldDraw((EvnoTec.ZaldeLix.GraphicsInterface.WorldDraw)RXObject.Create(worldDraw, false)) ? 1 : 0;
     }
 
     internal static unsafe void JigEntityViewportDraw(ZcMgJigEntity* a, ZcGiViewportDraw* pVd)
     {
         IntPtr viewportDraw = new IntPtr((void*)pVd);
-        DrawJigRootGet((avr*)((byte*)a + 8L)).ViewportDraw((EvnoTec.ZaldeLix.GraphicsInterface.ViewportDraw)RXObject.Create(viewportDraw, false));
+        DrawJigRootGet((DrawJigGcRoot*)((byte*)a + 8L)).ViewportDraw((EvnoTec.ZaldeLix.GraphicsInterface.ViewportDraw)RXObject.Create(viewportDraw, false));
     }
 
     internal static unsafe void DestroyJigEntity(ZcMgJigEntity* a)
@@ -679,10 +679,10 @@ unsafe internal partial class Module1
     {
         // The entity pointer at offset 16 has its own DrawJig handle 8 bytes in; it is bound to
         // this jig lazily on first request.
-        if (DrawJigRootGet((avr*)(*(nint*)((byte*)a + 16L) + 8)) == null)
+        if (DrawJigRootGet((DrawJigGcRoot*)(*(nint*)((byte*)a + 16L) + 8)) == null)
         {
-            Jig jig = JigRootGet((avq*)((byte*)a + 8L));
-            DrawJigRootAssign((avr*)(*(nint*)((byte*)a + 16L) + 8), (DrawJig)jig);
+            Jig jig = JigRootGet((JigGcRoot*)((byte*)a + 8L));
+            DrawJigRootAssign((DrawJigGcRoot*)(*(nint*)((byte*)a + 16L) + 8), (DrawJig)jig);
         }
         return (ZcDbEntity*)(*(nint*)((byte*)a + 16L));
     }
@@ -696,7 +696,7 @@ unsafe internal partial class Module1
     {
         try
         {
-            Entity entity = ((EntityJig)JigRootGet((avq*)((byte*)a + 8L))).Entity;
+            Entity entity = ((EntityJig)JigRootGet((JigGcRoot*)((byte*)a + 8L))).Entity;
             if (entity == null)
             {
                 return null;
@@ -713,33 +713,33 @@ unsafe internal partial class Module1
 
     internal static unsafe int EntityJigUpdate(ZcMgEntityJig* a)
     {
-        ((EntityJig)JigRootGet((avq*)((byte*)a + 8L))).Update();
+        ((EntityJig)JigRootGet((JigGcRoot*)((byte*)a + 8L))).Update();
         return 1;
     }
 
     internal static unsafe Jig GetJig(avo* a)
     {
-        return JigRootGet((avq*)((byte*)a + 8L));
+        return JigRootGet((JigGcRoot*)((byte*)a + 8L));
     }
 
     internal static unsafe void SetJig(avo* a, Jig pRCW)
     {
-        JigRootAssign((avq*)((byte*)a + 8L), pRCW);
+        JigRootAssign((JigGcRoot*)((byte*)a + 8L), pRCW);
     }
 
     internal static unsafe DrawJig GetDrawJig(avp* a)
     {
-        return DrawJigRootGet((avr*)((byte*)a + 8L));
+        return DrawJigRootGet((DrawJigGcRoot*)((byte*)a + 8L));
     }
 
     internal static unsafe void SetDrawJig(avp* a, DrawJig pRCW)
     {
-        DrawJigRootAssign((avr*)((byte*)a + 8L), pRCW);
+        DrawJigRootAssign((DrawJigGcRoot*)((byte*)a + 8L), pRCW);
     }
 
     [global::System.Security.SecuritySafeCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe avq* JigRootInit(avq* a)
+    internal static unsafe JigGcRoot* JigRootInit(JigGcRoot* a)
     {
         IntPtr intPtr = (IntPtr)GCHandle.Alloc(null);
         *(int*)a = (int)intPtr.ToPointer();
@@ -748,7 +748,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void JigRootFree(avq* a)
+    internal static unsafe void JigRootFree(JigGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -758,7 +758,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe avq* JigRootAssign(avq* a, Jig t)
+    internal static unsafe JigGcRoot* JigRootAssign(JigGcRoot* a, Jig t)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -767,7 +767,7 @@ unsafe internal partial class Module1
     }
 
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe Jig JigRootGet(avq* a)
+    internal static unsafe Jig JigRootGet(JigGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -776,7 +776,7 @@ unsafe internal partial class Module1
 
     [global::System.Diagnostics.DebuggerStepThrough]
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe avr* DrawJigRootInit(avr* a)
+    internal static unsafe DrawJigGcRoot* DrawJigRootInit(DrawJigGcRoot* a)
     {
         IntPtr intPtr = (IntPtr)GCHandle.Alloc(null);
         *(int*)a = (int)intPtr.ToPointer();
@@ -785,7 +785,7 @@ unsafe internal partial class Module1
 
     [global::System.Security.SecurityCritical]
     [global::System.Diagnostics.DebuggerStepThrough]
-    internal static unsafe void DrawJigRootFree(avr* a)
+    internal static unsafe void DrawJigRootFree(DrawJigGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -795,7 +795,7 @@ unsafe internal partial class Module1
 
     [global::System.Diagnostics.DebuggerStepThrough]
     [global::System.Security.SecurityCritical]
-    internal static unsafe avr* DrawJigRootAssign(avr* a, DrawJig t)
+    internal static unsafe DrawJigGcRoot* DrawJigRootAssign(DrawJigGcRoot* a, DrawJig t)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
@@ -804,19 +804,19 @@ unsafe internal partial class Module1
     }
 
     [global::System.Security.SecuritySafeCritical]
-    internal static unsafe DrawJig DrawJigRootGet(avr* a)
+    internal static unsafe DrawJig DrawJigRootGet(DrawJigGcRoot* a)
     {
         IntPtr intPtr = new IntPtr(*(int*)a);
         GCHandle gcHandle = (GCHandle)intPtr;
         return (DrawJig)gcHandle.Target;
     }
 
-    internal static unsafe ZcDbDimData** DimDataArrayAt(awt* a, int b)
+    internal static unsafe ZcDbDimData** DimDataArrayAt(DimDataArray* a, int b)
     {
         return (ZcDbDimData**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int DimDataArrayLength(awt* a)
+    internal static unsafe int DimDataArrayLength(DimDataArray* a)
     {
         return *(int*)((byte*)a + 8L);
     }

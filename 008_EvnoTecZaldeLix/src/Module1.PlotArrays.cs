@@ -5,7 +5,7 @@ internal partial class Module1
 	/// physical length at 4 and the logical length at 8. Self-assignment is skipped because the
 	/// buffer may be freed below before it is read.
 	/// </summary>
-	internal static unsafe uo* tde(uo* self, uo* source)
+	internal static unsafe NativeIntArray* tde(NativeIntArray* self, NativeIntArray* source)
 	{
 		if ((nint)self != (nint)source)
 		{
@@ -67,7 +67,7 @@ internal partial class Module1
 	/// 0. Returns false and zeroes both lengths if allocation fails.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdg(uo* self)
+	internal static unsafe bool tdg(NativeIntArray* self)
 	{
 		void* buffer;
 		uint physicalLength = (uint)(*(int*)((nint)self + 4));
@@ -99,7 +99,7 @@ internal partial class Module1
 	/// per-item cleanup. A null buffer is ignored.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdh(uo* self, int* pBuf, uint nCount)
+	internal static unsafe bool tdh(NativeIntArray* self, int* pBuf, uint nCount)
 	{
 		if (pBuf != null)
 		{
@@ -113,14 +113,14 @@ internal partial class Module1
 	/// are deep-copied with tde rather than by memcpy, so each gets its own buffer. Equal or
 	/// negative lengths leave the array untouched.
 	/// </summary>
-	internal static unsafe uq* tdi(uq* self, int newLength)
+	internal static unsafe NativeSubIntArray* tdi(NativeSubIntArray* self, int newLength)
 	{
 		uint count;
-		uo* destination, source, oldBuffer;
+		NativeIntArray* destination, source, oldBuffer;
 		int physicalLength = *(int*)((nint)self + 4);
 		if (newLength != physicalLength && newLength >= 0)
 		{
-			oldBuffer = (uo*)*(int*)self;
+			oldBuffer = (NativeIntArray*)*(int*)self;
 			uint oldPhysicalLength = (uint)physicalLength;
 			*(int*)((nint)self + 4) = newLength;
 			*(int*)self = 0;
@@ -136,15 +136,15 @@ internal partial class Module1
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
-				destination = (uo*)*(int*)self;
+				destination = (NativeIntArray*)*(int*)self;
 				if (count != 0u)
 				{
 					do
 					{
 						count = count - 1u;
 						tde(destination, source);
-						destination = (uo*)((nint)destination + 16);
-						source = (uo*)((nint)source + 16);
+						destination = (NativeIntArray*)((nint)destination + 16);
+						source = (NativeIntArray*)((nint)source + 16);
 					}
 					while (count != 0u);
 				}
@@ -180,7 +180,7 @@ internal partial class Module1
 	/// Copies 16-byte headers one at a time through tde, walking forward from the first element.
 	/// The destination is tracked as a fixed byte offset from the source.
 	/// </summary>
-	internal static unsafe void tdk(uo* pDest, uint nCopyLen, uo* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void tdk(NativeIntArray* pDest, uint nCopyLen, NativeIntArray* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount != 0u)
 		{
@@ -188,8 +188,8 @@ internal partial class Module1
 			do
 			{
 				nCount = nCount - 1u;
-				tde((uo*)(offset + (nint)pSource), pSource);
-				pSource = (uo*)((nint)pSource + 16);
+				tde((NativeIntArray*)(offset + (nint)pSource), pSource);
+				pSource = (NativeIntArray*)((nint)pSource + 16);
 			}
 			while (nCount != 0u);
 		}
@@ -199,7 +199,7 @@ internal partial class Module1
 	/// Resizes an array of 4-byte elements by allocating a new buffer, copying the kept items and
 	/// freeing the old buffer. Negative or unchanged lengths are ignored.
 	/// </summary>
-	internal static unsafe uo* tdl(uo* self, int newLength)
+	internal static unsafe NativeIntArray* tdl(NativeIntArray* self, int newLength)
 	{
 		uint count;
 		int* oldBuffer;
@@ -234,7 +234,7 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe void tdp(uo* self)
+	internal static unsafe void tdp(NativeIntArray* self)
 	{
 		tcw(self, 0, 8);
 	}
@@ -362,7 +362,7 @@ internal partial class Module1
 	/// Initialises an array header of 32-byte elements with an empty logical length. A buffer is
 	/// allocated only when the starting capacity is positive.
 	/// </summary>
-	internal static unsafe um* tgw(um* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe FullSubentPathArray* tgw(FullSubentPathArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(int*)self = 0;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -375,7 +375,7 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe void tgx(um* self)
+	internal static unsafe void tgx(FullSubentPathArray* self)
 	{
 		thb(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
 	}
@@ -383,12 +383,12 @@ internal partial class Module1
 	/// <summary>
 	/// Elements are 32 bytes wide. No bounds check is made against either length.
 	/// </summary>
-	internal static unsafe ZcDbFullSubentPath* tgy(um* self, int index)
+	internal static unsafe ZcDbFullSubentPath* tgy(FullSubentPathArray* self, int index)
 	{
 		return (ZcDbFullSubentPath*)(index * 32 + *(int*)self);
 	}
 
-	internal static unsafe int tgz(um* self)
+	internal static unsafe int tgz(FullSubentPathArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}

@@ -782,7 +782,7 @@ internal partial class Module1
         nds = ndv * 7.0;
     }
 
-    internal static unsafe gj* vla(gj* a, gj* b)
+    internal static unsafe NativeObjectIdArray* vla(NativeObjectIdArray* a, NativeObjectIdArray* b)
     {
         // Self-assignment guard, the same as uye, so the source buffer is not freed before it is
         // read.

@@ -1053,9 +1053,9 @@ internal unsafe partial class Module1
         return (ZcRxClass*)(*(int*)((byte*)subentId + 8));
     }
 
-    internal static gj* FullPathObjectIds(ZcDbFullSubentPath* path)
+    internal static NativeObjectIdArray* FullPathObjectIds(ZcDbFullSubentPath* path)
     {
-        return (gj*)path;
+        return (NativeObjectIdArray*)path;
     }
 
     /// <summary>
@@ -1133,7 +1133,7 @@ internal unsafe partial class Module1
     /// the source.
     /// </summary>
     [SpecialName]
-    internal static gj* ObjectIdArrayCopy(gj* array, gj* source)
+    internal static NativeObjectIdArray* ObjectIdArrayCopy(NativeObjectIdArray* array, NativeObjectIdArray* source)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = *(int*)((byte*)source + 4);
@@ -1248,7 +1248,7 @@ internal unsafe partial class Module1
     /// The storage pointer is cleared before tdg runs, so a zero physical length leaves the array
     /// empty with no buffer.
     /// </summary>
-    internal static uo* IntArrayInit(uo* array, int initPhysicalLength, int initGrowLength)
+    internal static NativeIntArray* IntArrayInit(NativeIntArray* array, int initPhysicalLength, int initGrowLength)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = initPhysicalLength;
@@ -1261,7 +1261,7 @@ internal unsafe partial class Module1
         return array;
     }
 
-    internal static void IntArrayRelease(uo* array)
+    internal static void IntArrayRelease(NativeIntArray* array)
     {
         tdh(array, (int*)*(int*)array, (uint)(*(int*)((byte*)array + 4)));
     }
@@ -1270,13 +1270,13 @@ internal unsafe partial class Module1
     /// Appends at the current logical length and returns the new element's index. For example, a
     /// length of 3 becomes 4 and the method returns 3.
     /// </summary>
-    internal static int IntArrayAppend(uo* array, int* value)
+    internal static int IntArrayAppend(NativeIntArray* array, int* value)
     {
         tdf(array, *(int*)((byte*)array + 8), value);
         return *(int*)((byte*)array + 8) - 1;
     }
 
-    internal static int IntArrayLength(uo* array)
+    internal static int IntArrayLength(NativeIntArray* array)
     {
         return *(int*)((byte*)array + 8);
     }
@@ -1285,13 +1285,13 @@ internal unsafe partial class Module1
     /// Same rule as IntArrayAppend: the returned index is the logical length after the append,
     /// minus one.
     /// </summary>
-    internal static int IntArrayListAppend(uq* list, uo* value)
+    internal static int IntArrayListAppend(NativeSubIntArray* list, NativeIntArray* value)
     {
         tdc(list, *(int*)((byte*)list + 8), value);
         return *(int*)((byte*)list + 8) - 1;
     }
 
-    internal static int IntArrayListLength(uq* list)
+    internal static int IntArrayListLength(NativeSubIntArray* list)
     {
         return *(int*)((byte*)list + 8);
     }
@@ -1301,7 +1301,7 @@ internal unsafe partial class Module1
     /// allocator.
     /// </summary>
     [SpecialName]
-    internal static uo* IntArrayCopy(uo* array, uo* source)
+    internal static NativeIntArray* IntArrayCopy(NativeIntArray* array, NativeIntArray* source)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = *(int*)((byte*)source + 4);

@@ -41,7 +41,7 @@ internal partial class Module1
         *(int*)((byte*)a + 8) = length + 1;
     }
 
-    internal static unsafe yf* qzu(yf* a, int index, HWND__** value)
+    internal static unsafe WindowArray* WindowArrayInsertAt(WindowArray* a, int index, HWND__** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
@@ -52,7 +52,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe uo* tdf(uo* a, int index, int* value)
+    internal static unsafe NativeIntArray* tdf(NativeIntArray* a, int index, int* value)
     {
         int item = *value;
         if (ZcArrayIsFull(a))
@@ -96,9 +96,9 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe bool psl(gj* a) => ZcArrayAllocate(a, 4);
+    internal static unsafe bool psl(NativeObjectIdArray* a) => ZcArrayAllocate(a, 4);
 
-    internal static unsafe bool psm(gj* a, ZcDbObjectId* pBuf, uint nCount)
+    internal static unsafe bool psm(NativeObjectIdArray* a, ZcDbObjectId* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -107,39 +107,39 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe uo* tcw(uo* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
+    internal static unsafe NativeIntArray* tcw(NativeIntArray* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
 
     // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with tde.
-    internal static unsafe bool tdm(uq* a)
+    internal static unsafe bool tdm(NativeSubIntArray* a)
     {
         if (!ZcArrayAllocate(a, 16))
         {
             return false;
         }
-        uo* item = (uo*)*(int*)a;
-        for (int i = *(int*)((byte*)a + 4); i > 0; i--, item = (uo*)((byte*)item + 16))
+        NativeIntArray* item = (NativeIntArray*)*(int*)a;
+        for (int i = *(int*)((byte*)a + 4); i > 0; i--, item = (NativeIntArray*)((byte*)item + 16))
         {
             tdp(item);
         }
         return true;
     }
 
-    internal static unsafe bool tdn(uq* a, uo* pBuf, uint nCount)
+    internal static unsafe bool tdn(NativeSubIntArray* a, NativeIntArray* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
             for (uint i = 0; i < nCount; i++)
             {
-                IntArrayRelease((uo*)((byte*)pBuf + i * 16));
+                IntArrayRelease((NativeIntArray*)((byte*)pBuf + i * 16));
             }
             ycx((void*)pBuf);
         }
         return true;
     }
 
-    internal static unsafe uq* tdc(uq* a, int index, uo* value)
+    internal static unsafe NativeSubIntArray* tdc(NativeSubIntArray* a, int index, NativeIntArray* value)
     {
-        uo item;
+        NativeIntArray item;
         tdp(&item);
         tde(&item, value);
         if (ZcArrayIsFull(a))
@@ -149,16 +149,16 @@ internal partial class Module1
         byte* buffer = (byte*)*(int*)a;
         for (int i = *(int*)((byte*)a + 8); i > index; i--)
         {
-            tde((uo*)(buffer + i * 16), (uo*)(buffer + (i - 1) * 16));
+            tde((NativeIntArray*)(buffer + i * 16), (NativeIntArray*)(buffer + (i - 1) * 16));
         }
-        tde((uo*)(buffer + index * 16), &item);
+        tde((NativeIntArray*)(buffer + index * 16), &item);
         *(int*)((byte*)a + 8) += 1;
         IntArrayRelease(&item);
         return a;
     }
 
     // Arrays of 32-byte full sub-entity paths: an object id array header, then type, index and class.
-    internal static unsafe bool tha(um* a)
+    internal static unsafe bool tha(FullSubentPathArray* a)
     {
         if (!ZcArrayAllocate(a, 32))
         {
@@ -176,13 +176,13 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe bool thb(um* a, ZcDbFullSubentPath* pBuf, uint nCount)
+    internal static unsafe bool thb(FullSubentPathArray* a, ZcDbFullSubentPath* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
             for (uint i = 0; i < nCount; i++)
             {
-                gj* ids = (gj*)((byte*)pBuf + i * 32);
+                NativeObjectIdArray* ids = (NativeObjectIdArray*)((byte*)pBuf + i * 32);
                 psm(ids, (ZcDbObjectId*)*(int*)ids, (uint)(*(int*)((byte*)ids + 4)));
             }
             ycx((void*)pBuf);
@@ -711,7 +711,7 @@ internal partial class Module1
     // Jig entity destruction: the DrawJig handle at +8 goes first, then the entity base.
     internal static unsafe void rkl(avp* a)
     {
-        DrawJigRootFree((avr*)((byte*)a + 8));
+        DrawJigRootFree((DrawJigGcRoot*)((byte*)a + 8));
         DestroyEntity((ZcDbEntity*)a);
     }
 }

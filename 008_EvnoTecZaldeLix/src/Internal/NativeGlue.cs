@@ -29,44 +29,44 @@ internal unsafe partial struct MgDwfMetadataManagerReactor { private fixed byte 
 internal unsafe struct ContextMenuExtImpl { internal void* vtbl; internal System.IntPtr m_ext; internal HMENU__* m_menu; }
 internal unsafe struct CApplicationReactorImpl { private fixed byte data[32]; }
 internal unsafe struct coq { private fixed byte data[32]; }
-internal unsafe struct uo { private fixed byte data[32]; }
+internal unsafe struct NativeIntArray { private fixed byte data[32]; }
 internal unsafe struct gbj { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
 internal unsafe struct feq { private fixed byte data[32]; }
 // The sheet-list array: lengths at 4, 8 and 12 as the 32-bit layout keeps them; the buffer pointer at 16.
 internal unsafe struct DsdEntryArray { private fixed byte data[32]; }
-internal unsafe struct gj { private fixed byte data[32]; }
+internal unsafe struct NativeObjectIdArray { private fixed byte data[32]; }
 internal unsafe struct fep { private fixed byte data[32]; }
 internal unsafe struct gbk { private fixed byte data[32]; }
 internal unsafe struct gad { private fixed byte data[32]; }
 internal unsafe struct gbh { private fixed byte data[32]; }
-internal unsafe struct avn { private fixed byte data[32]; }
+internal unsafe struct EditorGcRoot { private fixed byte data[32]; }
 internal unsafe struct gbe { private fixed byte data[32]; }
 internal unsafe struct drh { private fixed byte data[32]; }
-internal unsafe struct yf { private fixed byte data[32]; }
+internal unsafe struct WindowArray { private fixed byte data[32]; }
 internal unsafe struct gbd { private fixed byte data[32]; }
 internal unsafe struct fcr { private fixed byte data[32]; }
 internal unsafe struct GsManagerGcRoot { private fixed byte data[32]; }
 internal unsafe struct dhx { private fixed byte data[32]; }
-internal unsafe struct ye { private fixed byte data[32]; }
-internal unsafe struct uq { private fixed byte data[32]; }
+internal unsafe struct PointMonitorGcRoot { private fixed byte data[32]; }
+internal unsafe struct NativeSubIntArray { private fixed byte data[32]; }
 internal unsafe struct PublisherGcRoot { private fixed byte data[32]; }
-internal unsafe struct avr { private fixed byte data[32]; }
-internal unsafe struct avq { private fixed byte data[32]; }
-internal unsafe struct um { private fixed byte data[32]; }
+internal unsafe struct DrawJigGcRoot { private fixed byte data[32]; }
+internal unsafe struct JigGcRoot { private fixed byte data[32]; }
+internal unsafe struct FullSubentPathArray { private fixed byte data[32]; }
 internal unsafe struct gbl { private fixed byte data[32]; }
 internal unsafe struct gbm { private fixed byte data[32]; }
 internal unsafe struct gbi { private fixed byte data[32]; }
 internal unsafe struct ke { private fixed byte data[32]; }
 internal unsafe struct gae { private fixed byte data[32]; }
-internal unsafe struct awt { private fixed byte data[32]; }
+internal unsafe struct DimDataArray { private fixed byte data[32]; }
 internal unsafe struct yb { private fixed byte data[32]; }
-internal unsafe struct un { private fixed byte data[32]; }
-internal unsafe struct ul { private fixed byte data[32]; }
+internal unsafe struct CurveArray { private fixed byte data[32]; }
+internal unsafe struct NestedIdArray { private fixed byte data[32]; }
 internal unsafe struct gbo { private fixed byte data[32]; }
 internal unsafe struct avp { private fixed byte data[32]; }
 internal unsafe struct avo { private fixed byte data[32]; }
 internal unsafe struct ur { private fixed byte data[32]; }
-internal unsafe struct uj { private fixed byte data[32]; }
+internal unsafe struct NativePoint3dArray { private fixed byte data[32]; }
 
 /// <summary>A selection-set name: two machine words, as the host hands it out.</summary>
 public struct ZdsName { public long name1; public long name2; }
