@@ -1,4 +1,4 @@
-// Issue 6: plot notifications, sheet lists, publishing, the graphics system and the plot/DWF value
+// Plot notifications, sheet lists, publishing, the graphics system and the plot/DWF value
 // types, each run from the program's start with this assembly's commands as the plug-in.
 using System;
 using System.Collections.Generic;
