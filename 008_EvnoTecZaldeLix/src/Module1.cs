@@ -77,7 +77,7 @@ internal partial class Module1
         {
             if (!constructed)
             {
-                delete((void*)_Pdest, (void*)_Pdest);
+                delete(_Pdest, _Pdest);
             }
         }
     }
@@ -96,9 +96,9 @@ internal partial class Module1
         XmlAttributeDestruct(attribute);
         if ((flags & 1u) != 0u)
         {
-            delete((void*)attribute);
+            delete(attribute);
         }
-        return (void*)attribute;
+        return attribute;
     }
 
     internal static unsafe ZcDMMXMLAttribute* XmlAttributeAddressOf(ZcDMMXMLAttribute* _Arg)
@@ -125,7 +125,7 @@ internal partial class Module1
         {
             if (!constructed)
             {
-                delete((void*)_Ptr, (void*)_Ptr);
+                delete(_Ptr, _Ptr);
             }
         }
     }
@@ -896,7 +896,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe void DeallocateDocumentNode(std.DocumentNodeAllocator* allocator, std.DocumentTreeNodes._Node* _Ptr, uint count)
     {
-        delete((void*)_Ptr);
+        delete(_Ptr);
     }
 
     internal static unsafe ATL.ZcadDocumentsPtr* ZcadDocumentsPtrInit(ATL.ZcadDocumentsPtr* pointer)

@@ -355,7 +355,7 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
                // reactor owns it.
                if (!constructed)
                {
-                  Module1.@delete((void*)memory);
+                  Module1.@delete(memory);
                }
             }
             mApplicationReactor = reactor;

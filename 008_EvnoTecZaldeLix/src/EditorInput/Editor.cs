@@ -76,7 +76,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
                     // so the subscriber sees the original exception.
                     if (imp1 != null)
                     {
-                        ManagedHeapTools.delete((void*)imp1);
+                        ManagedHeapTools.delete(imp1);
                     }
                     throw;
                 }
@@ -749,7 +749,7 @@ namespace EvnoTec.ZaldeLix.EditorInput
                     {
                         if (imp1 != null)
                         {
-                            ManagedHeapTools.delete((void*)imp1);
+                            ManagedHeapTools.delete(imp1);
                         }
                         throw;
                     }

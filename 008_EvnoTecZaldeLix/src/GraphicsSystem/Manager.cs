@@ -252,8 +252,7 @@ namespace EvnoTec.ZaldeLix.GraphicsSystem {
         //     Size of the display window.
         public Size DisplaySize {
             get {
-                Size size = new Size(0, 0);
-                return size;
+                return new Size(0, 0);
             }
         }
     }

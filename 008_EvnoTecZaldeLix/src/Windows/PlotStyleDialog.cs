@@ -31,8 +31,7 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                 i = DialogResult.OK;
             }
-            DialogResult result = i;
-            return result;
+            return i;
         }
 		
         [return: MarshalAs(UnmanagedType.U1)]

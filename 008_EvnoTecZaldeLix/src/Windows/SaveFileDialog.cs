@@ -65,8 +65,7 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                 i = DialogResult.OK;
             }
-            DialogResult result = i;
-            return result;
+            return i;
         }
 
 

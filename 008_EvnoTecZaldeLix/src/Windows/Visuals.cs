@@ -16,8 +16,7 @@ namespace EvnoTec.ZaldeLix.Windows
 
         private static unsafe System.Drawing.Image GetZcUiBitmap(char* str)
         {
-            System.Drawing.Image result = null;
-            return result;
+            return null;
         }
 
 
@@ -28,15 +27,13 @@ namespace EvnoTec.ZaldeLix.Windows
             {
                  unsafe
                 {
-                    System.Drawing.Icon result = null;
                     IntPtr a;
                     // Handle comes from the host; Icon.FromHandle does not take ownership, so
                     // disposing the Icon does not destroy it.
                     HICON__* hicon__ = Module1.ZcUiGetApplicationIcon(0, false);
                     a = new System.IntPtr((void*)hicon__);
 
-                    result = Icon.FromHandle(a);
-                    return result;
+                    return Icon.FromHandle(a);
                 }
             }
         }
@@ -48,8 +45,7 @@ namespace EvnoTec.ZaldeLix.Windows
         {
             get
             {
-                System.Drawing.Image result = null;
-                return result;
+                return null;
             }
         }
 
@@ -60,8 +56,7 @@ namespace EvnoTec.ZaldeLix.Windows
         {
             get
             {
-                System.Drawing.Image result = null;
-                return result;
+                return null;
             }
         }
     }

@@ -39,8 +39,8 @@ namespace EvnoTec.ZaldeLix.Windows
                 {
                     // Each axis is the device value divided by 96. For example, a reading of 144
                     // gives 1.5 and a reading of 96 gives 1.0.
-                    result.X = (double)Module1.GetDeviceCaps(ptr2, 88) / 96.0;
-                    result.Y = (double)Module1.GetDeviceCaps(ptr2, 90) / 96.0;
+                    result.X = Module1.GetDeviceCaps(ptr2, 88) / 96.0;
+                    result.Y = Module1.GetDeviceCaps(ptr2, 90) / 96.0;
                     // The device context taken from GetWindowDC is released once both axes have
                     // been read. The release only runs when a context was obtained.
                     Module1.ReleaseDC(ptr, ptr2);
@@ -58,7 +58,7 @@ namespace EvnoTec.ZaldeLix.Windows
             // scale falls back to (1, 1).
             if (this.GetWnd() != null)
             {
-                IntPtr hWnd = new IntPtr((void*)(this.GetWnd()->m_hWnd));
+                IntPtr hWnd = new IntPtr(this.GetWnd()->m_hWnd);
                 return Window.GetDeviceIndependentScale(hWnd);
             }
             return new System.Windows.Vector(1.0, 1.0);
@@ -95,8 +95,8 @@ namespace EvnoTec.ZaldeLix.Windows
                 System.Windows.Vector deviceIndependentScale = this.GetDeviceIndependentScale();
                 // Physical pixels are divided by the scale. At a scale of 1.5, an X of 300 pixels
                 // becomes 200.
-                result.X = (double)this.Location.X / deviceIndependentScale.X;
-                result.Y = (double)this.Location.Y / deviceIndependentScale.Y;
+                result.X = this.Location.X / deviceIndependentScale.X;
+                result.Y = this.Location.Y / deviceIndependentScale.Y;
                 return result;
             }
             set
@@ -120,8 +120,8 @@ namespace EvnoTec.ZaldeLix.Windows
                 System.Windows.Vector deviceIndependentScale = this.GetDeviceIndependentScale();
                 // Follows the same rule as location. A width of 450 pixels at a scale of 1.5 reads
                 // back as 300.
-                result.Width = (double)this.Size.Width / deviceIndependentScale.X;
-                result.Height = (double)this.Size.Height / deviceIndependentScale.Y;
+                result.Width = this.Size.Width / deviceIndependentScale.X;
+                result.Height = this.Size.Height / deviceIndependentScale.Y;
                 return result;
             }
             set
@@ -156,7 +156,7 @@ namespace EvnoTec.ZaldeLix.Windows
                         return null;
                     }
                 }
-                return System.Drawing.Icon.FromHandle(new IntPtr((void*)ptr));
+                return System.Drawing.Icon.FromHandle(new IntPtr(ptr));
             }
             set
             {

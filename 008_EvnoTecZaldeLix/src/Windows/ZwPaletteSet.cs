@@ -36,11 +36,11 @@ namespace EvnoTec.ZaldeLix.Windows
 		internal unsafe Palette(PaletteSet set, CZdUiPalette* pPal)
 		{
 			m_PSset = set;
-			CZdUiPaletteSet* pSet = (CZdUiPaletteSet*)(void*)set.GetImpObj();
+			CZdUiPaletteSet* pSet = (CZdUiPaletteSet*)set.GetImpObj();
 			int pcount = Module1.CZdUiPaletteSet_ItemCount(pSet);
 			for (int i = 0; i < pcount; i++)
 			{
-				if ((void*)Module1.CZdUiPaletteSet_GetPalette(pSet, i) == (void*)pPal)
+				if (Module1.CZdUiPaletteSet_GetPalette(pSet, i) == pPal)
 				{
 					m_Iindex = i;
 					return;
@@ -51,11 +51,11 @@ namespace EvnoTec.ZaldeLix.Windows
 
 		internal unsafe MgPaletteImp* GetImpObj()
 		{
-			CZdUiPaletteSet* pSet = (CZdUiPaletteSet*)(void*)m_PSset.GetImpObj();
+			CZdUiPaletteSet* pSet = (CZdUiPaletteSet*)m_PSset.GetImpObj();
 			// If the set's contents shift after construction, the stored index can resolve to a
 			// different palette. AfxDynamicDownCast yields null when the object is not of the
 			// requested class.
-			return (MgPaletteImp*)(void*)Module1.AfxDynamicDownCast(Module1.PaletteRuntimeClass(), (CObject*)(void*)Module1.CZdUiPaletteSet_GetPalette(pSet, m_Iindex));
+			return (MgPaletteImp*)Module1.AfxDynamicDownCast(Module1.PaletteRuntimeClass(), (CObject*)Module1.CZdUiPaletteSet_GetPalette(pSet, m_Iindex));
 		}
 	}
 	internal class PaletteHwndSource : HwndSource
@@ -82,8 +82,7 @@ namespace EvnoTec.ZaldeLix.Windows
 			if (msg == 135)
 			{
 				handled = true;
-				IntPtr ip = new IntPtr(4);
-				return ip;
+				return new IntPtr(4);
 			}
 			return IntPtr.Zero;
 		}
