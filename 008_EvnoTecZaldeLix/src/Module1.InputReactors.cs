@@ -134,13 +134,13 @@ unsafe internal partial class Module1
     {
         // The result's handle slot sits 4 bytes past its start; Init and Destroy act only on that
         // slot.
-        yci((ATL.cw*)((byte*)a + 4L));
+        AtlStringInit((ATL.cw*)((byte*)a + 4L));
         return a;
     }
 
     internal static unsafe void DestroyPointMonitorResult(ZcEdInputPointMonitorResult_Zrx* a)
     {
-        ycj((ATL.cw*)((byte*)a + 4L));
+        AtlStringFree((ATL.cw*)((byte*)a + 4L));
     }
 
     [global::System.Security.SecuritySafeCritical]
@@ -320,7 +320,7 @@ unsafe internal partial class Module1
         {
             num2 = uint.MaxValue;
         }
-        void* ptr = ydc(num2);
+        void* ptr = NewArray(num2);
         *(int*)a = (int)ptr;
         // On failed allocation capacity and count are both reset to 0, so the array is left empty
         // rather than pointing past a null buffer.
@@ -338,7 +338,7 @@ unsafe internal partial class Module1
     {
         if (pBuf != null)
         {
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -547,7 +547,7 @@ unsafe internal partial class Module1
     {
         if (p != null)
         {
-            yed(p);
+            DeleteSingle(p);
         }
     }
 
@@ -581,7 +581,7 @@ unsafe internal partial class Module1
 
     internal static unsafe void DestroyEntity(ZcDbEntity* a)
     {
-        ydt((ZcDbObject*)a);
+        DestructBase((ZcDbObject*)a);
     }
 
     internal static void InitTripledValue6()

@@ -83,7 +83,7 @@ internal partial class Module1
 		{
 			byteCount = uint.MaxValue;
 		}
-		buffer = ydc(byteCount);
+		buffer = NewArray(byteCount);
 		*(int*)self = (int)buffer;
 		if (buffer == null)
 		{
@@ -103,7 +103,7 @@ internal partial class Module1
 	{
 		if (pBuf != null)
 		{
-			ycx((void*)pBuf);
+			DeleteArray((void*)pBuf);
 		}
 		return true;
 	}
@@ -633,7 +633,7 @@ internal partial class Module1
 	{
 		if (p != null)
 		{
-			yed(p);
+			DeleteSingle(p);
 		}
 	}
 
@@ -795,7 +795,7 @@ internal partial class Module1
 		{
 			byteCount = uint.MaxValue;
 		}
-		buffer = ydc(byteCount);
+		buffer = NewArray(byteCount);
 		*(int*)self = (int)buffer;
 		if (buffer == null)
 		{
@@ -811,7 +811,7 @@ internal partial class Module1
 	{
 		if (pBuf != null)
 		{
-			ycx((void*)pBuf);
+			DeleteArray((void*)pBuf);
 		}
 		return true;
 	}

@@ -25,7 +25,7 @@ internal partial class Module1
 
     internal static void InitializeMmv() => mmv = mmy * 7.0;
 
-    internal static unsafe void DestroyUnmanagedPlotReactor(UnmanagedPlotReactor* reactor) => yip((ZcPlPlotReactor*)reactor);
+    internal static unsafe void DestroyUnmanagedPlotReactor(UnmanagedPlotReactor* reactor) => DestructPlotReactorBase((ZcPlPlotReactor*)reactor);
 
     /// <summary>
     /// The native enum value is cast straight to the managed one, so both enums must keep the same
@@ -120,12 +120,12 @@ internal partial class Module1
         uint name = (uint)(*(int*)pair);
         if (name != 0u)
         {
-            ycx(name);
+            DeleteArray(name);
         }
         uint value = (uint)(*(int*)((byte*)pair + 4));
         if (value != 0u)
         {
-            ycx(value);
+            DeleteArray(value);
         }
     }
 
@@ -148,7 +148,7 @@ internal partial class Module1
             // "abc" gives 4 chars and 8 bytes. A count above 2147483647 would overflow when
             // doubled, so uint.MaxValue is requested instead.
             uint length = (uint)(end - name) + 1u;
-            void* buffer = ydc(length <= 2147483647u ? length << 1 : uint.MaxValue);
+            void* buffer = NewArray(length <= 2147483647u ? length << 1 : uint.MaxValue);
             *(int*)pair = (int)buffer;
             char* source = name;
             char* target = (char*)buffer;
@@ -177,7 +177,7 @@ internal partial class Module1
                 end++;
             }
             uint length = (uint)(end - value) + 1u;
-            void* buffer = ydc(length <= 2147483647u ? length << 1 : uint.MaxValue);
+            void* buffer = NewArray(length <= 2147483647u ? length << 1 : uint.MaxValue);
             *(int*)((byte*)pair + 4) = (int)buffer;
             char* source = value;
             char* target = (char*)buffer;
@@ -308,7 +308,7 @@ internal partial class Module1
     {
         if (0 != *(int*)vector)
         {
-            ycf((std._Container_base0*)vector);
+            OrphanAll((std._Container_base0*)vector);
             ZcNameValuePair* last = (ZcNameValuePair*)(*(int*)((byte*)vector + 4));
             ZcNameValuePair* current = (ZcNameValuePair*)(*(int*)vector);
             if (current != last)
@@ -557,12 +557,12 @@ internal partial class Module1
         uint name = (uint)(*(int*)_Pdest);
         if (name != 0u)
         {
-            ycx(name);
+            DeleteArray(name);
         }
         uint value = (uint)(*(int*)((byte*)_Pdest + 4));
         if (value != 0u)
         {
-            ycx(value);
+            DeleteArray(value);
         }
     }
 
@@ -571,12 +571,12 @@ internal partial class Module1
         uint name = (uint)(*(int*)_Ptr);
         if (name != 0u)
         {
-            ycx(name);
+            DeleteArray(name);
         }
         uint value = (uint)(*(int*)((byte*)_Ptr + 4));
         if (value != 0u)
         {
-            ycx(value);
+            DeleteArray(value);
         }
     }
 
@@ -618,12 +618,12 @@ internal partial class Module1
         uint name = (uint)(*(int*)_Ptr);
         if (name != 0u)
         {
-            ycx(name);
+            DeleteArray(name);
         }
         uint value = (uint)(*(int*)((byte*)_Ptr + 4));
         if (value != 0u)
         {
-            ycx(value);
+            DeleteArray(value);
         }
     }
 
@@ -636,12 +636,12 @@ internal partial class Module1
         uint name = (uint)(*(int*)pair);
         if (name != 0u)
         {
-            ycx(name);
+            DeleteArray(name);
         }
         uint value = (uint)(*(int*)((byte*)pair + 4));
         if (value != 0u)
         {
-            ycx(value);
+            DeleteArray(value);
         }
         if ((flags & 1u) != 0)
         {
@@ -743,17 +743,17 @@ internal partial class Module1
         uint first = (uint)(*(int*)info);
         if (first != 0u)
         {
-            ycx(first);
+            DeleteArray(first);
         }
         uint second = (uint)(*(int*)((byte*)info + 4));
         if (second != 0u)
         {
-            ycx(second);
+            DeleteArray(second);
         }
         uint third = (uint)(*(int*)((byte*)info + 8));
         if (third != 0u)
         {
-            ycx(third);
+            DeleteArray(third);
         }
     }
 
@@ -904,9 +904,9 @@ internal partial class Module1
 
     internal static unsafe void RegisterUxeAtExit() => _atexit_m(&uxe);
 
-    internal static unsafe char* GetStringPointer(ZcString* text) => ycz(text);
+    internal static unsafe char* GetStringPointer(ZcString* text) => ZcStringBuffer(text);
 
-    internal static unsafe ZcString* AssignString(ZcString* text, ZcString* acs) => yda(text, acs);
+    internal static unsafe ZcString* AssignString(ZcString* text, ZcString* acs) => ZcStringAssign(text, acs);
 
     internal static void InitializeMtd() => mtd = mtk * 3.0;
 
@@ -947,11 +947,11 @@ internal partial class Module1
     internal static unsafe bool IsNavigationNodeBlock(ZcMg3dDwfNavigationTreeNode* node) => *((byte*)node + 13) != 0;
 
     /// <summary>
-    /// The name is assigned through yda, as in AssignString.
+    /// The name is assigned through ZcStringAssign, as in AssignString.
     /// </summary>
     internal static unsafe void SetNavigationNodeName(ZcMg3dDwfNavigationTreeNode* node, ZcString* name)
     {
-        yda((ZcString*)((byte*)node + 4), name);
+        ZcStringAssign((ZcString*)((byte*)node + 4), name);
     }
 
     internal static unsafe void SetNavigationNodeGroup(ZcMg3dDwfNavigationTreeNode* node, [MarshalAs(UnmanagedType.U1)] bool bIsGroup)

@@ -278,7 +278,7 @@ internal partial class Module1
         {
             h = uint.MaxValue;
         }
-        b = ydc((uint)h);
+        b = NewArray((uint)h);
         *(int*)a = (int)b;
         // On allocation failure the array is reset to empty, so later code never sees a capacity
         // without a buffer.
@@ -296,7 +296,7 @@ internal partial class Module1
     {
         if (pBuf != null)
         {
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -323,7 +323,7 @@ internal partial class Module1
         {
             h = uint.MaxValue;
         }
-        b = ydc((uint)h);
+        b = NewArray((uint)h);
         *(int*)a = (int)b;
         if (b == null)
         {
@@ -339,7 +339,7 @@ internal partial class Module1
     {
         if (pBuf != null)
         {
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -678,7 +678,7 @@ internal partial class Module1
                 {
                     n = uint.MaxValue;
                 }
-                h = ydc((uint)n);
+                h = NewArray((uint)n);
                 *(int*)((nint)a + 4) = (int)h;
                 // Copies (b*2)+2 bytes, which includes the terminating zero character.
                 memmove(h, pwsz, (b << 1) + 2);
@@ -721,7 +721,7 @@ internal partial class Module1
             {
                 l = uint.MaxValue;
             }
-            void* h = ydc((uint)l);
+            void* h = NewArray((uint)l);
             *(int*)((nint)a + 4) = (int)h;
             wcscpy_s((char*)h, e, name);
         }
@@ -739,7 +739,7 @@ internal partial class Module1
         uint b = (uint)(*(int*)((nint)a + 4));
         if (0u != b)
         {
-            ycx((void*)b);
+            DeleteArray((void*)b);
         }
     }
 

@@ -286,7 +286,7 @@ internal unsafe partial class Module1
 
     internal static char* ZcStringChars(ZcString* text)
     {
-        return ycz(text);
+        return ZcStringBuffer(text);
     }
 
     internal static void InitializeKvx()

@@ -17,7 +17,7 @@ internal partial class Module1
     private static unsafe bool ZcArrayAllocate(void* a, uint elementSize)
     {
         uint length = (uint)(*(int*)((byte*)a + 4));
-        void* buffer = ydc(length <= uint.MaxValue / elementSize ? length * elementSize : uint.MaxValue);
+        void* buffer = NewArray(length <= uint.MaxValue / elementSize ? length * elementSize : uint.MaxValue);
         *(int*)a = (int)buffer;
         if (buffer == null)
         {
@@ -102,7 +102,7 @@ internal partial class Module1
     {
         if (pBuf != null)
         {
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -132,7 +132,7 @@ internal partial class Module1
             {
                 IntArrayRelease((NativeIntArray*)((byte*)pBuf + i * 16));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -185,7 +185,7 @@ internal partial class Module1
                 NativeObjectIdArray* ids = (NativeObjectIdArray*)((byte*)pBuf + i * 32);
                 psm(ids, (ZcDbObjectId*)*(int*)ids, (uint)(*(int*)((byte*)ids + 4)));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -213,7 +213,7 @@ internal partial class Module1
             {
                 DestroyResourceInfo((ZcDMMResourceInfo*)((byte*)pBuf + i * 12));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -285,7 +285,7 @@ internal partial class Module1
         }
         if (oldBuffer != null)
         {
-            ycx(oldBuffer);
+            DeleteArray(oldBuffer);
         }
     }
 
@@ -302,8 +302,8 @@ internal partial class Module1
         return a;
     }
 
-    // String slots of the DMM and name-value records: each owns a copy made with ydc and freed with
-    // ycx. The copy is made before the old string goes, so a slot may be set from itself.
+    // String slots of the DMM and name-value records: each owns a copy made with NewArray and freed with
+    // DeleteArray. The copy is made before the old string goes, so a slot may be set from itself.
     private static unsafe void AssignWideString(void* slot, int value)
     {
         char* old = (char*)*(int*)slot;
@@ -320,7 +320,7 @@ internal partial class Module1
             {
                 length++;
             }
-            copy = (char*)ydc(length <= 2147483647u ? length << 1 : uint.MaxValue);
+            copy = (char*)NewArray(length <= 2147483647u ? length << 1 : uint.MaxValue);
             if (copy == null)
             {
                 throw new OutOfMemoryException();
@@ -329,7 +329,7 @@ internal partial class Module1
         }
         if (old != null)
         {
-            ycx((void*)old);
+            DeleteArray((void*)old);
         }
         *(int*)slot = (int)copy;
     }
@@ -410,7 +410,7 @@ internal partial class Module1
             DestroyNameValueRange(vector, first, last);
             DeallocateNameValues(allocator, first, GetNameValueVectorCapacity(vector));
         }
-        ycf((std._Container_base0*)vector);
+        OrphanAll((std._Container_base0*)vector);
         *(int*)((byte*)vector + 8) = (int)buffer + (int)(capacity * 8u);
         *(int*)((byte*)vector + 4) = (int)buffer + (int)(oldSize * 8u);
         *(int*)vector = (int)buffer;
