@@ -5,7 +5,7 @@ internal partial class Module1
 	/// physical length at 4 and the logical length at 8. Self-assignment is skipped because the
 	/// buffer may be freed below before it is read.
 	/// </summary>
-	internal static unsafe NativeIntArray* tde(NativeIntArray* self, NativeIntArray* source)
+	internal static unsafe NativeIntArray* IntArrayAssign(NativeIntArray* self, NativeIntArray* source)
 	{
 		if ((nint)self != (nint)source)
 		{
@@ -32,13 +32,13 @@ internal partial class Module1
 					{
 						// The old buffer is freed before the new allocation. If that allocation
 						// fails, the old contents are already gone.
-						tdh(self, oldBuffer, (uint)physicalLength);
+						IntArrayFreeBuffer(self, oldBuffer, (uint)physicalLength);
 						*(int*)self = 0;
 					}
 					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
-					// On allocation failure, tdg has already zeroed both lengths, so self is
+					// On allocation failure, IntArrayAllocate has already zeroed both lengths, so self is
 					// returned as a valid empty array.
-					if (!tdg(self))
+					if (!IntArrayAllocate(self))
 					{
 						return self;
 					}
@@ -67,7 +67,7 @@ internal partial class Module1
 	/// 0. Returns false and zeroes both lengths if allocation fails.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdg(NativeIntArray* self)
+	internal static unsafe bool IntArrayAllocate(NativeIntArray* self)
 	{
 		void* buffer;
 		uint physicalLength = (uint)(*(int*)((nint)self + 4));
@@ -99,7 +99,7 @@ internal partial class Module1
 	/// per-item cleanup. A null buffer is ignored.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdh(NativeIntArray* self, int* pBuf, uint nCount)
+	internal static unsafe bool IntArrayFreeBuffer(NativeIntArray* self, int* pBuf, uint nCount)
 	{
 		if (pBuf != null)
 		{
@@ -110,10 +110,10 @@ internal partial class Module1
 
 	/// <summary>
 	/// Changes the capacity of an array of 16-byte elements, each itself an array header. Elements
-	/// are deep-copied with tde rather than by memcpy, so each gets its own buffer. Equal or
+	/// are deep-copied with IntArrayAssign rather than by memcpy, so each gets its own buffer. Equal or
 	/// negative lengths leave the array untouched.
 	/// </summary>
-	internal static unsafe NativeSubIntArray* tdi(NativeSubIntArray* self, int newLength)
+	internal static unsafe NativeSubIntArray* SubIntArraySetPhysicalLength(NativeSubIntArray* self, int newLength)
 	{
 		uint count;
 		NativeIntArray* destination, source, oldBuffer;
@@ -132,7 +132,7 @@ internal partial class Module1
 			}
 			// A new length of 0 allocates nothing and leaves the buffer pointer at 0. The old
 			// buffer is still released afterwards.
-			if (newLength != 0 && tdm(self))
+			if (newLength != 0 && SubIntArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
@@ -142,7 +142,7 @@ internal partial class Module1
 					do
 					{
 						count = count - 1u;
-						tde(destination, source);
+						IntArrayAssign(destination, source);
 						destination = (NativeIntArray*)((nint)destination + 16);
 						source = (NativeIntArray*)((nint)source + 16);
 					}
@@ -151,7 +151,7 @@ internal partial class Module1
 			}
 			// The old buffer is released after the copy, whether or not the new allocation
 			// succeeded.
-			tdn(self, oldBuffer, oldPhysicalLength);
+			SubIntArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
@@ -161,7 +161,7 @@ internal partial class Module1
 	/// Copies 4-byte elements. memmove_s is used when both ranges lie in one buffer, because
 	/// memcpy_s is not defined for overlapping ranges.
 	/// </summary>
-	internal static unsafe void tdj(int* pDest, uint nBufLen, int* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void IntArrayCopyElements(int* pDest, uint nBufLen, int* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount > 0u)
 		{
@@ -177,10 +177,10 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Copies 16-byte headers one at a time through tde, walking forward from the first element.
+	/// Copies 16-byte headers one at a time through IntArrayAssign, walking forward from the first element.
 	/// The destination is tracked as a fixed byte offset from the source.
 	/// </summary>
-	internal static unsafe void tdk(NativeIntArray* pDest, uint nCopyLen, NativeIntArray* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void SubIntArrayCopyElements(NativeIntArray* pDest, uint nCopyLen, NativeIntArray* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount != 0u)
 		{
@@ -188,7 +188,7 @@ internal partial class Module1
 			do
 			{
 				nCount = nCount - 1u;
-				tde((NativeIntArray*)(offset + (nint)pSource), pSource);
+				IntArrayAssign((NativeIntArray*)(offset + (nint)pSource), pSource);
 				pSource = (NativeIntArray*)((nint)pSource + 16);
 			}
 			while (nCount != 0u);
@@ -199,7 +199,7 @@ internal partial class Module1
 	/// Resizes an array of 4-byte elements by allocating a new buffer, copying the kept items and
 	/// freeing the old buffer. Negative or unchanged lengths are ignored.
 	/// </summary>
-	internal static unsafe NativeIntArray* tdl(NativeIntArray* self, int newLength)
+	internal static unsafe NativeIntArray* IntArraySetPhysicalLength(NativeIntArray* self, int newLength)
 	{
 		uint count;
 		int* oldBuffer;
@@ -218,7 +218,7 @@ internal partial class Module1
 			}
 			// For example, capacity 10 with 7 items resized to 4 sets the logical length to 4 and
 			// copies 16 bytes into a 16-byte buffer.
-			if (newLength != 0 && tdg(self))
+			if (newLength != 0 && IntArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				capacity = (uint)(*(int*)((nint)self + 4));
@@ -228,13 +228,13 @@ internal partial class Module1
 					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
 				}
 			}
-			tdh(self, oldBuffer, oldPhysicalLength);
+			IntArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
 	}
 
-	internal static unsafe void tdp(NativeIntArray* self)
+	internal static unsafe void IntArrayInitDefault(NativeIntArray* self)
 	{
 		tcw(self, 0, 8);
 	}
@@ -278,11 +278,11 @@ internal partial class Module1
 
 	/// <summary>
 	/// Allocates a normal GCHandle with no target and stores it as a 32-bit value in the first
-	/// field. The handle must be freed by tfg, or it stays allocated.
+	/// field. The handle must be freed by ResultBufferRootFree, or it stays allocated.
 	/// </summary>
 	[System.Security.SecuritySafeCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dhx* tff(dhx* self)
+	internal static unsafe ResultBufferGcRoot* ResultBufferRootInit(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
 		*(int*)self = (int)intPtr.ToPointer();
@@ -291,7 +291,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe void tfg(dhx* self)
+	internal static unsafe void ResultBufferRootFree(ResultBufferGcRoot* self)
 	{
 		// The field is zeroed after Free so later reads see 0 rather than a released handle.
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
@@ -306,7 +306,7 @@ internal partial class Module1
 	/// </summary>
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dhx* tfh(dhx* self, EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer value)
+	internal static unsafe ResultBufferGcRoot* ResultBufferRootAssign(ResultBufferGcRoot* self, EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer value)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -318,7 +318,7 @@ internal partial class Module1
 	/// Returns the current target, which is null if none has been set.
 	/// </summary>
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfi(dhx* self)
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer ResultBufferRootGet(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -326,7 +326,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfj(dhx* self)
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer ResultBufferRootDeref(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -362,7 +362,7 @@ internal partial class Module1
 	/// Initialises an array header of 32-byte elements with an empty logical length. A buffer is
 	/// allocated only when the starting capacity is positive.
 	/// </summary>
-	internal static unsafe FullSubentPathArray* tgw(FullSubentPathArray* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe FullSubentPathArray* FullSubentPathArrayInit(FullSubentPathArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(int*)self = 0;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -370,25 +370,25 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			tha(self);
+			FullSubentPathArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void tgx(FullSubentPathArray* self)
+	internal static unsafe void FullSubentPathArrayDestroy(FullSubentPathArray* self)
 	{
-		thb(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+		FullSubentPathArrayFreeBuffer(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
 	}
 
 	/// <summary>
 	/// Elements are 32 bytes wide. No bounds check is made against either length.
 	/// </summary>
-	internal static unsafe ZcDbFullSubentPath* tgy(FullSubentPathArray* self, int index)
+	internal static unsafe ZcDbFullSubentPath* FullSubentPathArrayAt(FullSubentPathArray* self, int index)
 	{
 		return (ZcDbFullSubentPath*)(index * 32 + *(int*)self);
 	}
 
-	internal static unsafe int tgz(FullSubentPathArray* self)
+	internal static unsafe int FullSubentPathArrayLength(FullSubentPathArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
@@ -519,7 +519,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same handle pattern as tff, but for a graphics Manager.
+	/// Same handle pattern as ResultBufferRootInit, but for a graphics Manager.
 	/// </summary>
 	[System.Diagnostics.DebuggerStepThrough]
 	[System.Security.SecuritySafeCritical]
@@ -698,7 +698,7 @@ internal partial class Module1
 		DsdEntryArrayFree(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
 	}
 
-	internal static unsafe drh* tod(drh* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe StringPointerArray* StringPointerArrayInit(StringPointerArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(int*)self = 0;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -706,25 +706,25 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			too(self);
+			StringPointerArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void toe(drh* self)
+	internal static unsafe void StringPointerArrayDestroy(StringPointerArray* self)
 	{
-		top(self, (char**)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+		StringPointerArrayFreeBuffer(self, (char**)*(int*)self, (uint)(*(int*)((nint)self + 4)));
 	}
 
 	/// <summary>
 	/// String-pointer elements are 4 bytes wide. No bounds check is made.
 	/// </summary>
-	internal static unsafe char** tof(drh* self, int index)
+	internal static unsafe char** StringPointerArrayAt(StringPointerArray* self, int index)
 	{
 		return (char**)(index * 4 + *(int*)self);
 	}
 
-	internal static unsafe char** tog(drh* self, int index)
+	internal static unsafe char** StringPointerArrayAtConst(StringPointerArray* self, int index)
 	{
 		return (char**)(index * 4 + *(int*)self);
 	}
@@ -733,22 +733,22 @@ internal partial class Module1
 	/// Appends at the current logical length and returns the new last index. For example, with 3
 	/// items this returns 3.
 	/// </summary>
-	internal static unsafe int toh(drh* self, char** value)
+	internal static unsafe int StringPointerArrayAppend(StringPointerArray* self, char** value)
 	{
-		tom(self, *(int*)((nint)self + 8), value);
+		StringPointerArrayInsertAt(self, *(int*)((nint)self + 8), value);
 		return *(int*)((nint)self + 8) - 1;
 	}
 
-	internal static unsafe int toi(drh* self)
+	internal static unsafe int StringPointerArrayLength(StringPointerArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
 
 	/// <summary>
-	/// Same resize rules as tdl, for an array of 4-byte string pointers. Only the pointers are
+	/// Same resize rules as IntArraySetPhysicalLength, for an array of 4-byte string pointers. Only the pointers are
 	/// copied; the strings they point to are not.
 	/// </summary>
-	internal static unsafe drh* ton(drh* self, int newLength)
+	internal static unsafe StringPointerArray* StringPointerArraySetPhysicalLength(StringPointerArray* self, int newLength)
 	{
 		uint count;
 		char** oldBuffer;
@@ -765,7 +765,7 @@ internal partial class Module1
 			{
 				*(int*)((nint)self + 8) = newLength;
 			}
-			if (newLength != 0 && too(self))
+			if (newLength != 0 && StringPointerArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				capacity = (uint)(*(int*)((nint)self + 4));
@@ -775,14 +775,14 @@ internal partial class Module1
 					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
 				}
 			}
-			top(self, oldBuffer, oldPhysicalLength);
+			StringPointerArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool too(drh* self)
+	internal static unsafe bool StringPointerArrayAllocate(StringPointerArray* self)
 	{
 		void* buffer;
 		uint physicalLength = (uint)(*(int*)((nint)self + 4));
@@ -807,7 +807,7 @@ internal partial class Module1
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool top(drh* self, char** pBuf, uint nCount)
+	internal static unsafe bool StringPointerArrayFreeBuffer(StringPointerArray* self, char** pBuf, uint nCount)
 	{
 		if (pBuf != null)
 		{
@@ -816,7 +816,7 @@ internal partial class Module1
 		return true;
 	}
 
-	internal static unsafe void tor(char** pDest, uint nBufLen, char** pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void StringPointerArrayCopyElements(char** pDest, uint nBufLen, char** pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount > 0u)
 		{
@@ -882,7 +882,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same assignment rules as tde, but entries are copied one at a time with AssignDsdEntry in 8-byte steps.
+	/// Same assignment rules as IntArrayAssign, but entries are copied one at a time with AssignDsdEntry in 8-byte steps.
 	/// </summary>
 	internal static unsafe DsdEntryArray* DsdEntryArrayAssign(DsdEntryArray* self, DsdEntryArray* source)
 	{
@@ -1064,7 +1064,7 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same resize rules as tdi, with 8-byte entries copied by AssignDsdEntry.
+	/// Same resize rules as SubIntArraySetPhysicalLength, with 8-byte entries copied by AssignDsdEntry.
 	/// </summary>
 	internal static unsafe DsdEntryArray* DsdEntryArraySetPhysicalLength(DsdEntryArray* self, int newLength)
 	{

@@ -359,7 +359,7 @@ internal unsafe partial class Module1
     /// delegate alive while native code holds it, until GcRootDestroy frees the handle. The int
     /// cast assumes 32-bit pointers, as does every offset in this file.
     /// </summary>
-    internal static coq* GcRootConstruct(coq* root, SelectionTextInputEventHandler handler)
+    internal static SelectionTextInputHandlerGcRoot* GcRootConstruct(SelectionTextInputHandlerGcRoot* root, SelectionTextInputEventHandler handler)
     {
         IntPtr handle = GCHandle.ToIntPtr(GCHandle.Alloc(handler));
         *(int*)root = (int)handle.ToPointer();
@@ -368,7 +368,7 @@ internal unsafe partial class Module1
 
     [System.Diagnostics.DebuggerStepThrough]
     [SecurityCritical]
-    internal static void GcRootDestroy(coq* root)
+    internal static void GcRootDestroy(SelectionTextInputHandlerGcRoot* root)
     {
         // Every slot must be freed exactly once. Freeing twice, or freeing a zeroed slot, throws
         // from GCHandle.
@@ -379,7 +379,7 @@ internal unsafe partial class Module1
 
     [System.Diagnostics.DebuggerStepThrough]
     [SecurityCritical]
-    internal static coq* GcRootAssign(coq* root, SelectionTextInputEventHandler handler)
+    internal static SelectionTextInputHandlerGcRoot* GcRootAssign(SelectionTextInputHandlerGcRoot* root, SelectionTextInputEventHandler handler)
     {
         // Assignment replaces the target of the existing handle instead of allocating a new one,
         // so the slot keeps its single handle and nothing leaks.
@@ -391,7 +391,7 @@ internal unsafe partial class Module1
     /// <summary>
     /// The other slot keeps its own handle. Only the delegate reference is shared.
     /// </summary>
-    internal static coq* GcRootAssign(coq* root, coq* other)
+    internal static SelectionTextInputHandlerGcRoot* GcRootAssign(SelectionTextInputHandlerGcRoot* root, SelectionTextInputHandlerGcRoot* other)
     {
         SelectionTextInputEventHandler handler = GcRootGetTarget(other);
         GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*(int*)root));
@@ -400,7 +400,7 @@ internal unsafe partial class Module1
     }
 
     [SecuritySafeCritical]
-    internal static SelectionTextInputEventHandler GcRootGetTarget(coq* root)
+    internal static SelectionTextInputEventHandler GcRootGetTarget(SelectionTextInputHandlerGcRoot* root)
     {
         GCHandle handle = GCHandle.FromIntPtr(new IntPtr(*(int*)root));
         return (SelectionTextInputEventHandler)handle.Target;
@@ -411,22 +411,22 @@ internal unsafe partial class Module1
     /// </summary>
     internal static void DestroyPair(std.cos* pair)
     {
-        GcRootDestroy((coq*)((byte*)pair + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
 
     internal static void DestroyPair(std.cot* pair)
     {
-        GcRootDestroy((coq*)((byte*)pair + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
 
     internal static void DestroyPair(std.cou* pair)
     {
-        GcRootDestroy((coq*)((byte*)pair + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
 
     internal static void DestroyPair(std.cov* pair)
     {
-        GcRootDestroy((coq*)((byte*)pair + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
 
     /// <summary>
@@ -462,7 +462,7 @@ internal unsafe partial class Module1
 
     [SecuritySafeCritical]
     [System.Diagnostics.DebuggerStepThrough]
-    internal static coq* GcRootConstruct(coq* root)
+    internal static SelectionTextInputHandlerGcRoot* GcRootConstruct(SelectionTextInputHandlerGcRoot* root)
     {
         // Even an empty slot gets a real handle with a null target. Later Assign and Destroy calls
         // then never see a zero handle.
@@ -491,7 +491,7 @@ internal unsafe partial class Module1
     /// Every map pair is a 4-byte document key followed by a handle slot at offset 4. The pair
     /// always allocates its own handle, so source and pair are freed independently.
     /// </summary>
-    internal static std.cos* PairInitFromValues(std.cos* pair, ZcApDocument** key, coq* value)
+    internal static std.cos* PairInitFromValues(std.cos* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -500,7 +500,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cot* PairInitFromValues(std.cot* pair, ZcApDocument** key, coq* value)
+    internal static std.cot* PairInitFromValues(std.cot* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -536,7 +536,7 @@ internal unsafe partial class Module1
         return (std.cot*)(*(int*)iterator + 12);
     }
 
-    internal static std.cou* PairInitFromValues(std.cou* pair, ZcApDocument** key, coq* value)
+    internal static std.cou* PairInitFromValues(std.cou* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -545,7 +545,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cov* PairInitFromValues(std.cov* pair, ZcApDocument** key, coq* value)
+    internal static std.cov* PairInitFromValues(std.cov* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -604,7 +604,7 @@ internal unsafe partial class Module1
     /// not invalidate it.
     /// </summary>
     [SpecialName]
-    internal static coq* GcRootCopyConstruct(coq* root, coq* other)
+    internal static SelectionTextInputHandlerGcRoot* GcRootCopyConstruct(SelectionTextInputHandlerGcRoot* root, SelectionTextInputHandlerGcRoot* other)
     {
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)other));
         IntPtr copy = GCHandle.ToIntPtr(GCHandle.Alloc(source.Target));
@@ -696,7 +696,7 @@ internal unsafe partial class Module1
         return (ZcApDocument**)value;
     }
 
-    internal static coq* ForwardHandle(coq* handle)
+    internal static SelectionTextInputHandlerGcRoot* ForwardHandle(SelectionTextInputHandlerGcRoot* handle)
     {
         return handle;
     }
@@ -708,7 +708,7 @@ internal unsafe partial class Module1
 
     internal static void DestroyValue(std.cow* allocator, std.cot* target)
     {
-        GcRootDestroy((coq*)((byte*)target + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
 
     internal static std.cpd* NodeAllocatorInit(std.cpd* allocator, std.cow* other)
@@ -718,7 +718,7 @@ internal unsafe partial class Module1
 
     internal static void AllocatorDestroy(std.cow* allocator, std.cot* target)
     {
-        GcRootDestroy((coq*)((byte*)target + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
 
     /// <summary>
@@ -778,7 +778,7 @@ internal unsafe partial class Module1
 
     internal static void DestroyValueAt(std.cot* target)
     {
-        GcRootDestroy((coq*)((byte*)target + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
 
     internal static std.coz* ForwardIterator(std.coz* iterator)
@@ -792,7 +792,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static void* PairDeletingDestroy(std.cot* pair, uint flags)
     {
-        GcRootDestroy((coq*)((byte*)pair + 4));
+        GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
         if ((flags & 1u) != 0u)
         {
             delete((void*)pair);
@@ -902,7 +902,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cov* PairInitForwarded(std.cov* pair, ZcApDocument** key, coq* value)
+    internal static std.cov* PairInitForwarded(std.cov* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -920,7 +920,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static coq* MoveHandle(coq* handle)
+    internal static SelectionTextInputHandlerGcRoot* MoveHandle(SelectionTextInputHandlerGcRoot* handle)
     {
         return handle;
     }
@@ -930,7 +930,7 @@ internal unsafe partial class Module1
         return key;
     }
 
-    internal static std.cov* PairInitMoved(std.cov* pair, ZcApDocument** key, coq* value)
+    internal static std.cov* PairInitMoved(std.cov* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -1245,7 +1245,7 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// The storage pointer is cleared before tdg runs, so a zero physical length leaves the array
+    /// The storage pointer is cleared before IntArrayAllocate runs, so a zero physical length leaves the array
     /// empty with no buffer.
     /// </summary>
     internal static NativeIntArray* IntArrayInit(NativeIntArray* array, int initPhysicalLength, int initGrowLength)
@@ -1256,14 +1256,14 @@ internal unsafe partial class Module1
         *(int*)((byte*)array + 12) = initGrowLength;
         if (initPhysicalLength > 0)
         {
-            tdg(array);
+            IntArrayAllocate(array);
         }
         return array;
     }
 
     internal static void IntArrayRelease(NativeIntArray* array)
     {
-        tdh(array, (int*)*(int*)array, (uint)(*(int*)((byte*)array + 4)));
+        IntArrayFreeBuffer(array, (int*)*(int*)array, (uint)(*(int*)((byte*)array + 4)));
     }
 
     /// <summary>
@@ -1272,7 +1272,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static int IntArrayAppend(NativeIntArray* array, int* value)
     {
-        tdf(array, *(int*)((byte*)array + 8), value);
+        IntArrayInsertAt(array, *(int*)((byte*)array + 8), value);
         return *(int*)((byte*)array + 8) - 1;
     }
 
@@ -1287,7 +1287,7 @@ internal unsafe partial class Module1
     /// </summary>
     internal static int IntArrayListAppend(NativeSubIntArray* list, NativeIntArray* value)
     {
-        tdc(list, *(int*)((byte*)list + 8), value);
+        SubIntArrayInsertAt(list, *(int*)((byte*)list + 8), value);
         return *(int*)((byte*)list + 8) - 1;
     }
 
@@ -1297,7 +1297,7 @@ internal unsafe partial class Module1
     }
 
     /// <summary>
-    /// Same layout and copy rules as ObjectIdArrayCopy, applied to an int array with tdg as the
+    /// Same layout and copy rules as ObjectIdArrayCopy, applied to an int array with IntArrayAllocate as the
     /// allocator.
     /// </summary>
     [SpecialName]
@@ -1311,7 +1311,7 @@ internal unsafe partial class Module1
         {
             *(int*)((byte*)array + 4) = 0;
         }
-        if (*(int*)((byte*)array + 4) > 0 && tdg(array))
+        if (*(int*)((byte*)array + 4) > 0 && IntArrayAllocate(array))
         {
             uint logicalLength = (uint)(*(int*)((byte*)array + 8));
             int* from = (int*)(*(int*)source);

@@ -52,23 +52,23 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe NativeIntArray* tdf(NativeIntArray* a, int index, int* value)
+    internal static unsafe NativeIntArray* IntArrayInsertAt(NativeIntArray* a, int index, int* value)
     {
         int item = *value;
         if (ZcArrayIsFull(a))
         {
-            tdl(a, ZcArrayGrownLength(a));
+            IntArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
     }
 
-    internal static unsafe drh* tom(drh* a, int index, char** value)
+    internal static unsafe StringPointerArray* StringPointerArrayInsertAt(StringPointerArray* a, int index, char** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
         {
-            ton(a, ZcArrayGrownLength(a));
+            StringPointerArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
@@ -109,8 +109,8 @@ internal partial class Module1
 
     internal static unsafe NativeIntArray* tcw(NativeIntArray* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
 
-    // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with tde.
-    internal static unsafe bool tdm(NativeSubIntArray* a)
+    // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with IntArrayAssign.
+    internal static unsafe bool SubIntArrayAllocate(NativeSubIntArray* a)
     {
         if (!ZcArrayAllocate(a, 16))
         {
@@ -119,12 +119,12 @@ internal partial class Module1
         NativeIntArray* item = (NativeIntArray*)*(int*)a;
         for (int i = *(int*)((byte*)a + 4); i > 0; i--, item = (NativeIntArray*)((byte*)item + 16))
         {
-            tdp(item);
+            IntArrayInitDefault(item);
         }
         return true;
     }
 
-    internal static unsafe bool tdn(NativeSubIntArray* a, NativeIntArray* pBuf, uint nCount)
+    internal static unsafe bool SubIntArrayFreeBuffer(NativeSubIntArray* a, NativeIntArray* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -137,28 +137,28 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe NativeSubIntArray* tdc(NativeSubIntArray* a, int index, NativeIntArray* value)
+    internal static unsafe NativeSubIntArray* SubIntArrayInsertAt(NativeSubIntArray* a, int index, NativeIntArray* value)
     {
         NativeIntArray item;
-        tdp(&item);
-        tde(&item, value);
+        IntArrayInitDefault(&item);
+        IntArrayAssign(&item, value);
         if (ZcArrayIsFull(a))
         {
-            tdi(a, ZcArrayGrownLength(a));
+            SubIntArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         byte* buffer = (byte*)*(int*)a;
         for (int i = *(int*)((byte*)a + 8); i > index; i--)
         {
-            tde((NativeIntArray*)(buffer + i * 16), (NativeIntArray*)(buffer + (i - 1) * 16));
+            IntArrayAssign((NativeIntArray*)(buffer + i * 16), (NativeIntArray*)(buffer + (i - 1) * 16));
         }
-        tde((NativeIntArray*)(buffer + index * 16), &item);
+        IntArrayAssign((NativeIntArray*)(buffer + index * 16), &item);
         *(int*)((byte*)a + 8) += 1;
         IntArrayRelease(&item);
         return a;
     }
 
     // Arrays of 32-byte full sub-entity paths: an object id array header, then type, index and class.
-    internal static unsafe bool tha(FullSubentPathArray* a)
+    internal static unsafe bool FullSubentPathArrayAllocate(FullSubentPathArray* a)
     {
         if (!ZcArrayAllocate(a, 32))
         {
@@ -176,7 +176,7 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe bool thb(FullSubentPathArray* a, ZcDbFullSubentPath* pBuf, uint nCount)
+    internal static unsafe bool FullSubentPathArrayFreeBuffer(FullSubentPathArray* a, ZcDbFullSubentPath* pBuf, uint nCount)
     {
         if (pBuf != null)
         {

@@ -28,7 +28,7 @@ internal unsafe partial struct MgDwfMetadataManagerReactor { private fixed byte 
 /// <summary>A context-menu extension as the CAD's shortcut-menu context: its extension and the menu last built.</summary>
 internal unsafe struct ContextMenuExtImpl { internal void* vtbl; internal System.IntPtr m_ext; internal HMENU__* m_menu; }
 internal unsafe struct CApplicationReactorImpl { private fixed byte data[32]; }
-internal unsafe struct coq { private fixed byte data[32]; }
+internal unsafe struct SelectionTextInputHandlerGcRoot { private fixed byte data[32]; }
 internal unsafe struct NativeIntArray { private fixed byte data[32]; }
 internal unsafe struct gbj { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
 internal unsafe struct feq { private fixed byte data[32]; }
@@ -41,12 +41,12 @@ internal unsafe struct gad { private fixed byte data[32]; }
 internal unsafe struct gbh { private fixed byte data[32]; }
 internal unsafe struct EditorGcRoot { private fixed byte data[32]; }
 internal unsafe struct gbe { private fixed byte data[32]; }
-internal unsafe struct drh { private fixed byte data[32]; }
+internal unsafe struct StringPointerArray { private fixed byte data[32]; }
 internal unsafe struct WindowArray { private fixed byte data[32]; }
 internal unsafe struct gbd { private fixed byte data[32]; }
 internal unsafe struct fcr { private fixed byte data[32]; }
 internal unsafe struct GsManagerGcRoot { private fixed byte data[32]; }
-internal unsafe struct dhx { private fixed byte data[32]; }
+internal unsafe struct ResultBufferGcRoot { private fixed byte data[32]; }
 internal unsafe struct PointMonitorGcRoot { private fixed byte data[32]; }
 internal unsafe struct NativeSubIntArray { private fixed byte data[32]; }
 internal unsafe struct PublisherGcRoot { private fixed byte data[32]; }
