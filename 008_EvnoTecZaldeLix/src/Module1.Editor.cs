@@ -281,7 +281,7 @@ internal partial class Module1
     // ---- user interaction from a modeless window ----
 
     /// <summary>Hides the active window for the interaction when asked to.</summary>
-    internal static unsafe MgUserInteractionContext* ctorOverload1(MgUserInteractionContext* a, ZcApDocument* doc, [MarshalAs(UnmanagedType.U1)] bool hideWindow)
+    internal static unsafe MgUserInteractionContext* ConstructUserInteractionContext(MgUserInteractionContext* a, ZcApDocument* doc, [MarshalAs(UnmanagedType.U1)] bool hideWindow)
     {
         HWND__* window = hideWindow ? GetActiveWindow() : null;
         *(ZcApDocument**)a = doc;
@@ -292,7 +292,7 @@ internal partial class Module1
     }
 
     /// <summary>Brings the hidden window back.</summary>
-    internal static unsafe void dtor(MgUserInteractionContext* a)
+    internal static unsafe void DestroyUserInteractionContext(MgUserInteractionContext* a)
     {
         HWND__* window = *(HWND__**)((byte*)a + 8L);
         if (window != null)

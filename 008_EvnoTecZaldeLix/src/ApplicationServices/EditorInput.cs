@@ -54,7 +54,7 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             MgUserInteractionContext* pInteract = (MgUserInteractionContext*)Module1.@new( 32u );
             try
             {
-                mUserInteraction = pInteract != null ? Module1.ctorOverload1( pInteract, editor.Document.GetImpObj(), true ) : null;
+                mUserInteraction = pInteract != null ? Module1.ConstructUserInteractionContext( pInteract, editor.Document.GetImpObj(), true ) : null;
             }
             finally
             {
@@ -76,7 +76,7 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             MgUserInteractionContext* pInteract = (MgUserInteractionContext*)Module1.@new( 32u );
             try
             {
-                mUserInteraction = pInteract != null ? Module1.ctorOverload1( pInteract, editor.Document.GetImpObj(), true ) : null;
+                mUserInteraction = pInteract != null ? Module1.ConstructUserInteractionContext( pInteract, editor.Document.GetImpObj(), true ) : null;
             }
             finally
             {
@@ -94,7 +94,7 @@ namespace EvnoTec.ZaldeLix.EditorInput {
             if( mUserInteraction != null )
             {
                 MgUserInteractionContext* impObj = mUserInteraction;
-                Module1.dtor( impObj );
+                Module1.DestroyUserInteractionContext( impObj );
                 Module1.delete( impObj );
                 mUserInteraction = null;
             }
