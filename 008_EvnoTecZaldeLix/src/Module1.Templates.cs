@@ -17,7 +17,7 @@ internal partial class Module1
     private static unsafe bool ZcArrayAllocate(void* a, uint elementSize)
     {
         uint length = (uint)(*(int*)((byte*)a + 4));
-        void* buffer = ydc(length <= uint.MaxValue / elementSize ? length * elementSize : uint.MaxValue);
+        void* buffer = NewArray(length <= uint.MaxValue / elementSize ? length * elementSize : uint.MaxValue);
         *(int*)a = (int)buffer;
         if (buffer == null)
         {
@@ -41,7 +41,7 @@ internal partial class Module1
         *(int*)((byte*)a + 8) = length + 1;
     }
 
-    internal static unsafe yf* qzu(yf* a, int index, HWND__** value)
+    internal static unsafe WindowArray* WindowArrayInsertAt(WindowArray* a, int index, HWND__** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
@@ -52,23 +52,23 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe uo* tdf(uo* a, int index, int* value)
+    internal static unsafe NativeIntArray* IntArrayInsertAt(NativeIntArray* a, int index, int* value)
     {
         int item = *value;
         if (ZcArrayIsFull(a))
         {
-            tdl(a, ZcArrayGrownLength(a));
+            IntArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
     }
 
-    internal static unsafe drh* tom(drh* a, int index, char** value)
+    internal static unsafe StringPointerArray* StringPointerArrayInsertAt(StringPointerArray* a, int index, char** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
         {
-            ton(a, ZcArrayGrownLength(a));
+            StringPointerArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
@@ -96,69 +96,69 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe bool psl(gj* a) => ZcArrayAllocate(a, 4);
+    internal static unsafe bool psl(NativeObjectIdArray* a) => ZcArrayAllocate(a, 4);
 
-    internal static unsafe bool psm(gj* a, ZcDbObjectId* pBuf, uint nCount)
+    internal static unsafe bool psm(NativeObjectIdArray* a, ZcDbObjectId* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
 
-    internal static unsafe uo* tcw(uo* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
+    internal static unsafe NativeIntArray* tcw(NativeIntArray* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
 
-    // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with tde.
-    internal static unsafe bool tdm(uq* a)
+    // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with IntArrayAssign.
+    internal static unsafe bool SubIntArrayAllocate(NativeSubIntArray* a)
     {
         if (!ZcArrayAllocate(a, 16))
         {
             return false;
         }
-        uo* item = (uo*)*(int*)a;
-        for (int i = *(int*)((byte*)a + 4); i > 0; i--, item = (uo*)((byte*)item + 16))
+        NativeIntArray* item = (NativeIntArray*)*(int*)a;
+        for (int i = *(int*)((byte*)a + 4); i > 0; i--, item = (NativeIntArray*)((byte*)item + 16))
         {
-            tdp(item);
+            IntArrayInitDefault(item);
         }
         return true;
     }
 
-    internal static unsafe bool tdn(uq* a, uo* pBuf, uint nCount)
+    internal static unsafe bool SubIntArrayFreeBuffer(NativeSubIntArray* a, NativeIntArray* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
             for (uint i = 0; i < nCount; i++)
             {
-                IntArrayRelease((uo*)((byte*)pBuf + i * 16));
+                IntArrayRelease((NativeIntArray*)((byte*)pBuf + i * 16));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
 
-    internal static unsafe uq* tdc(uq* a, int index, uo* value)
+    internal static unsafe NativeSubIntArray* SubIntArrayInsertAt(NativeSubIntArray* a, int index, NativeIntArray* value)
     {
-        uo item;
-        tdp(&item);
-        tde(&item, value);
+        NativeIntArray item;
+        IntArrayInitDefault(&item);
+        IntArrayAssign(&item, value);
         if (ZcArrayIsFull(a))
         {
-            tdi(a, ZcArrayGrownLength(a));
+            SubIntArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         byte* buffer = (byte*)*(int*)a;
         for (int i = *(int*)((byte*)a + 8); i > index; i--)
         {
-            tde((uo*)(buffer + i * 16), (uo*)(buffer + (i - 1) * 16));
+            IntArrayAssign((NativeIntArray*)(buffer + i * 16), (NativeIntArray*)(buffer + (i - 1) * 16));
         }
-        tde((uo*)(buffer + index * 16), &item);
+        IntArrayAssign((NativeIntArray*)(buffer + index * 16), &item);
         *(int*)((byte*)a + 8) += 1;
         IntArrayRelease(&item);
         return a;
     }
 
     // Arrays of 32-byte full sub-entity paths: an object id array header, then type, index and class.
-    internal static unsafe bool tha(um* a)
+    internal static unsafe bool FullSubentPathArrayAllocate(FullSubentPathArray* a)
     {
         if (!ZcArrayAllocate(a, 32))
         {
@@ -176,16 +176,16 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe bool thb(um* a, ZcDbFullSubentPath* pBuf, uint nCount)
+    internal static unsafe bool FullSubentPathArrayFreeBuffer(FullSubentPathArray* a, ZcDbFullSubentPath* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
             for (uint i = 0; i < nCount; i++)
             {
-                gj* ids = (gj*)((byte*)pBuf + i * 32);
+                NativeObjectIdArray* ids = (NativeObjectIdArray*)((byte*)pBuf + i * 32);
                 psm(ids, (ZcDbObjectId*)*(int*)ids, (uint)(*(int*)((byte*)ids + 4)));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -213,7 +213,7 @@ internal partial class Module1
             {
                 DestroyResourceInfo((ZcDMMResourceInfo*)((byte*)pBuf + i * 12));
             }
-            ycx((void*)pBuf);
+            DeleteArray((void*)pBuf);
         }
         return true;
     }
@@ -285,7 +285,7 @@ internal partial class Module1
         }
         if (oldBuffer != null)
         {
-            ycx(oldBuffer);
+            DeleteArray(oldBuffer);
         }
     }
 
@@ -302,8 +302,8 @@ internal partial class Module1
         return a;
     }
 
-    // String slots of the DMM and name-value records: each owns a copy made with ydc and freed with
-    // ycx. The copy is made before the old string goes, so a slot may be set from itself.
+    // String slots of the DMM and name-value records: each owns a copy made with NewArray and freed with
+    // DeleteArray. The copy is made before the old string goes, so a slot may be set from itself.
     private static unsafe void AssignWideString(void* slot, int value)
     {
         char* old = (char*)*(int*)slot;
@@ -320,7 +320,7 @@ internal partial class Module1
             {
                 length++;
             }
-            copy = (char*)ydc(length <= 2147483647u ? length << 1 : uint.MaxValue);
+            copy = (char*)NewArray(length <= 2147483647u ? length << 1 : uint.MaxValue);
             if (copy == null)
             {
                 throw new OutOfMemoryException();
@@ -329,7 +329,7 @@ internal partial class Module1
         }
         if (old != null)
         {
-            ycx((void*)old);
+            DeleteArray((void*)old);
         }
         *(int*)slot = (int)copy;
     }
@@ -410,7 +410,7 @@ internal partial class Module1
             DestroyNameValueRange(vector, first, last);
             DeallocateNameValues(allocator, first, GetNameValueVectorCapacity(vector));
         }
-        ycf((std._Container_base0*)vector);
+        OrphanAll((std._Container_base0*)vector);
         *(int*)((byte*)vector + 8) = (int)buffer + (int)(capacity * 8u);
         *(int*)((byte*)vector + 4) = (int)buffer + (int)(oldSize * 8u);
         *(int*)vector = (int)buffer;
@@ -658,7 +658,7 @@ internal partial class Module1
         return result;
     }
 
-    // std::map with int keys and 8-byte values (Module1.6).
+    // std::map with int keys and 8-byte values (Module1.Publishing.cs).
     internal static unsafe gbj._Node* vty(gbd* a, int* _Keyval) => (gbj._Node*)RbFind(a, *_Keyval, false);
 
     internal static unsafe gbj._Node* vvh(uint count, int unused) => (gbj._Node*)RbAllocateNodes(count);
@@ -711,7 +711,7 @@ internal partial class Module1
     // Jig entity destruction: the DrawJig handle at +8 goes first, then the entity base.
     internal static unsafe void rkl(avp* a)
     {
-        DrawJigRootFree((avr*)((byte*)a + 8));
+        DrawJigRootFree((DrawJigGcRoot*)((byte*)a + 8));
         DestroyEntity((ZcDbEntity*)a);
     }
 }

@@ -5,7 +5,7 @@ internal partial class Module1
 	/// physical length at 4 and the logical length at 8. Self-assignment is skipped because the
 	/// buffer may be freed below before it is read.
 	/// </summary>
-	internal static unsafe uo* tde(uo* self, uo* source)
+	internal static unsafe NativeIntArray* IntArrayAssign(NativeIntArray* self, NativeIntArray* source)
 	{
 		if ((nint)self != (nint)source)
 		{
@@ -32,13 +32,13 @@ internal partial class Module1
 					{
 						// The old buffer is freed before the new allocation. If that allocation
 						// fails, the old contents are already gone.
-						tdh(self, oldBuffer, (uint)physicalLength);
+						IntArrayFreeBuffer(self, oldBuffer, (uint)physicalLength);
 						*(int*)self = 0;
 					}
 					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
-					// On allocation failure, tdg has already zeroed both lengths, so self is
+					// On allocation failure, IntArrayAllocate has already zeroed both lengths, so self is
 					// returned as a valid empty array.
-					if (!tdg(self))
+					if (!IntArrayAllocate(self))
 					{
 						return self;
 					}
@@ -67,7 +67,7 @@ internal partial class Module1
 	/// 0. Returns false and zeroes both lengths if allocation fails.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdg(uo* self)
+	internal static unsafe bool IntArrayAllocate(NativeIntArray* self)
 	{
 		void* buffer;
 		uint physicalLength = (uint)(*(int*)((nint)self + 4));
@@ -83,7 +83,7 @@ internal partial class Module1
 		{
 			byteCount = uint.MaxValue;
 		}
-		buffer = ydc(byteCount);
+		buffer = NewArray(byteCount);
 		*(int*)self = (int)buffer;
 		if (buffer == null)
 		{
@@ -99,28 +99,28 @@ internal partial class Module1
 	/// per-item cleanup. A null buffer is ignored.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tdh(uo* self, int* pBuf, uint nCount)
+	internal static unsafe bool IntArrayFreeBuffer(NativeIntArray* self, int* pBuf, uint nCount)
 	{
 		if (pBuf != null)
 		{
-			ycx((void*)pBuf);
+			DeleteArray((void*)pBuf);
 		}
 		return true;
 	}
 
 	/// <summary>
 	/// Changes the capacity of an array of 16-byte elements, each itself an array header. Elements
-	/// are deep-copied with tde rather than by memcpy, so each gets its own buffer. Equal or
+	/// are deep-copied with IntArrayAssign rather than by memcpy, so each gets its own buffer. Equal or
 	/// negative lengths leave the array untouched.
 	/// </summary>
-	internal static unsafe uq* tdi(uq* self, int newLength)
+	internal static unsafe NativeSubIntArray* SubIntArraySetPhysicalLength(NativeSubIntArray* self, int newLength)
 	{
 		uint count;
-		uo* destination, source, oldBuffer;
+		NativeIntArray* destination, source, oldBuffer;
 		int physicalLength = *(int*)((nint)self + 4);
 		if (newLength != physicalLength && newLength >= 0)
 		{
-			oldBuffer = (uo*)*(int*)self;
+			oldBuffer = (NativeIntArray*)*(int*)self;
 			uint oldPhysicalLength = (uint)physicalLength;
 			*(int*)((nint)self + 4) = newLength;
 			*(int*)self = 0;
@@ -132,26 +132,26 @@ internal partial class Module1
 			}
 			// A new length of 0 allocates nothing and leaves the buffer pointer at 0. The old
 			// buffer is still released afterwards.
-			if (newLength != 0 && tdm(self))
+			if (newLength != 0 && SubIntArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
-				destination = (uo*)*(int*)self;
+				destination = (NativeIntArray*)*(int*)self;
 				if (count != 0u)
 				{
 					do
 					{
 						count = count - 1u;
-						tde(destination, source);
-						destination = (uo*)((nint)destination + 16);
-						source = (uo*)((nint)source + 16);
+						IntArrayAssign(destination, source);
+						destination = (NativeIntArray*)((nint)destination + 16);
+						source = (NativeIntArray*)((nint)source + 16);
 					}
 					while (count != 0u);
 				}
 			}
 			// The old buffer is released after the copy, whether or not the new allocation
 			// succeeded.
-			tdn(self, oldBuffer, oldPhysicalLength);
+			SubIntArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
@@ -161,7 +161,7 @@ internal partial class Module1
 	/// Copies 4-byte elements. memmove_s is used when both ranges lie in one buffer, because
 	/// memcpy_s is not defined for overlapping ranges.
 	/// </summary>
-	internal static unsafe void tdj(int* pDest, uint nBufLen, int* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void IntArrayCopyElements(int* pDest, uint nBufLen, int* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount > 0u)
 		{
@@ -177,10 +177,10 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Copies 16-byte headers one at a time through tde, walking forward from the first element.
+	/// Copies 16-byte headers one at a time through IntArrayAssign, walking forward from the first element.
 	/// The destination is tracked as a fixed byte offset from the source.
 	/// </summary>
-	internal static unsafe void tdk(uo* pDest, uint nCopyLen, uo* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void SubIntArrayCopyElements(NativeIntArray* pDest, uint nCopyLen, NativeIntArray* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount != 0u)
 		{
@@ -188,8 +188,8 @@ internal partial class Module1
 			do
 			{
 				nCount = nCount - 1u;
-				tde((uo*)(offset + (nint)pSource), pSource);
-				pSource = (uo*)((nint)pSource + 16);
+				IntArrayAssign((NativeIntArray*)(offset + (nint)pSource), pSource);
+				pSource = (NativeIntArray*)((nint)pSource + 16);
 			}
 			while (nCount != 0u);
 		}
@@ -199,7 +199,7 @@ internal partial class Module1
 	/// Resizes an array of 4-byte elements by allocating a new buffer, copying the kept items and
 	/// freeing the old buffer. Negative or unchanged lengths are ignored.
 	/// </summary>
-	internal static unsafe uo* tdl(uo* self, int newLength)
+	internal static unsafe NativeIntArray* IntArraySetPhysicalLength(NativeIntArray* self, int newLength)
 	{
 		uint count;
 		int* oldBuffer;
@@ -218,7 +218,7 @@ internal partial class Module1
 			}
 			// For example, capacity 10 with 7 items resized to 4 sets the logical length to 4 and
 			// copies 16 bytes into a 16-byte buffer.
-			if (newLength != 0 && tdg(self))
+			if (newLength != 0 && IntArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				capacity = (uint)(*(int*)((nint)self + 4));
@@ -228,13 +228,13 @@ internal partial class Module1
 					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
 				}
 			}
-			tdh(self, oldBuffer, oldPhysicalLength);
+			IntArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
 	}
 
-	internal static unsafe void tdp(uo* self)
+	internal static unsafe void IntArrayInitDefault(NativeIntArray* self)
 	{
 		tcw(self, 0, 8);
 	}
@@ -278,11 +278,11 @@ internal partial class Module1
 
 	/// <summary>
 	/// Allocates a normal GCHandle with no target and stores it as a 32-bit value in the first
-	/// field. The handle must be freed by tfg, or it stays allocated.
+	/// field. The handle must be freed by ResultBufferRootFree, or it stays allocated.
 	/// </summary>
 	[System.Security.SecuritySafeCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dhx* tff(dhx* self)
+	internal static unsafe ResultBufferGcRoot* ResultBufferRootInit(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
 		*(int*)self = (int)intPtr.ToPointer();
@@ -291,7 +291,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe void tfg(dhx* self)
+	internal static unsafe void ResultBufferRootFree(ResultBufferGcRoot* self)
 	{
 		// The field is zeroed after Free so later reads see 0 rather than a released handle.
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
@@ -306,7 +306,7 @@ internal partial class Module1
 	/// </summary>
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dhx* tfh(dhx* self, EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer value)
+	internal static unsafe ResultBufferGcRoot* ResultBufferRootAssign(ResultBufferGcRoot* self, EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer value)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -318,7 +318,7 @@ internal partial class Module1
 	/// Returns the current target, which is null if none has been set.
 	/// </summary>
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfi(dhx* self)
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer ResultBufferRootGet(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -326,7 +326,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer tfj(dhx* self)
+	internal static unsafe EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer ResultBufferRootDeref(ResultBufferGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -362,7 +362,7 @@ internal partial class Module1
 	/// Initialises an array header of 32-byte elements with an empty logical length. A buffer is
 	/// allocated only when the starting capacity is positive.
 	/// </summary>
-	internal static unsafe um* tgw(um* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe FullSubentPathArray* FullSubentPathArrayInit(FullSubentPathArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(int*)self = 0;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -370,25 +370,25 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			tha(self);
+			FullSubentPathArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void tgx(um* self)
+	internal static unsafe void FullSubentPathArrayDestroy(FullSubentPathArray* self)
 	{
-		thb(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+		FullSubentPathArrayFreeBuffer(self, (ZcDbFullSubentPath*)*(int*)self, (uint)(*(int*)((nint)self + 4)));
 	}
 
 	/// <summary>
 	/// Elements are 32 bytes wide. No bounds check is made against either length.
 	/// </summary>
-	internal static unsafe ZcDbFullSubentPath* tgy(um* self, int index)
+	internal static unsafe ZcDbFullSubentPath* FullSubentPathArrayAt(FullSubentPathArray* self, int index)
 	{
 		return (ZcDbFullSubentPath*)(index * 32 + *(int*)self);
 	}
 
-	internal static unsafe int tgz(um* self)
+	internal static unsafe int FullSubentPathArrayLength(FullSubentPathArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
@@ -457,7 +457,7 @@ internal partial class Module1
 	/// <summary>
 	/// The int at offset 12 is a bit set of pending flags. This ORs one in.
 	/// </summary>
-	internal static unsafe void tjd(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	internal static unsafe void GsReactorAddFlag(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
 	{
 		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) | flag;
 	}
@@ -466,7 +466,7 @@ internal partial class Module1
 	/// Clears the given bits. Returns true only when no flags remain set.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tje(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
+	internal static unsafe bool GsReactorRemoveFlag(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, int flag)
 	{
 		*(int*)((nint)self + 12) = *(int*)((nint)self + 12) & ~flag;
 		return (byte)(*(int*)((nint)self + 12) == 0 ? 1 : 0) != 0;
@@ -477,53 +477,53 @@ internal partial class Module1
 	/// is forwarded only while that handle has a live target, so it is dropped after the Manager is
 	/// cleared.
 	/// </summary>
-	internal static unsafe void tjf(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	internal static unsafe void GsReactorViewWasCreated(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
-			tjn((dlq*)manager).viewWasNew(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+			GsManagerRootDeref((GsManagerGcRoot*)manager).viewWasNew(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
 		}
 	}
 
-	internal static unsafe void tjg(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
+	internal static unsafe void GsReactorViewToBeDestroyed(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsView* pView)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
 			System.IntPtr intPtr = new System.IntPtr((void*)pView);
-			tjn((dlq*)manager).ViewToDestroy(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
+			GsManagerRootDeref((GsManagerGcRoot*)manager).ViewToDestroy(new EvnoTec.ZaldeLix.GraphicsSystem.ViewEventArgs(EvnoTec.ZaldeLix.GraphicsSystem.View.Create(intPtr, false, true)));
 		}
 	}
 
 	/// <summary>
 	/// Forwarding needs no view, so the event carries EventArgs.Empty.
 	/// </summary>
-	internal static unsafe void tjh(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
+	internal static unsafe void GsReactorGsToBeUnloaded(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self, ZcGsClassFactory* pClassFactory)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
-			tjn((dlq*)manager).GsToUnload(System.EventArgs.Empty);
+			GsManagerRootDeref((GsManagerGcRoot*)manager).GsToUnload(System.EventArgs.Empty);
 		}
 	}
 
-	internal static unsafe void tji(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
+	internal static unsafe void GsReactorConfigWasModified(EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* self)
 	{
 		EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl* manager = (EvnoTec.ZaldeLix.GraphicsSystem.CGsReactorImpl*)((nint)self + 8);
-		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)tjm((dlq*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
+		if ((EvnoTec.ZaldeLix.Runtime.DisposableWrapper)GsManagerRootGet((GsManagerGcRoot*)manager) != (EvnoTec.ZaldeLix.Runtime.DisposableWrapper)null)
 		{
-			tjn((dlq*)manager).ConfWasModi(System.EventArgs.Empty);
+			GsManagerRootDeref((GsManagerGcRoot*)manager).ConfWasModi(System.EventArgs.Empty);
 		}
 	}
 
 	/// <summary>
-	/// Same handle pattern as tff, but for a graphics Manager.
+	/// Same handle pattern as ResultBufferRootInit, but for a graphics Manager.
 	/// </summary>
 	[System.Diagnostics.DebuggerStepThrough]
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe dlq* tjj(dlq* self)
+	internal static unsafe GsManagerGcRoot* GsManagerRootInit(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = (System.IntPtr)System.Runtime.InteropServices.GCHandle.Alloc(null);
 		*(int*)self = (int)intPtr.ToPointer();
@@ -532,7 +532,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe void tjk(dlq* self)
+	internal static unsafe void GsManagerRootFree(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -542,7 +542,7 @@ internal partial class Module1
 
 	[System.Security.SecurityCritical]
 	[System.Diagnostics.DebuggerStepThrough]
-	internal static unsafe dlq* tjl(dlq* self, EvnoTec.ZaldeLix.GraphicsSystem.Manager value)
+	internal static unsafe GsManagerGcRoot* GsManagerRootAssign(GsManagerGcRoot* self, EvnoTec.ZaldeLix.GraphicsSystem.Manager value)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -551,7 +551,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjm(dlq* self)
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager GsManagerRootGet(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -559,7 +559,7 @@ internal partial class Module1
 	}
 
 	[System.Security.SecuritySafeCritical]
-	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager tjn(dlq* self)
+	internal static unsafe EvnoTec.ZaldeLix.GraphicsSystem.Manager GsManagerRootDeref(GsManagerGcRoot* self)
 	{
 		System.IntPtr intPtr = new System.IntPtr(*(int*)self);
 		System.Runtime.InteropServices.GCHandle gCHandle = (System.Runtime.InteropServices.GCHandle)intPtr;
@@ -623,7 +623,7 @@ internal partial class Module1
 
 	internal static unsafe void* tnu(uint size)
 	{
-		return yec(size);
+		return Allocate(size);
 	}
 
 	/// <summary>
@@ -633,7 +633,7 @@ internal partial class Module1
 	{
 		if (p != null)
 		{
-			yed(p);
+			DeleteSingle(p);
 		}
 	}
 
@@ -666,9 +666,9 @@ internal partial class Module1
 	/// Runs cleanup, then frees the object itself only when bit 0 of the flags is set. The pointer
 	/// is returned in either case.
 	/// </summary>
-	internal static unsafe void* toa(dqj* self, uint flags)
+	internal static unsafe void* DsdEntryArrayDeletingDestroy(DsdEntryArray* self, uint flags)
 	{
-		toc(self);
+		DsdEntryArrayDestroy(self);
 		if ((flags & 1u) != 0u)
 		{
 			delete((void*)self);
@@ -680,7 +680,7 @@ internal partial class Module1
 	/// Initialises an array header of 8-byte entries. A buffer is allocated only when the starting
 	/// capacity is positive.
 	/// </summary>
-	internal static unsafe dqj* tob(dqj* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe DsdEntryArray* DsdEntryArrayInit(DsdEntryArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(ZcPlDSDEntry**)((nint)self + 16) = null;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -688,17 +688,17 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			tok(self);
+			DsdEntryArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void toc(dqj* self)
+	internal static unsafe void DsdEntryArrayDestroy(DsdEntryArray* self)
 	{
-		tol(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
+		DsdEntryArrayFree(self, *(ZcPlDSDEntry**)((nint)self + 16), (uint)(*(int*)((nint)self + 4)));
 	}
 
-	internal static unsafe drh* tod(drh* self, int initPhysicalLength, int initGrowLength)
+	internal static unsafe StringPointerArray* StringPointerArrayInit(StringPointerArray* self, int initPhysicalLength, int initGrowLength)
 	{
 		*(int*)self = 0;
 		*(int*)((nint)self + 4) = initPhysicalLength;
@@ -706,25 +706,25 @@ internal partial class Module1
 		*(int*)((nint)self + 12) = initGrowLength;
 		if (initPhysicalLength > 0)
 		{
-			too(self);
+			StringPointerArrayAllocate(self);
 		}
 		return self;
 	}
 
-	internal static unsafe void toe(drh* self)
+	internal static unsafe void StringPointerArrayDestroy(StringPointerArray* self)
 	{
-		top(self, (char**)*(int*)self, (uint)(*(int*)((nint)self + 4)));
+		StringPointerArrayFreeBuffer(self, (char**)*(int*)self, (uint)(*(int*)((nint)self + 4)));
 	}
 
 	/// <summary>
 	/// String-pointer elements are 4 bytes wide. No bounds check is made.
 	/// </summary>
-	internal static unsafe char** tof(drh* self, int index)
+	internal static unsafe char** StringPointerArrayAt(StringPointerArray* self, int index)
 	{
 		return (char**)(index * 4 + *(int*)self);
 	}
 
-	internal static unsafe char** tog(drh* self, int index)
+	internal static unsafe char** StringPointerArrayAtConst(StringPointerArray* self, int index)
 	{
 		return (char**)(index * 4 + *(int*)self);
 	}
@@ -733,22 +733,22 @@ internal partial class Module1
 	/// Appends at the current logical length and returns the new last index. For example, with 3
 	/// items this returns 3.
 	/// </summary>
-	internal static unsafe int toh(drh* self, char** value)
+	internal static unsafe int StringPointerArrayAppend(StringPointerArray* self, char** value)
 	{
-		tom(self, *(int*)((nint)self + 8), value);
+		StringPointerArrayInsertAt(self, *(int*)((nint)self + 8), value);
 		return *(int*)((nint)self + 8) - 1;
 	}
 
-	internal static unsafe int toi(drh* self)
+	internal static unsafe int StringPointerArrayLength(StringPointerArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
 
 	/// <summary>
-	/// Same resize rules as tdl, for an array of 4-byte string pointers. Only the pointers are
+	/// Same resize rules as IntArraySetPhysicalLength, for an array of 4-byte string pointers. Only the pointers are
 	/// copied; the strings they point to are not.
 	/// </summary>
-	internal static unsafe drh* ton(drh* self, int newLength)
+	internal static unsafe StringPointerArray* StringPointerArraySetPhysicalLength(StringPointerArray* self, int newLength)
 	{
 		uint count;
 		char** oldBuffer;
@@ -765,7 +765,7 @@ internal partial class Module1
 			{
 				*(int*)((nint)self + 8) = newLength;
 			}
-			if (newLength != 0 && too(self))
+			if (newLength != 0 && StringPointerArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				capacity = (uint)(*(int*)((nint)self + 4));
@@ -775,14 +775,14 @@ internal partial class Module1
 					memcpy_s((void*)newBuffer, capacity << 2, (void*)oldBuffer, count << 2);
 				}
 			}
-			top(self, oldBuffer, oldPhysicalLength);
+			StringPointerArrayFreeBuffer(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool too(drh* self)
+	internal static unsafe bool StringPointerArrayAllocate(StringPointerArray* self)
 	{
 		void* buffer;
 		uint physicalLength = (uint)(*(int*)((nint)self + 4));
@@ -795,7 +795,7 @@ internal partial class Module1
 		{
 			byteCount = uint.MaxValue;
 		}
-		buffer = ydc(byteCount);
+		buffer = NewArray(byteCount);
 		*(int*)self = (int)buffer;
 		if (buffer == null)
 		{
@@ -807,16 +807,16 @@ internal partial class Module1
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool top(drh* self, char** pBuf, uint nCount)
+	internal static unsafe bool StringPointerArrayFreeBuffer(StringPointerArray* self, char** pBuf, uint nCount)
 	{
 		if (pBuf != null)
 		{
-			ycx((void*)pBuf);
+			DeleteArray((void*)pBuf);
 		}
 		return true;
 	}
 
-	internal static unsafe void tor(char** pDest, uint nBufLen, char** pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void StringPointerArrayCopyElements(char** pDest, uint nBufLen, char** pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount > 0u)
 		{
@@ -882,9 +882,9 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same assignment rules as tde, but entries are copied one at a time with ygk in 8-byte steps.
+	/// Same assignment rules as IntArrayAssign, but entries are copied one at a time with AssignDsdEntry in 8-byte steps.
 	/// </summary>
-	internal static unsafe dqj* trq(dqj* self, dqj* source)
+	internal static unsafe DsdEntryArray* DsdEntryArrayAssign(DsdEntryArray* self, DsdEntryArray* source)
 	{
 		if ((nint)self != (nint)source)
 		{
@@ -906,11 +906,11 @@ internal partial class Module1
 					oldBuffer = *(ZcPlDSDEntry**)((nint)self + 16);
 					if (oldBuffer != null)
 					{
-						tol(self, oldBuffer, (uint)physicalLength);
+						DsdEntryArrayFree(self, oldBuffer, (uint)physicalLength);
 						*(ZcPlDSDEntry**)((nint)self + 16) = null;
 					}
 					*(int*)((nint)self + 4) = *(int*)((nint)source + 8);
-					if (!tok(self))
+					if (!DsdEntryArrayAllocate(self))
 					{
 						return self;
 					}
@@ -925,7 +925,7 @@ internal partial class Module1
 					do
 					{
 						count = count - 1u;
-						ygk(destination, sourceEntry);
+						AssignDsdEntry(destination, sourceEntry);
 						destination = (ZcPlDSDEntry*)((nint)destination + 8);
 						sourceEntry = (ZcPlDSDEntry*)((nint)sourceEntry + 8);
 					}
@@ -936,18 +936,18 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe int trr(dqj* self, ZcPlDSDEntry* value)
+	internal static unsafe int DsdEntryArrayAppend(DsdEntryArray* self, ZcPlDSDEntry* value)
 	{
-		trs(self, *(int*)((nint)self + 8), value);
+		DsdEntryArrayInsertAt(self, *(int*)((nint)self + 8), value);
 		return *(int*)((nint)self + 8) - 1;
 	}
 
 	/// <summary>
-	/// Removes one entry by shifting later entries left with ygk. An empty array or an out-of-range
+	/// Removes one entry by shifting later entries left with AssignDsdEntry. An empty array or an out-of-range
 	/// index leaves it unchanged. For example, length 5 with index 1 moves 3 entries and leaves
 	/// length 4.
 	/// </summary>
-	internal static unsafe dqj* trt(dqj* self, int index)
+	internal static unsafe DsdEntryArray* DsdEntryArrayRemoveAt(DsdEntryArray* self, int index)
 	{
 		uint count;
 		int length = *(int*)((nint)self + 8);
@@ -978,7 +978,7 @@ internal partial class Module1
 						do
 						{
 							count = count - 1u;
-							ygk(destination, source);
+							AssignDsdEntry(destination, source);
 							destination = (ZcPlDSDEntry*)((nint)destination + 8);
 							source = (ZcPlDSDEntry*)((nint)source + 8);
 						}
@@ -996,7 +996,7 @@ internal partial class Module1
 	/// Removes the inclusive range from startIndex to endIndex. The indices are not validated. If
 	/// the range reaches the last entry, the array is simply truncated to startIndex.
 	/// </summary>
-	internal static unsafe dqj* tru(dqj* self, int startIndex, int endIndex)
+	internal static unsafe DsdEntryArray* DsdEntryArrayRemoveSubArray(DsdEntryArray* self, int startIndex, int endIndex)
 	{
 		uint count;
 		ZcPlDSDEntry* destination, source;
@@ -1019,7 +1019,7 @@ internal partial class Module1
 			do
 			{
 				count = count - 1u;
-				ygk(destination, source);
+				AssignDsdEntry(destination, source);
 				destination = (ZcPlDSDEntry*)((nint)destination + 8);
 				source = (ZcPlDSDEntry*)((nint)source + 8);
 			}
@@ -1029,26 +1029,26 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe int trv(dqj* self)
+	internal static unsafe int DsdEntryArrayLength(DsdEntryArray* self)
 	{
 		return *(int*)((nint)self + 8);
 	}
 
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool trw(dqj* self)
+	internal static unsafe bool DsdEntryArrayIsEmpty(DsdEntryArray* self)
 	{
 		return (byte)(*(int*)((nint)self + 8) == 0 ? 1 : 0) != 0;
 	}
 
-	internal static unsafe ZcPlDSDEntry* trx(dqj* self)
+	internal static unsafe ZcPlDSDEntry* DsdEntryArrayBuffer(DsdEntryArray* self)
 	{
 		return *(ZcPlDSDEntry**)((nint)self + 16);
 	}
 
 	/// <summary>
-	/// Copies 8-byte entries forward one at a time with ygk.
+	/// Copies 8-byte entries forward one at a time with AssignDsdEntry.
 	/// </summary>
-	internal static unsafe void trz(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
+	internal static unsafe void DsdEntryArrayCopyEntries(ZcPlDSDEntry* pDest, uint nCopyLen, ZcPlDSDEntry* pSource, uint nCount, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bMove, [System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool bSameBuffer)
 	{
 		if (nCount != 0u)
 		{
@@ -1056,7 +1056,7 @@ internal partial class Module1
 			do
 			{
 				nCount = nCount - 1u;
-				ygk((ZcPlDSDEntry*)(offset + (nint)pSource), pSource);
+				AssignDsdEntry((ZcPlDSDEntry*)(offset + (nint)pSource), pSource);
 				pSource = (ZcPlDSDEntry*)((nint)pSource + 8);
 			}
 			while (nCount != 0u);
@@ -1064,9 +1064,9 @@ internal partial class Module1
 	}
 
 	/// <summary>
-	/// Same resize rules as tdi, with 8-byte entries copied by ygk.
+	/// Same resize rules as SubIntArraySetPhysicalLength, with 8-byte entries copied by AssignDsdEntry.
 	/// </summary>
-	internal static unsafe dqj* tsa(dqj* self, int newLength)
+	internal static unsafe DsdEntryArray* DsdEntryArraySetPhysicalLength(DsdEntryArray* self, int newLength)
 	{
 		uint count;
 		ZcPlDSDEntry* destination, source, oldBuffer;
@@ -1081,7 +1081,7 @@ internal partial class Module1
 			{
 				*(int*)((nint)self + 8) = newLength;
 			}
-			if (newLength != 0 && tok(self))
+			if (newLength != 0 && DsdEntryArrayAllocate(self))
 			{
 				count = (uint)(*(int*)((nint)self + 8));
 				source = oldBuffer;
@@ -1091,14 +1091,14 @@ internal partial class Module1
 					do
 					{
 						count = count - 1u;
-						ygk(destination, source);
+						AssignDsdEntry(destination, source);
 						destination = (ZcPlDSDEntry*)((nint)destination + 8);
 						source = (ZcPlDSDEntry*)((nint)source + 8);
 					}
 					while (count != 0u);
 				}
 			}
-			tol(self, oldBuffer, oldPhysicalLength);
+			DsdEntryArrayFree(self, oldBuffer, oldPhysicalLength);
 			return self;
 		}
 		return self;
@@ -1109,7 +1109,7 @@ internal partial class Module1
 	/// considered.
 	/// </summary>
 	[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
-	internal static unsafe bool tsb(dqj* self, int index)
+	internal static unsafe bool DsdEntryArrayIsValidIndex(DsdEntryArray* self, int index)
 	{
 		int isValid;
 		if (index >= 0 && index < *(int*)((nint)self + 8))
