@@ -25,14 +25,20 @@ Module BoundaryObject_Module
         While startIdx <> endIdx
 
             Dim pt As Point2d = cpl.GetPoint2dAt(startIdx)
-            Dim bulge As Double = cpl.GetBulgeAt(startIdx)
+            Dim bulge As Double
+            If stepDir = 1 Then
+                bulge = cpl.GetBulgeAt(startIdx - 1)
+            Else
+                bulge = -cpl.GetBulgeAt(startIdx)
+            End If
 
             If bAppToStart Then
                 ' Prepending one vertex at a time reverses the visited order, so the new piece
                 ' reads correctly ahead of pline's start.
-                pline.AddVertexAt(0, pt, bulge, 0, 0)
+                pline.AddVertexAt(0, pt, -bulge, 0, 0)
             Else
-                pline.AddVertexAt(pline.NumberOfVertices, pt, bulge, 0, 0)
+                pline.SetBulgeAt(pline.NumberOfVertices - 1, bulge)
+                pline.AddVertexAt(pline.NumberOfVertices, pt, 0, 0, 0)
             End If
 
             startIdx += stepDir
@@ -103,8 +109,8 @@ Module BoundaryObject_Module
             ' The step is 1/50 of the parameter range. If that step spans under 1 unit of length,
             ' the parameter at 1 unit is used instead, capped at a third of the range.
             Dim delta As Double = (crv.EndParam - crv.StartParam) / 50.0
-            If crv.GetDistanceAtParameter(delta) < 1.0 Then
-                delta = crv.GetParameterAtDistance(1.0)
+            If crv.GetDistanceAtParameter(crv.StartParam + delta) < 1.0 Then
+                delta = crv.GetParameterAtDistance(1.0) - crv.StartParam
                 If delta > ((crv.EndParam - crv.StartParam) / 3.0) Then
                     delta = (crv.EndParam - crv.StartParam) / 3.0
                 End If
