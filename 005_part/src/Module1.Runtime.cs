@@ -94,10 +94,10 @@ internal partial class Module1
     internal static uint __native_vcclrit_reason = uint.MaxValue;
 
     internal static __enative_startup_state __native_startup_state;
-    internal static bool wo;
-    internal static bool wp;
-    internal static bool wq;
-    internal static bool wu;
+    internal static bool PerProcessInitialized;
+    internal static bool DomainInitialized;
+    internal static bool NativeInitialized;
+    internal static bool OwnsNativeStartup;
     internal static int DomainCount;
     internal static uint __exit_list_size;
     internal unsafe static delegate*<void>* __onexitbegin_m;
@@ -106,24 +106,24 @@ internal partial class Module1
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern bool aaa();
+    internal static extern bool HasPerProcessState();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static extern bool aab();
+    internal static extern bool HasNativeState();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void aae();
+    internal static extern void RunDefaultDomainInitialization();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal unsafe static extern void aas(LanguageSupport* support);
+    internal unsafe static extern void InitializeLanguageSupport(LanguageSupport* support);
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-    internal static extern void aav();
+    internal static extern void UninitializeDefaultDomain();
 
     [SuppressUnmanagedCodeSecurity]
     [MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]

@@ -1329,13 +1329,13 @@ internal partial class Module1
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool NeedsDomainInitialization()
 	{
-		return (aaa() && !wo) || (aab() && !wq && __native_startup_state == __enative_startup_state.__uninitialized);
+		return (HasPerProcessState() && !PerProcessInitialized) || (HasNativeState() && !NativeInitialized && __native_startup_state == __enative_startup_state.__uninitialized);
 	}
 
 	[return: MarshalAs(UnmanagedType.U1)]
 	internal static bool HasDomainInitialized()
 	{
-		return wp;
+		return DomainInitialized;
 	}
 
 	internal static void ResetInitialized()
@@ -1381,7 +1381,7 @@ internal partial class Module1
 	internal unsafe static void InitializeDefaultDomain(LanguageSupport* support)
 	{
 		SetGCHandleTarget((GCHandleHolder*)support, "The C++ module failed to load while attempting to initialize the default appdomain.\n");
-		aae();
+		RunDefaultDomainInitialization();
 	}
 
 	/// <summary>
@@ -1409,14 +1409,14 @@ internal partial class Module1
 	internal unsafe static int UninitializeDefaultDomainCallback(void* cookie)
 	{
 		_exit_callback();
-		wo = false;
-		if (wu)
+		PerProcessInitialized = false;
+		if (OwnsNativeStartup)
 		{
 			_cexit();
 			__native_startup_state = __enative_startup_state.__uninitialized;
-			wu = false;
+			OwnsNativeStartup = false;
 		}
-		wq = false;
+		NativeInitialized = false;
 		return 0;
 	}
 
@@ -1437,7 +1437,7 @@ internal partial class Module1
 			UninitializeAppDomain();
 			if (lastDomain)
 			{
-				aav();
+				UninitializeDefaultDomain();
 			}
 		}
 	}
@@ -1457,7 +1457,7 @@ internal partial class Module1
 			UninitializeAppDomain();
 			if (lastDomain)
 			{
-				aav();
+				UninitializeDefaultDomain();
 			}
 		}
 		catch (Exception nestedException)
@@ -1506,7 +1506,7 @@ internal partial class Module1
 				Interlocked.Increment(ref DomainCount);
 				countIncremented = true;
 			}
-			aas(support);
+			InitializeLanguageSupport(support);
 		}
 		catch (Exception exception)
 		{
