@@ -213,12 +213,12 @@ unsafe internal partial class Module1
         return (Editor)gcHandle.Target;
     }
 
-    internal static unsafe PointMonitorEventHandler GetPointMonitorHandler(yb* a)
+    internal static unsafe PointMonitorEventHandler GetPointMonitorHandler(PointMonitorRootHolder* a)
     {
         return Module1.PointMonitorRootGet((PointMonitorGcRoot*)((byte*)a + 8L));
     }
 
-    internal static unsafe void SetPointMonitorHandler(yb* a, PointMonitorEventHandler pRCW)
+    internal static unsafe void SetPointMonitorHandler(PointMonitorRootHolder* a, PointMonitorEventHandler pRCW)
     {
         Module1.PointMonitorRootAssign((PointMonitorGcRoot*)((byte*)a + 8L), pRCW);
     }
@@ -672,7 +672,7 @@ unsafe internal partial class Module1
 
     internal static unsafe void DestroyJigEntity(ZcMgJigEntity* a)
     {
-        rkl((avp*)a);
+        rkl((DrawJigRootHolder*)a);
     }
 
     internal static unsafe ZcDbEntity* DrawJigEntity(ZcMgDrawJig* a)
@@ -717,22 +717,22 @@ unsafe internal partial class Module1
         return 1;
     }
 
-    internal static unsafe Jig GetJig(avo* a)
+    internal static unsafe Jig GetJig(JigRootHolder* a)
     {
         return JigRootGet((JigGcRoot*)((byte*)a + 8L));
     }
 
-    internal static unsafe void SetJig(avo* a, Jig pRCW)
+    internal static unsafe void SetJig(JigRootHolder* a, Jig pRCW)
     {
         JigRootAssign((JigGcRoot*)((byte*)a + 8L), pRCW);
     }
 
-    internal static unsafe DrawJig GetDrawJig(avp* a)
+    internal static unsafe DrawJig GetDrawJig(DrawJigRootHolder* a)
     {
         return DrawJigRootGet((DrawJigGcRoot*)((byte*)a + 8L));
     }
 
-    internal static unsafe void SetDrawJig(avp* a, DrawJig pRCW)
+    internal static unsafe void SetDrawJig(DrawJigRootHolder* a, DrawJig pRCW)
     {
         DrawJigRootAssign((DrawJigGcRoot*)((byte*)a + 8L), pRCW);
     }

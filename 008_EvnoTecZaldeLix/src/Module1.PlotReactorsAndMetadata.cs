@@ -212,7 +212,7 @@ internal partial class Module1
 
     internal static void InitializeMpr() => mpr = mpu * 7.0;
 
-    internal static unsafe std.eyu* ConstructNameValueVector(std.eyu* vector)
+    internal static unsafe std.NameValueVector* ConstructNameValueVector(std.NameValueVector* vector)
     {
         *(int*)vector = 0;
         *(int*)((byte*)vector + 4) = 0;
@@ -227,7 +227,7 @@ internal partial class Module1
     /// 0x1018 the index is 3. Layout: first at +0, last at +4, end of capacity at +8, allocator at
     /// +12.
     /// </summary>
-    internal static unsafe void PushBackNameValue(std.eyu* vector, ZcNameValuePair* _Val)
+    internal static unsafe void PushBackNameValue(std.NameValueVector* vector, ZcNameValuePair* _Val)
     {
         uint last = (uint)(*(int*)((byte*)vector + 4));
         bool inside = !((uint)_Val >= last) && !((uint)(*(int*)vector) > (uint)_Val);
@@ -242,7 +242,7 @@ internal partial class Module1
             }
             // The new pair is built in the slot at last, copying from the element rebuilt from the
             // saved index. last then advances by one 8-byte element.
-            ConstructNameValueCopy((std.eyw*)((byte*)vector + 12), (ZcNameValuePair*)(*(int*)((byte*)vector + 4)), (ZcNameValuePair*)((int)(index * 8u) + *(int*)vector));
+            ConstructNameValueCopy((std.NameValueAllocator*)((byte*)vector + 12), (ZcNameValuePair*)(*(int*)((byte*)vector + 4)), (ZcNameValuePair*)((int)(index * 8u) + *(int*)vector));
             *(int*)((byte*)vector + 4) += 8;
         }
         else
@@ -251,20 +251,20 @@ internal partial class Module1
             {
                 uqy(vector, 1u);
             }
-            ConstructNameValueCopy((std.eyw*)((byte*)vector + 12), (ZcNameValuePair*)(*(int*)((byte*)vector + 4)), _Val);
+            ConstructNameValueCopy((std.NameValueAllocator*)((byte*)vector + 12), (ZcNameValuePair*)(*(int*)((byte*)vector + 4)), _Val);
             *(int*)((byte*)vector + 4) += 8;
         }
     }
 
-    internal static unsafe void DestroyNameValueVector(std.eyu* vector) => TidyNameValueVector(vector);
+    internal static unsafe void DestroyNameValueVector(std.NameValueVector* vector) => TidyNameValueVector(vector);
 
-    internal static unsafe std.eyv* GetNameValueVectorBegin(std.eyu* vector, std.eyv* iterator)
+    internal static unsafe std.NameValueIterator* GetNameValueVectorBegin(std.NameValueVector* vector, std.NameValueIterator* iterator)
     {
         *(int*)iterator = *(int*)vector;
         return iterator;
     }
 
-    internal static unsafe std.eyv* GetNameValueVectorEnd(std.eyu* vector, std.eyv* iterator)
+    internal static unsafe std.NameValueIterator* GetNameValueVectorEnd(std.NameValueVector* vector, std.NameValueIterator* iterator)
     {
         *(int*)iterator = *(int*)((byte*)vector + 4);
         return iterator;
@@ -273,18 +273,18 @@ internal partial class Module1
     /// <summary>
     /// There is no range check. Callers must keep _Pos below the size.
     /// </summary>
-    internal static unsafe ZcNameValuePair* GetNameValueAt(std.eyu* vector, uint _Pos) => (ZcNameValuePair*)((int)(_Pos * 8u) + *(int*)vector);
+    internal static unsafe ZcNameValuePair* GetNameValueAt(std.NameValueVector* vector, uint _Pos) => (ZcNameValuePair*)((int)(_Pos * 8u) + *(int*)vector);
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool NameValueIteratorsDiffer(std.exw* iterator, std.exw* _Right) => *(int*)iterator != *(int*)_Right;
+    internal static unsafe bool NameValueIteratorsDiffer(std.NameValueConstIterator* iterator, std.NameValueConstIterator* _Right) => *(int*)iterator != *(int*)_Right;
 
-    internal static unsafe std.exw* GetNameValueVectorBegin(std.eyu* vector, std.exw* iterator)
+    internal static unsafe std.NameValueConstIterator* GetNameValueVectorBegin(std.NameValueVector* vector, std.NameValueConstIterator* iterator)
     {
         *(int*)iterator = *(int*)vector;
         return iterator;
     }
 
-    internal static unsafe std.exw* GetNameValueVectorEnd(std.eyu* vector, std.exw* iterator)
+    internal static unsafe std.NameValueConstIterator* GetNameValueVectorEnd(std.NameValueVector* vector, std.NameValueConstIterator* iterator)
     {
         *(int*)iterator = *(int*)((byte*)vector + 4);
         return iterator;
@@ -294,17 +294,17 @@ internal partial class Module1
     /// The byte distance between first and last divided by 8 gives the count, so 24 bytes means 3
     /// pairs.
     /// </summary>
-    internal static unsafe uint GetNameValueVectorSize(std.eyu* vector) => (uint)(*(int*)((byte*)vector + 4) - *(int*)vector >> 3);
+    internal static unsafe uint GetNameValueVectorSize(std.NameValueVector* vector) => (uint)(*(int*)((byte*)vector + 4) - *(int*)vector >> 3);
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool IsInsideNameValueVector(std.eyu* vector, ZcNameValuePair* _Ptr) => !((uint)_Ptr >= (uint)(*(int*)((byte*)vector + 4))) && !((uint)(*(int*)vector) > (uint)_Ptr);
+    internal static unsafe bool IsInsideNameValueVector(std.NameValueVector* vector, ZcNameValuePair* _Ptr) => !((uint)_Ptr >= (uint)(*(int*)((byte*)vector + 4))) && !((uint)(*(int*)vector) > (uint)_Ptr);
 
     /// <summary>
     /// Each pair is destroyed before the storage is freed. Then all three pointers are zeroed, so a
     /// second call or a later push starts from empty. A vector with no storage only gets the
     /// zeroing.
     /// </summary>
-    internal static unsafe void TidyNameValueVector(std.eyu* vector)
+    internal static unsafe void TidyNameValueVector(std.NameValueVector* vector)
     {
         if (0 != *(int*)vector)
         {
@@ -313,10 +313,10 @@ internal partial class Module1
             ZcNameValuePair* current = (ZcNameValuePair*)(*(int*)vector);
             if (current != last)
             {
-                std.eyu* allocator = (std.eyu*)((byte*)vector + 12);
+                std.NameValueVector* allocator = (std.NameValueVector*)((byte*)vector + 12);
                 do
                 {
-                    DestroyNameValueInAllocator((std.eyw*)allocator, current);
+                    DestroyNameValueInAllocator((std.NameValueAllocator*)allocator, current);
                     current = (ZcNameValuePair*)((byte*)current + 8);
                 }
                 while (current != last);
@@ -328,9 +328,9 @@ internal partial class Module1
         *(int*)((byte*)vector + 8) = 0;
     }
 
-    internal static unsafe void OrphanNameValueRange(std.eyu* vector, ZcNameValuePair* first, ZcNameValuePair* last) { }
+    internal static unsafe void OrphanNameValueRange(std.NameValueVector* vector, ZcNameValuePair* first, ZcNameValuePair* last) { }
 
-    internal static unsafe std.eyy* ConstructNameValueVectorValue(std.eyy* vectorValue, std.eyw* _Al)
+    internal static unsafe std.NameValueVectorVal* ConstructNameValueVectorValue(std.NameValueVectorVal* vectorValue, std.NameValueAllocator* _Al)
     {
         *(int*)vectorValue = 0;
         *(int*)((byte*)vectorValue + 4) = 0;
@@ -338,14 +338,14 @@ internal partial class Module1
         return vectorValue;
     }
 
-    internal static unsafe void DestroyNameValueVectorValue(std.eyy* vectorValue) { }
+    internal static unsafe void DestroyNameValueVectorValue(std.NameValueVectorVal* vectorValue) { }
 
-    internal static unsafe std.eyw* ConstructNameValueAllocator(std.eyw* allocator) => allocator;
+    internal static unsafe std.NameValueAllocator* ConstructNameValueAllocator(std.NameValueAllocator* allocator) => allocator;
 
     [SpecialName]
-    internal static unsafe std.eyw* ConstructNameValueAllocator(std.eyw* allocator, std.eyw* other) => allocator;
+    internal static unsafe std.NameValueAllocator* ConstructNameValueAllocator(std.NameValueAllocator* allocator, std.NameValueAllocator* other) => allocator;
 
-    internal static unsafe std.eyv* ConstructNameValueIterator(std.eyv* iterator, ZcNameValuePair* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std.NameValueIterator* ConstructNameValueIterator(std.NameValueIterator* iterator, ZcNameValuePair* _Parg, std._Container_base0* _Pvector)
     {
         *(int*)iterator = (int)_Parg;
         return iterator;
@@ -354,35 +354,35 @@ internal partial class Module1
     /// <summary>
     /// Iterators are bare element pointers, so stepping one element adds 8 bytes.
     /// </summary>
-    internal static unsafe std.eyv* IncrementNameValueIterator(std.eyv* iterator)
+    internal static unsafe std.NameValueIterator* IncrementNameValueIterator(std.NameValueIterator* iterator)
     {
         *(int*)iterator = *(int*)iterator + 8;
         return iterator;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool NameValueIteratorsEqual(std.exw* iterator, std.exw* _Right) => *(int*)iterator == *(int*)_Right;
+    internal static unsafe bool NameValueIteratorsEqual(std.NameValueConstIterator* iterator, std.NameValueConstIterator* _Right) => *(int*)iterator == *(int*)_Right;
 
     /// <summary>
     /// Capacity uses the end-of-capacity pointer at +8 rather than last.
     /// </summary>
-    internal static unsafe uint GetNameValueVectorCapacity(std.eyu* vector) => (uint)(*(int*)((byte*)vector + 8) - *(int*)vector >> 3);
+    internal static unsafe uint GetNameValueVectorCapacity(std.NameValueVector* vector) => (uint)(*(int*)((byte*)vector + 8) - *(int*)vector >> 3);
 
     /// <summary>
     /// 536870911 is uint.MaxValue / 8 rounded down, the most 8-byte pairs whose total byte size
     /// still fits in 32 bits.
     /// </summary>
-    internal static unsafe uint GetNameValueVectorMaxSize(std.eyu* vector) => 536870911u;
+    internal static unsafe uint GetNameValueVectorMaxSize(std.NameValueVector* vector) => 536870911u;
 
-    internal static unsafe void DestroyNameValueRange(std.eyu* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last)
+    internal static unsafe void DestroyNameValueRange(std.NameValueVector* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last)
     {
         ZcNameValuePair* current = _First;
         if (_First != _Last)
         {
-            std.eyu* allocator = (std.eyu*)((byte*)vector + 12);
+            std.NameValueVector* allocator = (std.NameValueVector*)((byte*)vector + 12);
             do
             {
-                DestroyNameValueInAllocator((std.eyw*)allocator, current);
+                DestroyNameValueInAllocator((std.NameValueAllocator*)allocator, current);
                 current = (ZcNameValuePair*)((byte*)current + 8);
             }
             while (current != _Last);
@@ -394,7 +394,7 @@ internal partial class Module1
     /// 536870911 limit, grown becomes 0 and the requested _Count is used instead. The result is
     /// never below _Count.
     /// </summary>
-    internal static unsafe uint GetNameValueGrowCapacity(std.eyu* vector, uint _Count)
+    internal static unsafe uint GetNameValueGrowCapacity(std.NameValueVector* vector, uint _Count)
     {
         uint capacity = (uint)(*(int*)((byte*)vector + 8) - *(int*)vector >> 3);
         uint half = capacity >> 1;
@@ -415,27 +415,27 @@ internal partial class Module1
         return result;
     }
 
-    internal static unsafe void DeallocateNameValues(std.eyw* allocator, ZcNameValuePair* _Ptr, uint __unnamed001) => delete((void*)_Ptr);
+    internal static unsafe void DeallocateNameValues(std.NameValueAllocator* allocator, ZcNameValuePair* _Ptr, uint __unnamed001) => delete((void*)_Ptr);
 
-    internal static unsafe ZcNameValuePair* AllocateNameValues(std.eyw* allocator, uint _Count) => ury(_Count, null);
+    internal static unsafe ZcNameValuePair* AllocateNameValues(std.NameValueAllocator* allocator, uint _Count) => ury(_Count, null);
 
-    internal static unsafe std.exw* ConstructNameValueIterator(std.exw* iterator, ZcNameValuePair* _Parg, std._Container_base0* _Pvector)
+    internal static unsafe std.NameValueConstIterator* ConstructNameValueIterator(std.NameValueConstIterator* iterator, ZcNameValuePair* _Parg, std._Container_base0* _Pvector)
     {
         *(int*)iterator = (int)_Parg;
         return iterator;
     }
 
-    internal static unsafe std.exw* IncrementNameValueIterator(std.exw* iterator)
+    internal static unsafe std.NameValueConstIterator* IncrementNameValueIterator(std.NameValueConstIterator* iterator)
     {
         *(int*)iterator = *(int*)iterator + 8;
         return iterator;
     }
 
-    internal static unsafe void CheckNameValueIteratorsCompatible(std.exw* iterator, std.exw* other) { }
+    internal static unsafe void CheckNameValueIteratorsCompatible(std.NameValueConstIterator* iterator, std.NameValueConstIterator* other) { }
 
-    internal static unsafe uint GetNameValueAllocatorMaxSize(std.eyw* allocator) => 536870911u;
+    internal static unsafe uint GetNameValueAllocatorMaxSize(std.NameValueAllocator* allocator) => 536870911u;
 
-    internal static unsafe ZcNameValuePair* CopyNameValuesUninitialized(std.eyu* vector, std.exw _First, std.exw _Last, ZcNameValuePair* _Ptr) => use(_First, _Last, _Ptr, (std.eyw*)((byte*)vector + 12), default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* CopyNameValuesUninitialized(std.NameValueVector* vector, std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Ptr) => use(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), default(std._Nonscalar_ptr_iterator_tag));
 
     internal static unsafe ZcNameValuePair* GetNameValueAddress(ZcNameValuePair* _Val) => _Val;
 
@@ -446,7 +446,7 @@ internal partial class Module1
     /// pair onto itself is skipped. If either call throws, the finally block calls the two-argument
     /// delete on the destination before the exception continues.
     /// </summary>
-    internal static unsafe void ConstructNameValueCopy(std.eyw* _Alval, ZcNameValuePair* _Pdest, ZcNameValuePair* _Src)
+    internal static unsafe void ConstructNameValueCopy(std.NameValueAllocator* _Alval, ZcNameValuePair* _Pdest, ZcNameValuePair* _Src)
     {
         ZcNameValuePair* target = _Pdest;
         bool constructed = false;
@@ -473,9 +473,9 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcNameValuePair* MoveNameValuesUninitialized(std.eyu* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Ptr) => usg(_First, _Last, _Ptr, (std.eyw*)((byte*)vector + 12), 0, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* MoveNameValuesUninitialized(std.NameValueVector* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Ptr) => usg(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), 0, default(std._Nonscalar_ptr_iterator_tag));
 
-    internal static unsafe void DestroyNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, std.eyw* _Al)
+    internal static unsafe void DestroyNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, std.NameValueAllocator* _Al)
     {
         ZcNameValuePair* current = _First;
         if (_First != _Last)
@@ -492,7 +492,7 @@ internal partial class Module1
     /// <summary>
     /// Same construction rules as ConstructNameValueCopy.
     /// </summary>
-    internal static unsafe void ConstructNameValueInAllocator(std.eyw* allocator, ZcNameValuePair* _Ptr, ZcNameValuePair* _Val)
+    internal static unsafe void ConstructNameValueInAllocator(std.NameValueAllocator* allocator, ZcNameValuePair* _Ptr, ZcNameValuePair* _Val)
     {
         ZcNameValuePair* target = _Ptr;
         bool constructed = false;
@@ -519,16 +519,16 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcNameValuePair* UninitializedCopyNameValues(std.exw _First, std.exw _Last, ZcNameValuePair* _Dest, std.eyw* _Al) => use(_First, _Last, _Dest, _Al, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* UninitializedCopyNameValues(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => use(_First, _Last, _Dest, _Al, default(std._Nonscalar_ptr_iterator_tag));
 
-    internal static unsafe ZcNameValuePair* UninitializedMoveNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.eyw* _Al) => usg(_First, _Last, _Dest, _Al, 0, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* UninitializedMoveNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => usg(_First, _Last, _Dest, _Al, 0, default(std._Nonscalar_ptr_iterator_tag));
 
     internal static unsafe std._Nonscalar_ptr_iterator_tag GetNameValuePointerCategory(ZcNameValuePair* first, ZcNameValuePair* second)
     {
         return default(std._Nonscalar_ptr_iterator_tag);
     }
 
-    internal static unsafe void DestroyNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, std.eyw* _Al, std._Nonscalar_ptr_iterator_tag __unnamed003)
+    internal static unsafe void DestroyNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, std.NameValueAllocator* _Al, std._Nonscalar_ptr_iterator_tag __unnamed003)
     {
         if (_First != _Last)
         {
@@ -541,7 +541,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe std._Nonscalar_ptr_iterator_tag GetNameValueIteratorCategory(std.exw* iterator, ZcNameValuePair** pointer)
+    internal static unsafe std._Nonscalar_ptr_iterator_tag GetNameValueIteratorCategory(std.NameValueConstIterator* iterator, ZcNameValuePair** pointer)
     {
         return default(std._Nonscalar_ptr_iterator_tag);
     }
@@ -552,7 +552,7 @@ internal partial class Module1
     /// Same release rule as DestroyNameValuePair. A destroyed pair's slots still hold the old
     /// pointers, so it must not be destroyed twice.
     /// </summary>
-    internal static unsafe void DestroyNameValueInAllocator(std.eyw* _Alval, ZcNameValuePair* _Pdest)
+    internal static unsafe void DestroyNameValueInAllocator(std.NameValueAllocator* _Alval, ZcNameValuePair* _Pdest)
     {
         uint name = (uint)(*(int*)_Pdest);
         if (name != 0u)
@@ -566,7 +566,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe void DestroyNameValueAt(std.eyw* allocator, ZcNameValuePair* _Ptr)
+    internal static unsafe void DestroyNameValueAt(std.NameValueAllocator* allocator, ZcNameValuePair* _Ptr)
     {
         uint name = (uint)(*(int*)_Ptr);
         if (name != 0u)
@@ -580,12 +580,12 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcNameValuePair* DereferenceNameValueIterator(std.exw* iterator) => (ZcNameValuePair*)(*(int*)iterator);
+    internal static unsafe ZcNameValuePair* DereferenceNameValueIterator(std.NameValueConstIterator* iterator) => (ZcNameValuePair*)(*(int*)iterator);
 
     /// <summary>
     /// Same construction rules as ConstructNameValueCopy.
     /// </summary>
-    internal static unsafe void ConstructNameValueFromSource(std.eyw* _Alval, ZcNameValuePair* _Pdest, ZcNameValuePair* _Src)
+    internal static unsafe void ConstructNameValueFromSource(std.NameValueAllocator* _Alval, ZcNameValuePair* _Pdest, ZcNameValuePair* _Src)
     {
         ZcNameValuePair* place = _Pdest;
         ZcNameValuePair* target = _Pdest;
@@ -653,7 +653,7 @@ internal partial class Module1
     /// <summary>
     /// Same construction rules as ConstructNameValueCopy.
     /// </summary>
-    internal static unsafe void ConstructNameValueAt(std.eyw* allocator, ZcNameValuePair* _Ptr, ZcNameValuePair* _Val)
+    internal static unsafe void ConstructNameValueAt(std.NameValueAllocator* allocator, ZcNameValuePair* _Ptr, ZcNameValuePair* _Val)
     {
         ZcNameValuePair* place = _Ptr;
         ZcNameValuePair* target = _Ptr;
@@ -770,7 +770,7 @@ internal partial class Module1
     /// starts at 0 so psq allocates new storage instead of sharing the source's buffer.
     /// </summary>
     [SpecialName]
-    internal static unsafe ke* CopyConstructKeArray(ke* array, ke* source)
+    internal static unsafe EPlotPropertyArray* CopyConstructEPlotPropertyArray(EPlotPropertyArray* array, EPlotPropertyArray* source)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = *(int*)((byte*)source + 4);
@@ -789,11 +789,11 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// Same copy rules as CopyConstructKeArray. Only the logical-length count of items is copied
+    /// Same copy rules as CopyConstructEPlotPropertyArray. Only the logical-length count of items is copied
     /// into the new buffer.
     /// </summary>
     [SpecialName]
-    internal static unsafe fcr* CopyConstructResourceInfoArray(fcr* array, fcr* source)
+    internal static unsafe ResourceInfoArray* CopyConstructResourceInfoArray(ResourceInfoArray* array, ResourceInfoArray* source)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = *(int*)((byte*)source + 4);
@@ -813,7 +813,7 @@ internal partial class Module1
     /// <summary>
     /// Only a positive initial physical length allocates. The logical length always starts at 0.
     /// </summary>
-    internal static unsafe fcr* ConstructResourceInfoArray(fcr* array, int initPhysicalLength, int initGrowLength)
+    internal static unsafe ResourceInfoArray* ConstructResourceInfoArray(ResourceInfoArray* array, int initPhysicalLength, int initGrowLength)
     {
         *(int*)array = 0;
         *(int*)((byte*)array + 4) = initPhysicalLength;
@@ -826,7 +826,7 @@ internal partial class Module1
         return array;
     }
 
-    internal static unsafe void DestroyResourceInfoArray(fcr* array)
+    internal static unsafe void DestroyResourceInfoArray(ResourceInfoArray* array)
     {
         uvu(array, (ZcDMMResourceInfo*)(*(int*)array), (uint)(*(int*)((byte*)array + 4)));
     }
@@ -835,7 +835,7 @@ internal partial class Module1
     /// The item is stored at index equal to the current logical length. The return value is the new
     /// last index, so appending to 3 items returns 3.
     /// </summary>
-    internal static unsafe int AppendResourceInfo(fcr* array, ZcDMMResourceInfo* value)
+    internal static unsafe int AppendResourceInfo(ResourceInfoArray* array, ZcDMMResourceInfo* value)
     {
         uvs(array, *(int*)((byte*)array + 8), value);
         return *(int*)((byte*)array + 8) - 1;
@@ -875,7 +875,7 @@ internal partial class Module1
     /// detached and data is set to 0, so uvt allocates a fresh one. Items are copied across, and
     /// only then is the old buffer released using its old physical length.
     /// </summary>
-    internal static unsafe fcr* SetResourceInfoPhysicalLength(fcr* array, int newLength)
+    internal static unsafe ResourceInfoArray* SetResourceInfoPhysicalLength(ResourceInfoArray* array, int newLength)
     {
         int physicalLength = *(int*)((byte*)array + 4);
         if (newLength == physicalLength || newLength < 0)
@@ -924,15 +924,15 @@ internal partial class Module1
     /// </summary>
     internal static unsafe ZcString* GetNavigationNodeName(ZcMg3dDwfNavigationTreeNode* node) => (ZcString*)((byte*)node + 4);
 
-    internal static unsafe fep* GetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node) => (fep*)((byte*)node + 16);
+    internal static unsafe NavigationKeyArray* GetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node) => (NavigationKeyArray*)((byte*)node + 16);
 
     /// <summary>
     /// Keys are assigned through uye, not by copying raw bytes, so the node's key array keeps its
     /// own storage.
     /// </summary>
-    internal static unsafe void SetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node, fep* keys)
+    internal static unsafe void SetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node, NavigationKeyArray* keys)
     {
-        uye((fep*)((byte*)node + 16), keys);
+        uye((NavigationKeyArray*)((byte*)node + 16), keys);
     }
 
     /// <summary>
@@ -941,7 +941,7 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool IsNavigationNodeGroup(ZcMg3dDwfNavigationTreeNode* node) => *((byte*)node + 12) != 0;
 
-    internal static unsafe feq* GetNavigationNodeChildren(ZcMg3dDwfNavigationTreeNode* node) => (feq*)((byte*)node + 32);
+    internal static unsafe NavTreeNodeArray* GetNavigationNodeChildren(ZcMg3dDwfNavigationTreeNode* node) => (NavTreeNodeArray*)((byte*)node + 32);
 
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool IsNavigationNodeBlock(ZcMg3dDwfNavigationTreeNode* node) => *((byte*)node + 13) != 0;

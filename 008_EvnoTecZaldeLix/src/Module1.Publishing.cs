@@ -12,7 +12,7 @@ using EvnoTec.ZaldeLix.Runtime;
 internal partial class Module1
 {
     [SpecialName]
-    internal static unsafe fep* uyc(fep* a, fep* b)
+    internal static unsafe NavigationKeyArray* uyc(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -49,7 +49,7 @@ internal partial class Module1
     /// Layout used throughout: offset 0 buffer pointer, 4 physical capacity, 8 logical count, 12
     /// grow length. The count always starts at zero, whatever the initial capacity.
     /// </summary>
-    internal static unsafe fep* uyc(fep* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavigationKeyArray* uyc(NavigationKeyArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -63,14 +63,14 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void uyd(fep* a)
+    internal static unsafe void uyd(NavigationKeyArray* a)
     {
         // Frees the buffer; uys ignores a null pointer, so an array that never allocated is also
         // released without error.
         uys(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe fep* uye(fep* a, fep* b)
+    internal static unsafe NavigationKeyArray* uye(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         // Assigning an array to itself is a no-op. Without this check the buffer would be freed
         // and then read as the copy source.
@@ -124,26 +124,26 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int* uyf(fep* a, int b)
+    internal static unsafe int* uyf(NavigationKeyArray* a, int b)
     {
         // No bounds check. The caller must keep b within 0..count-1, or the returned pointer lands
         // outside the elements.
         return (int*)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyg(fep* a, int* value)
+    internal static unsafe int uyg(NavigationKeyArray* a, int* value)
     {
         uyq(a, *(int*)((nint)a + 8), value);
         // Returns the index of the element just stored. This assumes uyq raised the count by one.
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe int uyh(fep* a)
+    internal static unsafe int uyh(NavigationKeyArray* a)
     {
         return *(int*)((nint)a + 8);
     }
 
-    internal static unsafe feq* uyi(feq* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavTreeNodeArray* uyi(NavTreeNodeArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -156,28 +156,28 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void uyj(feq* a)
+    internal static unsafe void uyj(NavTreeNodeArray* a)
     {
         uyw(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe Zc3dDwfNavTreeNode** uyk(feq* a, int b)
+    internal static unsafe Zc3dDwfNavTreeNode** uyk(NavTreeNodeArray* a, int b)
     {
         return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe Zc3dDwfNavTreeNode** yok(feq* a, int b)
+    internal static unsafe Zc3dDwfNavTreeNode** yok(NavTreeNodeArray* a, int b)
     {
         return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyl(feq* a, Zc3dDwfNavTreeNode** value)
+    internal static unsafe int uyl(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** value)
     {
         uyt(a, *(int*)((nint)a + 8), value);
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe feq* uym(feq* a, int index)
+    internal static unsafe NavTreeNodeArray* uym(NavTreeNodeArray* a, int index)
     {
         int b = *(int*)((nint)a + 8);
         // Removing from an empty array, or at an index outside 0..count-1, leaves the array
@@ -222,7 +222,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int uyn(feq* a)
+    internal static unsafe int uyn(NavTreeNodeArray* a)
     {
         return *(int*)((nint)a + 8);
     }
@@ -262,7 +262,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyr(fep* a)
+    internal static unsafe bool uyr(NavigationKeyArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
@@ -292,7 +292,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uys(fep* a, int* pBuf, uint nCount)
+    internal static unsafe bool uys(NavigationKeyArray* a, int* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -302,13 +302,13 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyu(feq* a)
+    internal static unsafe bool uyu(NavTreeNodeArray* a)
     {
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyv(feq* a)
+    internal static unsafe bool uyv(NavTreeNodeArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
@@ -335,7 +335,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyw(feq* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
+    internal static unsafe bool uyw(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -345,7 +345,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyx(feq* a, int b)
+    internal static unsafe bool uyx(NavTreeNodeArray* a, int b)
     {
         int e;
         // True only for 0 <= b < count.
@@ -360,7 +360,7 @@ internal partial class Module1
         return (byte)e != 0;
     }
 
-    internal static unsafe fep* uyy(fep* a, int b)
+    internal static unsafe NavigationKeyArray* uyy(NavigationKeyArray* a, int b)
     {
         uint e;
         int* h;
@@ -400,7 +400,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe feq* uyz(feq* a, int b)
+    internal static unsafe NavTreeNodeArray* uyz(NavTreeNodeArray* a, int b)
     {
         uint e;
         Zc3dDwfNavTreeNode** h;
@@ -462,7 +462,7 @@ internal partial class Module1
     }
 
     [SpecialName]
-    internal static unsafe feq* uyi(feq* a, feq* b)
+    internal static unsafe NavTreeNodeArray* uyi(NavTreeNodeArray* a, NavTreeNodeArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -758,7 +758,7 @@ internal partial class Module1
         // Null properties are ignored and never appended.
         if (0 != (nint)property)
         {
-            pso((ke*)a, *(int*)((nint)a + 8), property);
+            pso((EPlotPropertyArray*)a, *(int*)((nint)a + 8), property);
         }
     }
 
@@ -1119,149 +1119,149 @@ internal partial class Module1
         nkd = nkg * 7.0;
     }
 
-    internal static unsafe uint vtj(gbd* a)
+    internal static unsafe uint vtj(IntMapTree* a)
     {
         return (uint)(*(int*)((nint)a + 8));
     }
 
-    internal static unsafe gbh* vtl(gbd* a, gbh* b)
+    internal static unsafe IntMapIterator* vtl(IntMapTree* a, IntMapIterator* b)
     {
         *(int*)b = *(int*)((nint)a + 4);
-        return (gbh*)b;
+        return (IntMapIterator*)b;
     }
 
-    internal static unsafe gbh* vtm(gbd* a, gbh* b, int* _Keyval)
+    internal static unsafe IntMapIterator* vtm(IntMapTree* a, IntMapIterator* b, int* _Keyval)
     {
         *(int*)b = (int)vty(a, _Keyval);
-        return (gbh*)b;
+        return (IntMapIterator*)b;
     }
 
-    internal static unsafe void vto(gbi* a)
+    internal static unsafe void vto(IntMapTreeVal* a)
     {
         delete((void*)*(int*)((nint)a + 4));
     }
 
-    internal static unsafe int* vtp(gbj._Node* _Pnode)
+    internal static unsafe int* vtp(IntMapTreeNodes._Node* _Pnode)
     {
         return (int*)((nint)_Pnode + 12);
     }
 
-    internal static unsafe gbe* vtq(gbe* a)
+    internal static unsafe IntMapPairAllocator* vtq(IntMapPairAllocator* a)
     {
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtr(gae* a, int* _Left, int* _Right)
+    internal static unsafe bool vtr(IntMapKeyLess* a, int* _Left, int* _Right)
     {
         return (byte)(*_Left < *_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe gbk* vts(gbh* a)
+    internal static unsafe IntMapPair* vts(IntMapIterator* a)
     {
-        return (gbk*)(*(int*)a + 12);
+        return (IntMapPair*)(*(int*)a + 12);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtt(gad* a, gad* _Right)
+    internal static unsafe bool vtt(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         return (byte)(*(int*)a == *(int*)_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe gbj._Node* vtu(gbl* a)
+    internal static unsafe IntMapTreeNodes._Node* vtu(IntMapIteratorBase* a)
     {
-        return (gbj._Node*)*(int*)a;
+        return (IntMapTreeNodes._Node*)*(int*)a;
     }
 
-    internal static unsafe gbk* vua(gbj._Node* _Pnode)
+    internal static unsafe IntMapPair* vua(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbk*)((nint)_Pnode + 12);
+        return (IntMapPair*)((nint)_Pnode + 12);
     }
 
     [SpecialName]
-    internal static unsafe gbe* vtq(gbe* a, gbe* b)
+    internal static unsafe IntMapPairAllocator* vtq(IntMapPairAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vub(gbm* a, gbj._Node* _Ptr, uint __unnamed001)
+    internal static unsafe void vub(IntMapNodeAllocator* a, IntMapTreeNodes._Node* _Ptr, uint __unnamed001)
     {
         delete(_Ptr);
     }
 
-    internal static unsafe gbh* vuc(gbh* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapIterator* vuc(IntMapIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe gbk* vud(gad* a)
+    internal static unsafe IntMapPair* vud(IntMapConstIterator* a)
     {
-        return (gbk*)(*(int*)a + 12);
+        return (IntMapPair*)(*(int*)a + 12);
     }
 
-    internal static unsafe gbj._Node** vug(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** vug(IntMapTree* a)
     {
-        return (gbj._Node**)*(int*)((nint)a + 4);
+        return (IntMapTreeNodes._Node**)*(int*)((nint)a + 4);
     }
 
-    internal static unsafe gbj._Node** vuh(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** vuh(IntMapTree* a)
     {
-        return (gbj._Node**)(*(int*)((nint)a + 4) + 4);
+        return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 4);
     }
 
-    internal static unsafe sbyte* vui(gbj._Node* _Pnode)
+    internal static unsafe sbyte* vui(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 20);
     }
 
-    internal static unsafe sbyte* vuj(gbj._Node* _Pnode)
+    internal static unsafe sbyte* vuj(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 21);
     }
 
-    internal static unsafe gbj._Node** vuk(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** vuk(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)_Pnode;
+        return (IntMapTreeNodes._Node**)_Pnode;
     }
 
-    internal static unsafe gbj._Node** vul(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** vul(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)((nint)_Pnode + 4);
+        return (IntMapTreeNodes._Node**)((nint)_Pnode + 4);
     }
 
-    internal static unsafe gbj._Node** vum(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** vum(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)((nint)_Pnode + 8);
+        return (IntMapTreeNodes._Node**)((nint)_Pnode + 8);
     }
 
-    internal static unsafe gbj* vun(gbj* a, gae* _Parg, gbe* _Al)
+    internal static unsafe IntMapTreeNodes* vun(IntMapTreeNodes* a, IntMapKeyLess* _Parg, IntMapPairAllocator* _Al)
     {
-        gae b = *_Parg;
+        IntMapKeyLess b = *_Parg;
         return a;
     }
 
-    internal static unsafe gbj._Node* vuo(gbm* a, uint _Count)
+    internal static unsafe IntMapTreeNodes._Node* vuo(IntMapNodeAllocator* a, uint _Count)
     {
         return vvh(_Count, 0);
     }
 
-    internal static unsafe gad* vup(gad* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapConstIterator* vup(IntMapConstIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vur(gad* a, gad* _Right)
+    internal static unsafe bool vur(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         // Logical inequality of the two stored node pointers.
         return (byte)((byte)(*(int*)a == *(int*)_Right ? 1 : 0) == 0 ? 1 : 0) != 0;
     }
 
-    internal static unsafe void vus(gbd* a, gbj._Node* _Rootnode)
+    internal static unsafe void vus(IntMapTree* a, IntMapTreeNodes._Node* _Rootnode)
     {
-        gbj._Node* b = _Rootnode;
+        IntMapTreeNodes._Node* b = _Rootnode;
         // The byte at offset 21 marks a sentinel node. The loop stops there, so the sentinel
         // itself is never deleted.
         if (*(sbyte*)((nint)_Rootnode + 21) == 0)
@@ -1270,8 +1270,8 @@ internal partial class Module1
             {
                 // The right subtree at offset 8 is freed recursively and the left chain at offset
                 // 0 is walked in the loop, so recursion depth follows only one side of each node.
-                vus(a, (gbj._Node*)*(int*)((nint)b + 8));
-                b = (gbj._Node*)*(int*)b;
+                vus(a, (IntMapTreeNodes._Node*)*(int*)((nint)b + 8));
+                b = (IntMapTreeNodes._Node*)*(int*)b;
                 // The node is deleted only after both child pointers have been read from it;
                 // reading them after the delete would touch freed memory.
                 delete(_Rootnode);
@@ -1281,109 +1281,109 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe gbj._Node** vuu(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** vuu(IntMapTree* a)
     {
-        return (gbj._Node**)(*(int*)((nint)a + 4) + 8);
+        return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 8);
     }
 
-    internal static unsafe gbo* vuy(gbo* a, gae _Parg)
+    internal static unsafe IntMapTraits* vuy(IntMapTraits* a, IntMapKeyLess _Parg)
     {
         return a;
     }
 
-    internal static unsafe gad* vuq(gad* a)
+    internal static unsafe IntMapConstIterator* vuq(IntMapConstIterator* a)
     {
-        vva((gbl*)a);
+        vva((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe gbl* vuz(gbl* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapIteratorBase* vuz(IntMapIteratorBase* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe gbh* vvb(gbd* a, gbh* b, gad _Where, gbk* _Val)
+    internal static unsafe IntMapIterator* vvb(IntMapTree* a, IntMapIterator* b, IntMapConstIterator _Where, IntMapPair* _Val)
     {
-        vvi(a, b, _Where, vvt((gbi*)a, _Val));
+        vvi(a, b, _Where, vvt((IntMapTreeVal*)a, _Val));
         return b;
     }
 
-    internal static unsafe int* vvc(gbk* _Val)
+    internal static unsafe int* vvc(IntMapPair* _Val)
     {
         return (int*)_Val;
     }
 
-    internal static unsafe gbk* vve(gbk* _Val)
+    internal static unsafe IntMapPair* vve(IntMapPair* _Val)
     {
         return _Val;
     }
 
-    internal static unsafe void vvf(gbe* _Alval, gbk* _Pdest)
+    internal static unsafe void vvf(IntMapPairAllocator* _Alval, IntMapPair* _Pdest)
     {
     }
 
-    internal static unsafe gbm* vvg(gbm* a, gbe* b)
+    internal static unsafe IntMapNodeAllocator* vvg(IntMapNodeAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vvj(gbe* a, gbk* _Ptr)
+    internal static unsafe void vvj(IntMapPairAllocator* a, IntMapPair* _Ptr)
     {
     }
 
-    internal static unsafe gad* vup(gad* a)
+    internal static unsafe IntMapConstIterator* vup(IntMapConstIterator* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe gad* vvl(gad* a)
+    internal static unsafe IntMapConstIterator* vvl(IntMapConstIterator* a)
     {
-        vvo((gbl*)a);
+        vvo((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe uint vvm(gbd* a)
+    internal static unsafe uint vvm(IntMapTree* a)
     {
         // Fixed maximum element count for the map.
         return 536870911u;
     }
 
-    internal static unsafe gbh* vvn(gbh* a)
+    internal static unsafe IntMapIterator* vvn(IntMapIterator* a)
     {
-        vvo((gbl*)a);
+        vvo((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe gbl* vuz(gbl* a)
+    internal static unsafe IntMapIteratorBase* vuz(IntMapIteratorBase* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe uint vvq(gbe* a)
+    internal static unsafe uint vvq(IntMapPairAllocator* a)
     {
         return 536870911u;
     }
 
-    internal static unsafe gbk* vvs(gbk* _Arg)
+    internal static unsafe IntMapPair* vvs(IntMapPair* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe void vvu(gbk* _Ptr)
+    internal static unsafe void vvu(IntMapPair* _Ptr)
     {
     }
 
-    internal static unsafe gbh* vvw(gbh* _Arg)
+    internal static unsafe IntMapIterator* vvw(IntMapIterator* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe void vvy(gbe* _Alval, gbk* _Pdest, gbk* _Src)
+    internal static unsafe void vvy(IntMapPairAllocator* _Alval, IntMapPair* _Pdest, IntMapPair* _Src)
     {
-        gbk* a = _Pdest;
+        IntMapPair* a = _Pdest;
         bool b = false;
         // If copying into _Pdest throws, the finally block releases the destination so a partly
         // built element is not left in place.

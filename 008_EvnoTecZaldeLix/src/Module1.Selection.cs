@@ -349,9 +349,9 @@ internal unsafe partial class Module1
         kyu = kyx * 7d;
     }
 
-    internal static void MapDestroy(std.cop* map)
+    internal static void MapDestroy(std.SelectionHandlerMap* map)
     {
-        slt((std.cor*)map);
+        slt((std.SelectionHandlerTree*)map);
     }
 
     /// <summary>
@@ -414,7 +414,7 @@ internal unsafe partial class Module1
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
 
-    internal static void DestroyPair(std.cot* pair)
+    internal static void DestroyPair(std.SelectionHandlerPair* pair)
     {
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
     }
@@ -433,29 +433,29 @@ internal unsafe partial class Module1
     /// The map's head node pointer is at offset 4, and end() is that head (sentinel) node. Its
     /// left, parent and right fields hold leftmost, root and rightmost.
     /// </summary>
-    internal static std.coz* MapEnd(std.cor* map, std.coz* result)
+    internal static std.SelectionHandlerIterator* MapEnd(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result)
     {
         *(int*)result = *(int*)((byte*)map + 4);
         return result;
     }
 
-    internal static std.coz* MapFind(std.cor* map, std.coz* result, ZcApDocument** key)
+    internal static std.SelectionHandlerIterator* MapFind(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, ZcApDocument** key)
     {
         *(int*)result = smq(map, key);
         return result;
     }
 
-    internal static void TreeFreeHead(std.cpa* tree)
+    internal static void TreeFreeHead(std.SelectionHandlerTreeVal* tree)
     {
         delete((void*)(*(int*)((byte*)tree + 4)));
     }
 
-    internal static ZcApDocument** NodeKey(std.cpb._Node* node)
+    internal static ZcApDocument** NodeKey(std.SelectionHandlerTreeNodes._Node* node)
     {
         return (ZcApDocument**)((byte*)node + 12);
     }
 
-    internal static std.cow* AllocatorInit(std.cow* allocator)
+    internal static std.SelectionHandlerPairAllocator* AllocatorInit(std.SelectionHandlerPairAllocator* allocator)
     {
         return allocator;
     }
@@ -471,20 +471,20 @@ internal unsafe partial class Module1
         return root;
     }
 
-    internal static std.cot* IteratorValue(std.coz* iterator)
+    internal static std.SelectionHandlerPair* IteratorValue(std.SelectionHandlerIterator* iterator)
     {
-        return (std.cot*)(*(int*)iterator + 12);
+        return (std.SelectionHandlerPair*)(*(int*)iterator + 12);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool IteratorEquals(std.cnq* iterator, std.cnq* other)
+    internal static bool IteratorEquals(std.SelectionHandlerConstIterator* iterator, std.SelectionHandlerConstIterator* other)
     {
         return *(int*)iterator == *(int*)other;
     }
 
-    internal static std.cpb._Node* IteratorNode(std.cpc* iterator)
+    internal static std.SelectionHandlerTreeNodes._Node* IteratorNode(std.SelectionHandlerIteratorBase* iterator)
     {
-        return (std.cpb._Node*)(*(int*)iterator);
+        return (std.SelectionHandlerTreeNodes._Node*)(*(int*)iterator);
     }
 
     /// <summary>
@@ -500,7 +500,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cot* PairInitFromValues(std.cot* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
+    internal static std.SelectionHandlerPair* PairInitFromValues(std.SelectionHandlerPair* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
     {
         *(int*)pair = *(int*)key;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)value));
@@ -509,31 +509,31 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cot* NodeValue(std.cpb._Node* node)
+    internal static std.SelectionHandlerPair* NodeValue(std.SelectionHandlerTreeNodes._Node* node)
     {
-        return (std.cot*)((byte*)node + 12);
+        return (std.SelectionHandlerPair*)((byte*)node + 12);
     }
 
     [SpecialName]
-    internal static std.cow* AllocatorCopy(std.cow* allocator, std.cow* other)
+    internal static std.SelectionHandlerPairAllocator* AllocatorCopy(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPairAllocator* other)
     {
         return allocator;
     }
 
-    internal static void AllocatorDeallocate(std.cpd* allocator, std.cpb._Node* node, uint count)
+    internal static void AllocatorDeallocate(std.SelectionHandlerNodeAllocator* allocator, std.SelectionHandlerTreeNodes._Node* node, uint count)
     {
         delete((void*)node);
     }
 
-    internal static std.coz* IteratorInit(std.coz* iterator, std.cpb._Node* node, std.cpa* tree)
+    internal static std.SelectionHandlerIterator* IteratorInit(std.SelectionHandlerIterator* iterator, std.SelectionHandlerTreeNodes._Node* node, std.SelectionHandlerTreeVal* tree)
     {
         *(int*)iterator = (int)node;
         return iterator;
     }
 
-    internal static std.cot* IteratorValue(std.cnq* iterator)
+    internal static std.SelectionHandlerPair* IteratorValue(std.SelectionHandlerConstIterator* iterator)
     {
-        return (std.cot*)(*(int*)iterator + 12);
+        return (std.SelectionHandlerPair*)(*(int*)iterator + 12);
     }
 
     internal static std.cou* PairInitFromValues(std.cou* pair, ZcApDocument** key, SelectionTextInputHandlerGcRoot* value)
@@ -554,47 +554,47 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cpb._Node** TreeLeftmost(std.cor* map)
+    internal static std.SelectionHandlerTreeNodes._Node** TreeLeftmost(std.SelectionHandlerTree* map)
     {
-        return (std.cpb._Node**)(*(int*)((byte*)map + 4));
+        return (std.SelectionHandlerTreeNodes._Node**)(*(int*)((byte*)map + 4));
     }
 
-    internal static std.cpb._Node** TreeRoot(std.cor* map)
+    internal static std.SelectionHandlerTreeNodes._Node** TreeRoot(std.SelectionHandlerTree* map)
     {
-        return (std.cpb._Node**)(*(int*)((byte*)map + 4) + 4);
+        return (std.SelectionHandlerTreeNodes._Node**)(*(int*)((byte*)map + 4) + 4);
     }
 
-    internal static sbyte* NodeColor(std.cpb._Node* node)
+    internal static sbyte* NodeColor(std.SelectionHandlerTreeNodes._Node* node)
     {
         return (sbyte*)((byte*)node + 20);
     }
 
-    internal static sbyte* NodeIsNil(std.cpb._Node* node)
+    internal static sbyte* NodeIsNil(std.SelectionHandlerTreeNodes._Node* node)
     {
         return (sbyte*)((byte*)node + 21);
     }
 
-    internal static std.cpb._Node** NodeLeft(std.cpb._Node* node)
+    internal static std.SelectionHandlerTreeNodes._Node** NodeLeft(std.SelectionHandlerTreeNodes._Node* node)
     {
-        return (std.cpb._Node**)node;
+        return (std.SelectionHandlerTreeNodes._Node**)node;
     }
 
-    internal static std.cpb._Node** NodeParent(std.cpb._Node* node)
+    internal static std.SelectionHandlerTreeNodes._Node** NodeParent(std.SelectionHandlerTreeNodes._Node* node)
     {
-        return (std.cpb._Node**)((byte*)node + 4);
+        return (std.SelectionHandlerTreeNodes._Node**)((byte*)node + 4);
     }
 
-    internal static std.cpb._Node** NodeRight(std.cpb._Node* node)
+    internal static std.SelectionHandlerTreeNodes._Node** NodeRight(std.SelectionHandlerTreeNodes._Node* node)
     {
-        return (std.cpb._Node**)((byte*)node + 8);
+        return (std.SelectionHandlerTreeNodes._Node**)((byte*)node + 8);
     }
 
-    internal static std.cpb* TreeValInit(std.cpb* tree, std.zi* traits, std.cow* allocator)
+    internal static std.SelectionHandlerTreeNodes* TreeValInit(std.SelectionHandlerTreeNodes* tree, std.SelectionHandlerKeyLess* traits, std.SelectionHandlerPairAllocator* allocator)
     {
         return tree;
     }
 
-    internal static std.cpb._Node* AllocatorAllocate(std.cpd* allocator, uint count)
+    internal static std.SelectionHandlerTreeNodes._Node* AllocatorAllocate(std.SelectionHandlerNodeAllocator* allocator, uint count)
     {
         return soc(count, 0);
     }
@@ -612,14 +612,14 @@ internal unsafe partial class Module1
         return root;
     }
 
-    internal static std.cnq* IteratorInit(std.cnq* iterator, std.cpb._Node* node, std.cpa* tree)
+    internal static std.SelectionHandlerConstIterator* IteratorInit(std.SelectionHandlerConstIterator* iterator, std.SelectionHandlerTreeNodes._Node* node, std.SelectionHandlerTreeVal* tree)
     {
         *(int*)iterator = (int)node;
         return iterator;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static bool IteratorNotEquals(std.cnq* iterator, std.cnq* other)
+    internal static bool IteratorNotEquals(std.SelectionHandlerConstIterator* iterator, std.SelectionHandlerConstIterator* other)
     {
         return *(int*)iterator != *(int*)other;
     }
@@ -629,22 +629,22 @@ internal unsafe partial class Module1
     /// the nil flag at 21. The loop recurses into the right subtree, then walks down the left chain
     /// iteratively. Recursion depth therefore follows right-subtree height, not total node count.
     /// </summary>
-    internal static void TreeErase(std.cor* map, std.cpb._Node* rootNode)
+    internal static void TreeErase(std.SelectionHandlerTree* map, std.SelectionHandlerTreeNodes._Node* rootNode)
     {
-        std.cpb._Node* next = rootNode;
+        std.SelectionHandlerTreeNodes._Node* next = rootNode;
         if (*(sbyte*)((byte*)rootNode + 21) == 0)
         {
             // The allocator is only passed through as a cast pointer; DestroyValue never
             // dereferences it.
-            std.cor* allocator = (std.cor*)((byte*)map + 13);
+            std.SelectionHandlerTree* allocator = (std.SelectionHandlerTree*)((byte*)map + 13);
             do
             {
-                TreeErase(map, (std.cpb._Node*)(*(int*)((byte*)next + 8)));
+                TreeErase(map, (std.SelectionHandlerTreeNodes._Node*)(*(int*)((byte*)next + 8)));
                 // The left child is read before the node is deleted, because its memory is gone
                 // afterward.
-                next = (std.cpb._Node*)(*(int*)next);
+                next = (std.SelectionHandlerTreeNodes._Node*)(*(int*)next);
                 // The pair's handle is freed before the node memory, or the GCHandle would leak.
-                DestroyValue((std.cow*)allocator, (std.cot*)((byte*)rootNode + 12));
+                DestroyValue((std.SelectionHandlerPairAllocator*)allocator, (std.SelectionHandlerPair*)((byte*)rootNode + 12));
                 delete((void*)rootNode);
                 rootNode = next;
             }
@@ -652,23 +652,23 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static std.cpb._Node** TreeRightmost(std.cor* map)
+    internal static std.SelectionHandlerTreeNodes._Node** TreeRightmost(std.SelectionHandlerTree* map)
     {
-        return (std.cpb._Node**)(*(int*)((byte*)map + 4) + 8);
+        return (std.SelectionHandlerTreeNodes._Node**)(*(int*)((byte*)map + 4) + 8);
     }
 
-    internal static std.cpe* TreeTraitsInit(std.cpe* traits, std.zi comparer)
+    internal static std.SelectionHandlerMapTraits* TreeTraitsInit(std.SelectionHandlerMapTraits* traits, std.SelectionHandlerKeyLess comparer)
     {
         return traits;
     }
 
-    internal static std.cnq* IteratorWrap(std.cnq* iterator)
+    internal static std.SelectionHandlerConstIterator* IteratorWrap(std.SelectionHandlerConstIterator* iterator)
     {
-        snt((std.cpc*)iterator);
+        snt((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
-    internal static std.cpc* IteratorInit(std.cpc* iterator, std.cpb._Node* node, std.cpa* tree)
+    internal static std.SelectionHandlerIteratorBase* IteratorInit(std.SelectionHandlerIteratorBase* iterator, std.SelectionHandlerTreeNodes._Node* node, std.SelectionHandlerTreeVal* tree)
     {
         *(int*)iterator = (int)node;
         return iterator;
@@ -679,19 +679,19 @@ internal unsafe partial class Module1
         return key;
     }
 
-    internal static std.coz* MapInsertAt(std.cor* map, std.coz* result, std.cnq where, std.cos* value)
+    internal static std.SelectionHandlerIterator* MapInsertAt(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.cos* value)
     {
-        sod(map, result, where, sop((std.cpa*)map, value));
+        sod(map, result, where, sop((std.SelectionHandlerTreeVal*)map, value));
         return result;
     }
 
-    internal static std.coz* MapInsertAt(std.cor* map, std.coz* result, std.cnq where, std.cot* value)
+    internal static std.SelectionHandlerIterator* MapInsertAt(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.SelectionHandlerPair* value)
     {
-        sod(map, result, where, sor((std.cpa*)map, value));
+        sod(map, result, where, sor((std.SelectionHandlerTreeVal*)map, value));
         return result;
     }
 
-    internal static ZcApDocument** KeyOf(std.cot* value)
+    internal static ZcApDocument** KeyOf(std.SelectionHandlerPair* value)
     {
         return (ZcApDocument**)value;
     }
@@ -701,22 +701,22 @@ internal unsafe partial class Module1
         return handle;
     }
 
-    internal static std.cot* ForwardValue(std.cot* value)
+    internal static std.SelectionHandlerPair* ForwardValue(std.SelectionHandlerPair* value)
     {
         return value;
     }
 
-    internal static void DestroyValue(std.cow* allocator, std.cot* target)
+    internal static void DestroyValue(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target)
     {
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
 
-    internal static std.cpd* NodeAllocatorInit(std.cpd* allocator, std.cow* other)
+    internal static std.SelectionHandlerNodeAllocator* NodeAllocatorInit(std.SelectionHandlerNodeAllocator* allocator, std.SelectionHandlerPairAllocator* other)
     {
         return allocator;
     }
 
-    internal static void AllocatorDestroy(std.cow* allocator, std.cot* target)
+    internal static void AllocatorDestroy(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target)
     {
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
@@ -724,44 +724,44 @@ internal unsafe partial class Module1
     /// <summary>
     /// The element count is stored at offset 8 of the map.
     /// </summary>
-    internal static uint MapSize(std.cor* map)
+    internal static uint MapSize(std.SelectionHandlerTree* map)
     {
         return (uint)(*(int*)((byte*)map + 8));
     }
 
-    internal static std.cnq* IteratorInit(std.cnq* iterator)
+    internal static std.SelectionHandlerConstIterator* IteratorInit(std.SelectionHandlerConstIterator* iterator)
     {
         *(int*)iterator = 0;
         return iterator;
     }
 
-    internal static std.cnq* IteratorBaseInit(std.cnq* iterator)
+    internal static std.SelectionHandlerConstIterator* IteratorBaseInit(std.SelectionHandlerConstIterator* iterator)
     {
-        sok((std.cpc*)iterator);
+        sok((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
     /// <summary>
     /// Both limits are 536870911 (2^29 - 1), the 32-bit element count cap for 8-byte elements.
     /// </summary>
-    internal static uint MapMaxSize(std.cor* map)
+    internal static uint MapMaxSize(std.SelectionHandlerTree* map)
     {
         return 536870911u;
     }
 
-    internal static std.coz* IteratorBaseInit(std.coz* iterator)
+    internal static std.SelectionHandlerIterator* IteratorBaseInit(std.SelectionHandlerIterator* iterator)
     {
-        sok((std.cpc*)iterator);
+        sok((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
-    internal static std.cpc* IteratorInit(std.cpc* iterator)
+    internal static std.SelectionHandlerIteratorBase* IteratorInit(std.SelectionHandlerIteratorBase* iterator)
     {
         *(int*)iterator = 0;
         return iterator;
     }
 
-    internal static uint AllocatorMaxSize(std.cow* allocator)
+    internal static uint AllocatorMaxSize(std.SelectionHandlerPairAllocator* allocator)
     {
         return 536870911u;
     }
@@ -771,17 +771,17 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cot* MoveValue(std.cot* value)
+    internal static std.SelectionHandlerPair* MoveValue(std.SelectionHandlerPair* value)
     {
         return value;
     }
 
-    internal static void DestroyValueAt(std.cot* target)
+    internal static void DestroyValueAt(std.SelectionHandlerPair* target)
     {
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)target + 4));
     }
 
-    internal static std.coz* ForwardIterator(std.coz* iterator)
+    internal static std.SelectionHandlerIterator* ForwardIterator(std.SelectionHandlerIterator* iterator)
     {
         return iterator;
     }
@@ -790,7 +790,7 @@ internal unsafe partial class Module1
     /// Bit 0 of flags decides whether the pair's memory is also released. The handle is always
     /// freed either way.
     /// </summary>
-    internal static void* PairDeletingDestroy(std.cot* pair, uint flags)
+    internal static void* PairDeletingDestroy(std.SelectionHandlerPair* pair, uint flags)
     {
         GcRootDestroy((SelectionTextInputHandlerGcRoot*)((byte*)pair + 4));
         if ((flags & 1u) != 0u)
@@ -804,9 +804,9 @@ internal unsafe partial class Module1
     /// When target is null nothing is built, but the flag is still set, so the finally block never
     /// deletes. The delete runs only when PairCopy throws.
     /// </summary>
-    internal static void ConstructValue(std.cow* allocator, std.cot* target, std.cos* source)
+    internal static void ConstructValue(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target, std.cos* source)
     {
-        std.cot* place = target;
+        std.SelectionHandlerPair* place = target;
         bool constructed = false;
         try
         {
@@ -825,9 +825,9 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static void ConstructValue(std.cow* allocator, std.cot* target, std.cot* source)
+    internal static void ConstructValue(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target, std.SelectionHandlerPair* source)
     {
-        std.cot* place = target;
+        std.SelectionHandlerPair* place = target;
         bool constructed = false;
         try
         {
@@ -846,14 +846,14 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static std.coz* MoveIterator(std.coz* iterator)
+    internal static std.SelectionHandlerIterator* MoveIterator(std.SelectionHandlerIterator* iterator)
     {
         return iterator;
     }
 
-    internal static void AllocatorConstruct(std.cow* allocator, std.cot* target, std.cot* value)
+    internal static void AllocatorConstruct(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target, std.SelectionHandlerPair* value)
     {
-        std.cot* place = target;
+        std.SelectionHandlerPair* place = target;
         bool constructed = false;
         try
         {
@@ -872,9 +872,9 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static void AllocatorConstruct(std.cow* allocator, std.cot* target, std.cos* value)
+    internal static void AllocatorConstruct(std.SelectionHandlerPairAllocator* allocator, std.SelectionHandlerPair* target, std.cos* value)
     {
-        std.cot* place = target;
+        std.SelectionHandlerPair* place = target;
         bool constructed = false;
         try
         {
@@ -893,7 +893,7 @@ internal unsafe partial class Module1
         }
     }
 
-    internal static std.cot* PairCopy(std.cot* pair, std.cot* other)
+    internal static std.SelectionHandlerPair* PairCopy(std.SelectionHandlerPair* pair, std.SelectionHandlerPair* other)
     {
         *(int*)pair = *(int*)other;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)((byte*)other + 4)));
@@ -911,7 +911,7 @@ internal unsafe partial class Module1
         return pair;
     }
 
-    internal static std.cot* PairCopy(std.cot* pair, std.cos* other)
+    internal static std.SelectionHandlerPair* PairCopy(std.SelectionHandlerPair* pair, std.cos* other)
     {
         *(int*)pair = *(int*)other;
         GCHandle source = GCHandle.FromIntPtr(new IntPtr(*(int*)((byte*)other + 4)));

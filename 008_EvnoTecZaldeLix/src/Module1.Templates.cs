@@ -74,7 +74,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe fep* uyq(fep* a, int index, int* value)
+    internal static unsafe NavigationKeyArray* uyq(NavigationKeyArray* a, int index, int* value)
     {
         int item = *value;
         if (ZcArrayIsFull(a))
@@ -85,7 +85,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe feq* uyt(feq* a, int index, Zc3dDwfNavTreeNode** value)
+    internal static unsafe NavTreeNodeArray* uyt(NavTreeNodeArray* a, int index, Zc3dDwfNavTreeNode** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
@@ -191,7 +191,7 @@ internal partial class Module1
     }
 
     // Arrays of 12-byte resource infos, each owning three strings.
-    internal static unsafe bool uvt(fcr* a)
+    internal static unsafe bool uvt(ResourceInfoArray* a)
     {
         if (!ZcArrayAllocate(a, 12))
         {
@@ -205,7 +205,7 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe bool uvu(fcr* a, ZcDMMResourceInfo* pBuf, uint nCount)
+    internal static unsafe bool uvu(ResourceInfoArray* a, ZcDMMResourceInfo* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -225,7 +225,7 @@ internal partial class Module1
         pma(target, *(int*)((byte*)source + 8));
     }
 
-    internal static unsafe fcr* uvs(fcr* a, int index, ZcDMMResourceInfo* value)
+    internal static unsafe ResourceInfoArray* uvs(ResourceInfoArray* a, int index, ZcDMMResourceInfo* value)
     {
         int* item = stackalloc int[3];
         ConstructResourceInfo((ZcDMMResourceInfo*)item);
@@ -246,7 +246,7 @@ internal partial class Module1
     }
 
     // Arrays of ePlot properties, copied as the bytes of the CAD's property record.
-    internal static unsafe bool psq(ke* a) => ZcArrayAllocate(a, (uint)sizeof(ZcDMMEPlotProperty));
+    internal static unsafe bool psq(EPlotPropertyArray* a) => ZcArrayAllocate(a, (uint)sizeof(ZcDMMEPlotProperty));
 
     internal static unsafe void pth(int pDest, uint nBufLen, int pSource, uint nCount, bool bMove, bool bSameBuffer)
     {
@@ -265,7 +265,7 @@ internal partial class Module1
         }
     }
 
-    private static unsafe void EPlotPropertyArrayResize(ke* a, int newLength)
+    private static unsafe void EPlotPropertyArrayResize(EPlotPropertyArray* a, int newLength)
     {
         int physicalLength = *(int*)((byte*)a + 4);
         if (newLength == physicalLength || newLength < 0)
@@ -289,7 +289,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ke* pso(ke* a, int index, ZcDMMEPlotProperty* value)
+    internal static unsafe EPlotPropertyArray* pso(EPlotPropertyArray* a, int index, ZcDMMEPlotProperty* value)
     {
         int size = sizeof(ZcDMMEPlotProperty);
         byte* item = stackalloc byte[size];
@@ -355,12 +355,12 @@ internal partial class Module1
         return (ZcNameValuePair*)@new(count * 8u);
     }
 
-    internal static unsafe ZcNameValuePair* use(std.exw _First, std.exw _Last, ZcNameValuePair* _Dest, std.eyw* _Al, std._Nonscalar_ptr_iterator_tag tag)
+    internal static unsafe ZcNameValuePair* use(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, std._Nonscalar_ptr_iterator_tag tag)
     {
         return usg((ZcNameValuePair*)*(int*)&_First, (ZcNameValuePair*)*(int*)&_Last, _Dest, _Al, 0, tag);
     }
 
-    internal static unsafe ZcNameValuePair* usg(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.eyw* _Al, int unused, std._Nonscalar_ptr_iterator_tag tag)
+    internal static unsafe ZcNameValuePair* usg(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, int unused, std._Nonscalar_ptr_iterator_tag tag)
     {
         ZcNameValuePair* next = _Dest;
         try
@@ -378,7 +378,7 @@ internal partial class Module1
         return next;
     }
 
-    internal static unsafe void uqy(std.eyu* vector, uint count)
+    internal static unsafe void uqy(std.NameValueVector* vector, uint count)
     {
         uint size = GetNameValueVectorSize(vector);
         if (GetNameValueVectorMaxSize(vector) - count < size)
@@ -391,7 +391,7 @@ internal partial class Module1
             return;
         }
         uint capacity = GetNameValueGrowCapacity(vector, size);
-        std.eyw* allocator = (std.eyw*)((byte*)vector + 12);
+        std.NameValueAllocator* allocator = (std.NameValueAllocator*)((byte*)vector + 12);
         ZcNameValuePair* first = (ZcNameValuePair*)*(int*)vector;
         ZcNameValuePair* last = (ZcNameValuePair*)*(int*)((byte*)vector + 4);
         ZcNameValuePair* buffer = AllocateNameValues(allocator, capacity);
@@ -578,33 +578,33 @@ internal partial class Module1
     }
 
     // std::map<ZcApDocument*, gcroot<SelectionTextInputEventHandler>>: pointer keys.
-    internal static unsafe void slt(std.cor* map)
+    internal static unsafe void slt(std.SelectionHandlerTree* map)
     {
-        TreeErase(map, (std.cpb._Node*)RbLink((byte*)*(int*)((byte*)map + 4), 4));
-        TreeFreeHead((std.cpa*)map);
+        TreeErase(map, (std.SelectionHandlerTreeNodes._Node*)RbLink((byte*)*(int*)((byte*)map + 4), 4));
+        TreeFreeHead((std.SelectionHandlerTreeVal*)map);
         *(int*)((byte*)map + 4) = 0;
         *(int*)((byte*)map + 8) = 0;
     }
 
-    internal static unsafe int smq(std.cor* map, ZcApDocument** key) => (int)RbFind(map, *(int*)key, true);
+    internal static unsafe int smq(std.SelectionHandlerTree* map, ZcApDocument** key) => (int)RbFind(map, *(int*)key, true);
 
-    internal static unsafe std.cpb._Node* soc(uint count, int unused) => (std.cpb._Node*)RbAllocateNodes(count);
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* soc(uint count, int unused) => (std.SelectionHandlerTreeNodes._Node*)RbAllocateNodes(count);
 
-    internal static unsafe std.cpc* sok(std.cpc* iterator)
+    internal static unsafe std.SelectionHandlerIteratorBase* sok(std.SelectionHandlerIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 8, 0);
         return iterator;
     }
 
-    internal static unsafe std.cpc* snt(std.cpc* iterator)
+    internal static unsafe std.SelectionHandlerIteratorBase* snt(std.SelectionHandlerIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 0, 8);
         return iterator;
     }
 
-    private static unsafe std.cpb._Node* DocumentHandlerNode(std.cpa* tree, out byte* value)
+    private static unsafe std.SelectionHandlerTreeNodes._Node* DocumentHandlerNode(std.SelectionHandlerTreeVal* tree, out byte* value)
     {
-        byte* node = (byte*)AllocatorAllocate((std.cpd*)tree, 1u);
+        byte* node = (byte*)AllocatorAllocate((std.SelectionHandlerNodeAllocator*)tree, 1u);
         byte* head = (byte*)*(int*)((byte*)tree + 4);
         RbSetLink(node, 0, head);
         RbSetLink(node, 4, head);
@@ -612,104 +612,104 @@ internal partial class Module1
         *(sbyte*)(node + 20) = 0;
         *(sbyte*)(node + 21) = 0;
         value = node + 12;
-        return (std.cpb._Node*)node;
+        return (std.SelectionHandlerTreeNodes._Node*)node;
     }
 
-    internal static unsafe std.cpb._Node* sop(std.cpa* tree, std.cos* value)
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* sop(std.SelectionHandlerTreeVal* tree, std.cos* value)
     {
-        std.cpb._Node* node = DocumentHandlerNode(tree, out byte* target);
+        std.SelectionHandlerTreeNodes._Node* node = DocumentHandlerNode(tree, out byte* target);
         try
         {
-            ConstructValue((std.cow*)tree, (std.cot*)target, value);
+            ConstructValue((std.SelectionHandlerPairAllocator*)tree, (std.SelectionHandlerPair*)target, value);
         }
         catch
         {
-            AllocatorDeallocate((std.cpd*)tree, node, 1u);
+            AllocatorDeallocate((std.SelectionHandlerNodeAllocator*)tree, node, 1u);
             throw;
         }
         return node;
     }
 
-    internal static unsafe std.cpb._Node* sor(std.cpa* tree, std.cot* value)
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* sor(std.SelectionHandlerTreeVal* tree, std.SelectionHandlerPair* value)
     {
-        std.cpb._Node* node = DocumentHandlerNode(tree, out byte* target);
+        std.SelectionHandlerTreeNodes._Node* node = DocumentHandlerNode(tree, out byte* target);
         try
         {
-            ConstructValue((std.cow*)tree, (std.cot*)target, value);
+            ConstructValue((std.SelectionHandlerPairAllocator*)tree, (std.SelectionHandlerPair*)target, value);
         }
         catch
         {
-            AllocatorDeallocate((std.cpd*)tree, node, 1u);
+            AllocatorDeallocate((std.SelectionHandlerNodeAllocator*)tree, node, 1u);
             throw;
         }
         return node;
     }
 
     /// <summary>Inserts a built node; a key already present keeps its node and the new one is destroyed.</summary>
-    internal static unsafe std.coz* sod(std.cor* map, std.coz* result, std.cnq where, std.cpb._Node* node)
+    internal static unsafe std.SelectionHandlerIterator* sod(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.SelectionHandlerTreeNodes._Node* node)
     {
         byte* at = RbInsert(map, (byte*)node, true, out bool inserted);
         if (!inserted)
         {
-            DestroyValue((std.cow*)map, (std.cot*)((byte*)node + 12));
-            AllocatorDeallocate((std.cpd*)map, node, 1u);
+            DestroyValue((std.SelectionHandlerPairAllocator*)map, (std.SelectionHandlerPair*)((byte*)node + 12));
+            AllocatorDeallocate((std.SelectionHandlerNodeAllocator*)map, node, 1u);
         }
         *(int*)result = (int)at;
         return result;
     }
 
     // std::map with int keys and 8-byte values (Module1.Publishing.cs).
-    internal static unsafe gbj._Node* vty(gbd* a, int* _Keyval) => (gbj._Node*)RbFind(a, *_Keyval, false);
+    internal static unsafe IntMapTreeNodes._Node* vty(IntMapTree* a, int* _Keyval) => (IntMapTreeNodes._Node*)RbFind(a, *_Keyval, false);
 
-    internal static unsafe gbj._Node* vvh(uint count, int unused) => (gbj._Node*)RbAllocateNodes(count);
+    internal static unsafe IntMapTreeNodes._Node* vvh(uint count, int unused) => (IntMapTreeNodes._Node*)RbAllocateNodes(count);
 
-    internal static unsafe gbl* vvo(gbl* iterator)
+    internal static unsafe IntMapIteratorBase* vvo(IntMapIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 8, 0);
         return iterator;
     }
 
-    internal static unsafe gbl* vva(gbl* iterator)
+    internal static unsafe IntMapIteratorBase* vva(IntMapIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 0, 8);
         return iterator;
     }
 
-    internal static unsafe gbj._Node* vvt(gbi* a, gbk* _Val)
+    internal static unsafe IntMapTreeNodes._Node* vvt(IntMapTreeVal* a, IntMapPair* _Val)
     {
-        byte* node = (byte*)vuo((gbm*)a, 1u);
+        byte* node = (byte*)vuo((IntMapNodeAllocator*)a, 1u);
         byte* head = (byte*)*(int*)((byte*)a + 4);
         RbSetLink(node, 0, head);
         RbSetLink(node, 4, head);
         RbSetLink(node, 8, head);
         try
         {
-            vvy((gbe*)a, (gbk*)(node + 12), _Val);
+            vvy((IntMapPairAllocator*)a, (IntMapPair*)(node + 12), _Val);
         }
         catch
         {
-            vub((gbm*)a, (gbj._Node*)node, 1u);
+            vub((IntMapNodeAllocator*)a, (IntMapTreeNodes._Node*)node, 1u);
             throw;
         }
         *(sbyte*)(node + 20) = 0;
         *(sbyte*)(node + 21) = 0;
-        return (gbj._Node*)node;
+        return (IntMapTreeNodes._Node*)node;
     }
 
-    internal static unsafe gbh* vvi(gbd* a, gbh* result, gad _Where, gbj._Node* node)
+    internal static unsafe IntMapIterator* vvi(IntMapTree* a, IntMapIterator* result, IntMapConstIterator _Where, IntMapTreeNodes._Node* node)
     {
         byte* at = RbInsert(a, (byte*)node, false, out bool inserted);
         if (!inserted)
         {
-            vvj((gbe*)a, (gbk*)((byte*)node + 12));
-            vub((gbm*)a, node, 1u);
+            vvj((IntMapPairAllocator*)a, (IntMapPair*)((byte*)node + 12));
+            vub((IntMapNodeAllocator*)a, node, 1u);
         }
         *(int*)result = (int)at;
         return result;
     }
 
     // Jig entity destruction: the DrawJig handle at +8 goes first, then the entity base.
-    internal static unsafe void rkl(avp* a)
+    internal static unsafe void rkl(DrawJigRootHolder* a)
     {
         DrawJigRootFree((DrawJigGcRoot*)((byte*)a + 8));
         DestroyEntity((ZcDbEntity*)a);

@@ -30,21 +30,21 @@ internal unsafe struct ContextMenuExtImpl { internal void* vtbl; internal System
 internal unsafe struct CApplicationReactorImpl { private fixed byte data[32]; }
 internal unsafe struct SelectionTextInputHandlerGcRoot { private fixed byte data[32]; }
 internal unsafe struct NativeIntArray { private fixed byte data[32]; }
-internal unsafe struct gbj { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
-internal unsafe struct feq { private fixed byte data[32]; }
+internal unsafe struct IntMapTreeNodes { private fixed byte data[32]; internal unsafe struct _Node { private fixed byte data[32]; } }
+internal unsafe struct NavTreeNodeArray { private fixed byte data[32]; }
 // The sheet-list array: lengths at 4, 8 and 12 as the 32-bit layout keeps them; the buffer pointer at 16.
 internal unsafe struct DsdEntryArray { private fixed byte data[32]; }
 internal unsafe struct NativeObjectIdArray { private fixed byte data[32]; }
-internal unsafe struct fep { private fixed byte data[32]; }
-internal unsafe struct gbk { private fixed byte data[32]; }
-internal unsafe struct gad { private fixed byte data[32]; }
-internal unsafe struct gbh { private fixed byte data[32]; }
+internal unsafe struct NavigationKeyArray { private fixed byte data[32]; }
+internal unsafe struct IntMapPair { private fixed byte data[32]; }
+internal unsafe struct IntMapConstIterator { private fixed byte data[32]; }
+internal unsafe struct IntMapIterator { private fixed byte data[32]; }
 internal unsafe struct EditorGcRoot { private fixed byte data[32]; }
-internal unsafe struct gbe { private fixed byte data[32]; }
+internal unsafe struct IntMapPairAllocator { private fixed byte data[32]; }
 internal unsafe struct StringPointerArray { private fixed byte data[32]; }
 internal unsafe struct WindowArray { private fixed byte data[32]; }
-internal unsafe struct gbd { private fixed byte data[32]; }
-internal unsafe struct fcr { private fixed byte data[32]; }
+internal unsafe struct IntMapTree { private fixed byte data[32]; }
+internal unsafe struct ResourceInfoArray { private fixed byte data[32]; }
 internal unsafe struct GsManagerGcRoot { private fixed byte data[32]; }
 internal unsafe struct ResultBufferGcRoot { private fixed byte data[32]; }
 internal unsafe struct PointMonitorGcRoot { private fixed byte data[32]; }
@@ -53,18 +53,18 @@ internal unsafe struct PublisherGcRoot { private fixed byte data[32]; }
 internal unsafe struct DrawJigGcRoot { private fixed byte data[32]; }
 internal unsafe struct JigGcRoot { private fixed byte data[32]; }
 internal unsafe struct FullSubentPathArray { private fixed byte data[32]; }
-internal unsafe struct gbl { private fixed byte data[32]; }
-internal unsafe struct gbm { private fixed byte data[32]; }
-internal unsafe struct gbi { private fixed byte data[32]; }
-internal unsafe struct ke { private fixed byte data[32]; }
-internal unsafe struct gae { private fixed byte data[32]; }
+internal unsafe struct IntMapIteratorBase { private fixed byte data[32]; }
+internal unsafe struct IntMapNodeAllocator { private fixed byte data[32]; }
+internal unsafe struct IntMapTreeVal { private fixed byte data[32]; }
+internal unsafe struct EPlotPropertyArray { private fixed byte data[32]; }
+internal unsafe struct IntMapKeyLess { private fixed byte data[32]; }
 internal unsafe struct DimDataArray { private fixed byte data[32]; }
-internal unsafe struct yb { private fixed byte data[32]; }
+internal unsafe struct PointMonitorRootHolder { private fixed byte data[32]; }
 internal unsafe struct CurveArray { private fixed byte data[32]; }
 internal unsafe struct NestedIdArray { private fixed byte data[32]; }
-internal unsafe struct gbo { private fixed byte data[32]; }
-internal unsafe struct avp { private fixed byte data[32]; }
-internal unsafe struct avo { private fixed byte data[32]; }
+internal unsafe struct IntMapTraits { private fixed byte data[32]; }
+internal unsafe struct DrawJigRootHolder { private fixed byte data[32]; }
+internal unsafe struct JigRootHolder { private fixed byte data[32]; }
 internal unsafe struct ur { private fixed byte data[32]; }
 internal unsafe struct NativePoint3dArray { private fixed byte data[32]; }
 

@@ -20,26 +20,26 @@ namespace std
     public unsafe struct XmlAttributeAllocator { private fixed byte data[32]; }
     public unsafe struct _Container_base0 { private fixed byte data[32]; }
     public unsafe struct _Nonscalar_ptr_iterator_tag { private fixed byte data[32]; }
-    public unsafe struct cnq { private fixed byte data[32]; }
-    public unsafe struct cop { private fixed byte data[32]; }
-    public unsafe struct cor { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerConstIterator { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerMap { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerTree { private fixed byte data[32]; }
     public unsafe struct cos { private fixed byte data[32]; }
-    public unsafe struct cot { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerPair { private fixed byte data[32]; }
     public unsafe struct cou { private fixed byte data[32]; }
     public unsafe struct cov { private fixed byte data[32]; }
-    public unsafe struct cow { private fixed byte data[32]; }
-    public unsafe struct coz { private fixed byte data[32]; }
-    public unsafe struct cpa { private fixed byte data[32]; }
-    public unsafe struct cpc { private fixed byte data[32]; }
-    public unsafe struct cpd { private fixed byte data[32]; }
-    public unsafe struct cpe { private fixed byte data[32]; }
-    public unsafe struct exw { private fixed byte data[32]; }
-    public unsafe struct eyu { private fixed byte data[32]; }
-    public unsafe struct eyv { private fixed byte data[32]; }
-    public unsafe struct eyw { private fixed byte data[32]; }
-    public unsafe struct eyy { private fixed byte data[32]; }
-    public unsafe struct zi { private fixed byte data[32]; }
-    public unsafe struct cpb { private fixed byte data[32]; public struct _Node { private fixed byte data[32]; } }
+    public unsafe struct SelectionHandlerPairAllocator { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerIterator { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerTreeVal { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerIteratorBase { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerNodeAllocator { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerMapTraits { private fixed byte data[32]; }
+    public unsafe struct NameValueConstIterator { private fixed byte data[32]; }
+    public unsafe struct NameValueVector { private fixed byte data[32]; }
+    public unsafe struct NameValueIterator { private fixed byte data[32]; }
+    public unsafe struct NameValueAllocator { private fixed byte data[32]; }
+    public unsafe struct NameValueVectorVal { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerKeyLess { private fixed byte data[32]; }
+    public unsafe struct SelectionHandlerTreeNodes { private fixed byte data[32]; public struct _Node { private fixed byte data[32]; } }
     public unsafe struct DocumentTreeNodes { private fixed byte data[32]; public struct _Node { private fixed byte data[32]; } }
 }
 
