@@ -672,7 +672,7 @@ unsafe internal partial class Module1
 
     internal static unsafe void DestroyJigEntity(ZcMgJigEntity* a)
     {
-        rkl((DrawJigRootHolder*)a);
+        DestroyDrawJigRootHolder((DrawJigRootHolder*)a);
     }
 
     internal static unsafe ZcDbEntity* DrawJigEntity(ZcMgDrawJig* a)

@@ -236,7 +236,7 @@ internal partial class Module1
 
 	internal static unsafe void IntArrayInitDefault(NativeIntArray* self)
 	{
-		tcw(self, 0, 8);
+		IntArrayInitWithLengths(self, 0, 8);
 	}
 
 	/// <summary>

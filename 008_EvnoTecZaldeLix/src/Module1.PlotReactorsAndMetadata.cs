@@ -221,7 +221,7 @@ internal partial class Module1
     }
 
     /// <summary>
-    /// _Val may point into this vector's own storage, and growing it through uqy can move the
+    /// _Val may point into this vector's own storage, and growing it through ReserveNameValueVector can move the
     /// buffer. So an inside pointer is first turned into an index, (address - first) / 8, and the
     /// address is worked out again after any growth. For example, with first at 0x1000 and _Val at
     /// 0x1018 the index is 3. Layout: first at +0, last at +4, end of capacity at +8, allocator at
@@ -238,7 +238,7 @@ internal partial class Module1
             // copying into last.
             if ((int)last == *(int*)((byte*)vector + 8))
             {
-                uqy(vector, 1u);
+                ReserveNameValueVector(vector, 1u);
             }
             // The new pair is built in the slot at last, copying from the element rebuilt from the
             // saved index. last then advances by one 8-byte element.
@@ -249,7 +249,7 @@ internal partial class Module1
         {
             if ((int)last == *(int*)((byte*)vector + 8))
             {
-                uqy(vector, 1u);
+                ReserveNameValueVector(vector, 1u);
             }
             ConstructNameValueCopy((std.NameValueAllocator*)((byte*)vector + 12), (ZcNameValuePair*)(*(int*)((byte*)vector + 4)), _Val);
             *(int*)((byte*)vector + 4) += 8;
@@ -417,7 +417,7 @@ internal partial class Module1
 
     internal static unsafe void DeallocateNameValues(std.NameValueAllocator* allocator, ZcNameValuePair* _Ptr, uint __unnamed001) => delete((void*)_Ptr);
 
-    internal static unsafe ZcNameValuePair* AllocateNameValues(std.NameValueAllocator* allocator, uint _Count) => ury(_Count, null);
+    internal static unsafe ZcNameValuePair* AllocateNameValues(std.NameValueAllocator* allocator, uint _Count) => AllocateNameValueBuffer(_Count, null);
 
     internal static unsafe std.NameValueConstIterator* ConstructNameValueIterator(std.NameValueConstIterator* iterator, ZcNameValuePair* _Parg, std._Container_base0* _Pvector)
     {
@@ -435,14 +435,14 @@ internal partial class Module1
 
     internal static unsafe uint GetNameValueAllocatorMaxSize(std.NameValueAllocator* allocator) => 536870911u;
 
-    internal static unsafe ZcNameValuePair* CopyNameValuesUninitialized(std.NameValueVector* vector, std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Ptr) => use(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* CopyNameValuesUninitialized(std.NameValueVector* vector, std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Ptr) => UninitializedCopyNameValueIterators(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), default(std._Nonscalar_ptr_iterator_tag));
 
     internal static unsafe ZcNameValuePair* GetNameValueAddress(ZcNameValuePair* _Val) => _Val;
 
     internal static unsafe ZcNameValuePair* ForwardNameValue(ZcNameValuePair* _Arg) => _Arg;
 
     /// <summary>
-    /// Both slots are zeroed before pmx and pmy run, so they start from an empty pair. Copying a
+    /// Both slots are zeroed before SetNameValuePairName and SetNameValuePairValue run, so they start from an empty pair. Copying a
     /// pair onto itself is skipped. If either call throws, the finally block calls the two-argument
     /// delete on the destination before the exception continues.
     /// </summary>
@@ -458,8 +458,8 @@ internal partial class Module1
                 *(int*)((byte*)_Pdest + 4) = 0;
                 if (_Pdest != _Src)
                 {
-                    pmx(_Pdest, *(int*)_Src);
-                    pmy(_Pdest, *(int*)((byte*)_Src + 4));
+                    SetNameValuePairName(_Pdest, *(int*)_Src);
+                    SetNameValuePairValue(_Pdest, *(int*)((byte*)_Src + 4));
                 }
             }
             constructed = true;
@@ -473,7 +473,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcNameValuePair* MoveNameValuesUninitialized(std.NameValueVector* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Ptr) => usg(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), 0, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* MoveNameValuesUninitialized(std.NameValueVector* vector, ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Ptr) => UninitializedCopyNameValuePointers(_First, _Last, _Ptr, (std.NameValueAllocator*)((byte*)vector + 12), 0, default(std._Nonscalar_ptr_iterator_tag));
 
     internal static unsafe void DestroyNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, std.NameValueAllocator* _Al)
     {
@@ -504,8 +504,8 @@ internal partial class Module1
                 *(int*)((byte*)_Ptr + 4) = 0;
                 if (_Ptr != _Val)
                 {
-                    pmx(_Ptr, *(int*)_Val);
-                    pmy(_Ptr, *(int*)((byte*)_Val + 4));
+                    SetNameValuePairName(_Ptr, *(int*)_Val);
+                    SetNameValuePairValue(_Ptr, *(int*)((byte*)_Val + 4));
                 }
             }
             constructed = true;
@@ -519,9 +519,9 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcNameValuePair* UninitializedCopyNameValues(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => use(_First, _Last, _Dest, _Al, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* UninitializedCopyNameValues(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => UninitializedCopyNameValueIterators(_First, _Last, _Dest, _Al, default(std._Nonscalar_ptr_iterator_tag));
 
-    internal static unsafe ZcNameValuePair* UninitializedMoveNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => usg(_First, _Last, _Dest, _Al, 0, default(std._Nonscalar_ptr_iterator_tag));
+    internal static unsafe ZcNameValuePair* UninitializedMoveNameValues(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al) => UninitializedCopyNameValuePointers(_First, _Last, _Dest, _Al, 0, default(std._Nonscalar_ptr_iterator_tag));
 
     internal static unsafe std._Nonscalar_ptr_iterator_tag GetNameValuePointerCategory(ZcNameValuePair* first, ZcNameValuePair* second)
     {
@@ -598,8 +598,8 @@ internal partial class Module1
                 *(int*)((byte*)_Pdest + 4) = 0;
                 if (_Pdest != _Src)
                 {
-                    pmx(_Pdest, *(int*)_Src);
-                    pmy(_Pdest, *(int*)((byte*)_Src + 4));
+                    SetNameValuePairName(_Pdest, *(int*)_Src);
+                    SetNameValuePairValue(_Pdest, *(int*)((byte*)_Src + 4));
                 }
             }
             constructed = true;
@@ -666,8 +666,8 @@ internal partial class Module1
                 *(int*)((byte*)_Ptr + 4) = 0;
                 if (_Ptr != _Val)
                 {
-                    pmx(_Ptr, *(int*)_Val);
-                    pmy(_Ptr, *(int*)((byte*)_Val + 4));
+                    SetNameValuePairName(_Ptr, *(int*)_Val);
+                    SetNameValuePairValue(_Ptr, *(int*)((byte*)_Val + 4));
                 }
             }
             constructed = true;
@@ -699,8 +699,8 @@ internal partial class Module1
                 *(int*)((byte*)_Ptr + 4) = 0;
                 if (_Ptr != _Val)
                 {
-                    pmx(_Ptr, *(int*)_Val);
-                    pmy(_Ptr, *(int*)((byte*)_Val + 4));
+                    SetNameValuePairName(_Ptr, *(int*)_Val);
+                    SetNameValuePairValue(_Ptr, *(int*)((byte*)_Val + 4));
                 }
             }
             constructed = true;
@@ -767,7 +767,7 @@ internal partial class Module1
 
     /// <summary>
     /// Layout: data at +0, physical length at +4, logical length at +8, grow length at +12. data
-    /// starts at 0 so psq allocates new storage instead of sharing the source's buffer.
+    /// starts at 0 so EPlotPropertyArrayAllocate allocates new storage instead of sharing the source's buffer.
     /// </summary>
     [SpecialName]
     internal static unsafe EPlotPropertyArray* CopyConstructEPlotPropertyArray(EPlotPropertyArray* array, EPlotPropertyArray* source)
@@ -781,9 +781,9 @@ internal partial class Module1
         {
             *(int*)((byte*)array + 4) = 0;
         }
-        if (*(int*)((byte*)array + 4) > 0 && psq(array))
+        if (*(int*)((byte*)array + 4) > 0 && EPlotPropertyArrayAllocate(array))
         {
-            pth(*(int*)array, (uint)(*(int*)((byte*)array + 4)), *(int*)source, (uint)(*(int*)((byte*)array + 8)), false, false);
+            CopyEPlotPropertyItems(*(int*)array, (uint)(*(int*)((byte*)array + 4)), *(int*)source, (uint)(*(int*)((byte*)array + 8)), false, false);
         }
         return array;
     }
@@ -803,7 +803,7 @@ internal partial class Module1
         {
             *(int*)((byte*)array + 4) = 0;
         }
-        if (*(int*)((byte*)array + 4) > 0 && uvt(array))
+        if (*(int*)((byte*)array + 4) > 0 && ResourceInfoArrayAllocate(array))
         {
             CopyResourceInfoItems((ZcDMMResourceInfo*)(*(int*)array), (uint)(*(int*)((byte*)array + 4)), (ZcDMMResourceInfo*)(*(int*)source), (uint)(*(int*)((byte*)array + 8)), false, false);
         }
@@ -821,14 +821,14 @@ internal partial class Module1
         *(int*)((byte*)array + 12) = initGrowLength;
         if (initPhysicalLength > 0)
         {
-            uvt(array);
+            ResourceInfoArrayAllocate(array);
         }
         return array;
     }
 
     internal static unsafe void DestroyResourceInfoArray(ResourceInfoArray* array)
     {
-        uvu(array, (ZcDMMResourceInfo*)(*(int*)array), (uint)(*(int*)((byte*)array + 4)));
+        ResourceInfoArrayFreeBuffer(array, (ZcDMMResourceInfo*)(*(int*)array), (uint)(*(int*)((byte*)array + 4)));
     }
 
     /// <summary>
@@ -837,7 +837,7 @@ internal partial class Module1
     /// </summary>
     internal static unsafe int AppendResourceInfo(ResourceInfoArray* array, ZcDMMResourceInfo* value)
     {
-        uvs(array, *(int*)((byte*)array + 8), value);
+        ResourceInfoArrayInsertAt(array, *(int*)((byte*)array + 8), value);
         return *(int*)((byte*)array + 8) - 1;
     }
 
@@ -857,9 +857,9 @@ internal partial class Module1
             nCount--;
             if (target != pSource)
             {
-                ply(target, *(int*)pSource);
-                plz(target, *(int*)((byte*)pSource + 4));
-                pma(target, *(int*)((byte*)pSource + 8));
+                SetResourceInfoFirstString(target, *(int*)pSource);
+                SetResourceInfoSecondString(target, *(int*)((byte*)pSource + 4));
+                SetResourceInfoThirdString(target, *(int*)((byte*)pSource + 8));
             }
             pSource = (ZcDMMResourceInfo*)((byte*)pSource + 12);
             target = (ZcDMMResourceInfo*)((byte*)target + 12);
@@ -872,7 +872,7 @@ internal partial class Module1
 
     /// <summary>
     /// A negative or unchanged length leaves the array as it is. Otherwise the old buffer is
-    /// detached and data is set to 0, so uvt allocates a fresh one. Items are copied across, and
+    /// detached and data is set to 0, so ResourceInfoArrayAllocate allocates a fresh one. Items are copied across, and
     /// only then is the old buffer released using its old physical length.
     /// </summary>
     internal static unsafe ResourceInfoArray* SetResourceInfoPhysicalLength(ResourceInfoArray* array, int newLength)
@@ -894,11 +894,11 @@ internal partial class Module1
         }
         // A new length of 0 leaves data at 0 with nothing copied, and the old items are still
         // released below.
-        if (newLength != 0 && uvt(array))
+        if (newLength != 0 && ResourceInfoArrayAllocate(array))
         {
             CopyResourceInfoItems((ZcDMMResourceInfo*)(*(int*)array), (uint)(*(int*)((byte*)array + 4)), oldItems, (uint)(*(int*)((byte*)array + 8)), true, false);
         }
-        uvu(array, oldItems, oldLength);
+        ResourceInfoArrayFreeBuffer(array, oldItems, oldLength);
         return array;
     }
 

@@ -133,8 +133,8 @@ internal partial class Module1
 
     internal static unsafe int uyg(NavigationKeyArray* a, int* value)
     {
-        uyq(a, *(int*)((nint)a + 8), value);
-        // Returns the index of the element just stored. This assumes uyq raised the count by one.
+        NavigationKeyArrayInsertAt(a, *(int*)((nint)a + 8), value);
+        // Returns the index of the element just stored. This assumes NavigationKeyArrayInsertAt raised the count by one.
         return *(int*)((nint)a + 8) - 1;
     }
 
@@ -173,7 +173,7 @@ internal partial class Module1
 
     internal static unsafe int uyl(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** value)
     {
-        uyt(a, *(int*)((nint)a + 8), value);
+        NavTreeNodeArrayInsertAt(a, *(int*)((nint)a + 8), value);
         return *(int*)((nint)a + 8) - 1;
     }
 
@@ -758,7 +758,7 @@ internal partial class Module1
         // Null properties are ignored and never appended.
         if (0 != (nint)property)
         {
-            pso((EPlotPropertyArray*)a, *(int*)((nint)a + 8), property);
+            EPlotPropertyArrayInsertAt((EPlotPropertyArray*)a, *(int*)((nint)a + 8), property);
         }
     }
 
@@ -805,11 +805,11 @@ internal partial class Module1
                     l = (uint)(*(int*)a);
                     if (l != 0u)
                     {
-                        psm(a, (ZcDbObjectId*)l, (uint)n);
+                        NativeObjectIdArrayFreeBuffer(a, (ZcDbObjectId*)l, (uint)n);
                         *(int*)a = 0;
                     }
                     *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
-                    if (!psl(a))
+                    if (!NativeObjectIdArrayAllocate(a))
                     {
                         return a;
                     }
@@ -1132,7 +1132,7 @@ internal partial class Module1
 
     internal static unsafe IntMapIterator* vtm(IntMapTree* a, IntMapIterator* b, int* _Keyval)
     {
-        *(int*)b = (int)vty(a, _Keyval);
+        *(int*)b = (int)IntMapTreeFindNode(a, _Keyval);
         return (IntMapIterator*)b;
     }
 
@@ -1243,7 +1243,7 @@ internal partial class Module1
 
     internal static unsafe IntMapTreeNodes._Node* vuo(IntMapNodeAllocator* a, uint _Count)
     {
-        return vvh(_Count, 0);
+        return AllocateIntMapNodes(_Count, 0);
     }
 
     internal static unsafe IntMapConstIterator* vup(IntMapConstIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
@@ -1293,7 +1293,7 @@ internal partial class Module1
 
     internal static unsafe IntMapConstIterator* vuq(IntMapConstIterator* a)
     {
-        vva((IntMapIteratorBase*)a);
+        IntMapIteratorBaseDecrement((IntMapIteratorBase*)a);
         return a;
     }
 
@@ -1305,7 +1305,7 @@ internal partial class Module1
 
     internal static unsafe IntMapIterator* vvb(IntMapTree* a, IntMapIterator* b, IntMapConstIterator _Where, IntMapPair* _Val)
     {
-        vvi(a, b, _Where, vvt((IntMapTreeVal*)a, _Val));
+        InsertIntMapNode(a, b, _Where, BuildIntMapNode((IntMapTreeVal*)a, _Val));
         return b;
     }
 
@@ -1340,7 +1340,7 @@ internal partial class Module1
 
     internal static unsafe IntMapConstIterator* vvl(IntMapConstIterator* a)
     {
-        vvo((IntMapIteratorBase*)a);
+        IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 
@@ -1352,7 +1352,7 @@ internal partial class Module1
 
     internal static unsafe IntMapIterator* vvn(IntMapIterator* a)
     {
-        vvo((IntMapIteratorBase*)a);
+        IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 

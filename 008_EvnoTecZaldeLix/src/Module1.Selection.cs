@@ -351,7 +351,7 @@ internal unsafe partial class Module1
 
     internal static void MapDestroy(std.SelectionHandlerMap* map)
     {
-        slt((std.SelectionHandlerTree*)map);
+        DestroySelectionHandlerTree((std.SelectionHandlerTree*)map);
     }
 
     /// <summary>
@@ -441,7 +441,7 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerIterator* MapFind(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, ZcApDocument** key)
     {
-        *(int*)result = smq(map, key);
+        *(int*)result = SelectionHandlerTreeFindNode(map, key);
         return result;
     }
 
@@ -596,7 +596,7 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerTreeNodes._Node* AllocatorAllocate(std.SelectionHandlerNodeAllocator* allocator, uint count)
     {
-        return soc(count, 0);
+        return AllocateSelectionHandlerNodes(count, 0);
     }
 
     /// <summary>
@@ -664,7 +664,7 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerConstIterator* IteratorWrap(std.SelectionHandlerConstIterator* iterator)
     {
-        snt((std.SelectionHandlerIteratorBase*)iterator);
+        SelectionHandlerIteratorDecrement((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
@@ -681,13 +681,13 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerIterator* MapInsertAt(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.cos* value)
     {
-        sod(map, result, where, sop((std.SelectionHandlerTreeVal*)map, value));
+        InsertSelectionHandlerNode(map, result, where, BuildSelectionHandlerNode((std.SelectionHandlerTreeVal*)map, value));
         return result;
     }
 
     internal static std.SelectionHandlerIterator* MapInsertAt(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.SelectionHandlerPair* value)
     {
-        sod(map, result, where, sor((std.SelectionHandlerTreeVal*)map, value));
+        InsertSelectionHandlerNode(map, result, where, BuildSelectionHandlerNodeFromValue((std.SelectionHandlerTreeVal*)map, value));
         return result;
     }
 
@@ -737,7 +737,7 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerConstIterator* IteratorBaseInit(std.SelectionHandlerConstIterator* iterator)
     {
-        sok((std.SelectionHandlerIteratorBase*)iterator);
+        SelectionHandlerIteratorIncrement((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
@@ -751,7 +751,7 @@ internal unsafe partial class Module1
 
     internal static std.SelectionHandlerIterator* IteratorBaseInit(std.SelectionHandlerIterator* iterator)
     {
-        sok((std.SelectionHandlerIteratorBase*)iterator);
+        SelectionHandlerIteratorIncrement((std.SelectionHandlerIteratorBase*)iterator);
         return iterator;
     }
 
@@ -1145,9 +1145,9 @@ internal unsafe partial class Module1
         {
             *(int*)((byte*)array + 4) = 0;
         }
-        // The copy runs only if there is storage to fill and psl succeeds. Otherwise the array
+        // The copy runs only if there is storage to fill and NativeObjectIdArrayAllocate succeeds. Otherwise the array
         // keeps its copied lengths with a null data pointer.
-        if (*(int*)((byte*)array + 4) > 0 && psl(array))
+        if (*(int*)((byte*)array + 4) > 0 && NativeObjectIdArrayAllocate(array))
         {
             uint logicalLength = (uint)(*(int*)((byte*)array + 8));
             ZcDbObjectId* from = (ZcDbObjectId*)(*(int*)source);

@@ -74,7 +74,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe NavigationKeyArray* uyq(NavigationKeyArray* a, int index, int* value)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayInsertAt(NavigationKeyArray* a, int index, int* value)
     {
         int item = *value;
         if (ZcArrayIsFull(a))
@@ -85,7 +85,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe NavTreeNodeArray* uyt(NavTreeNodeArray* a, int index, Zc3dDwfNavTreeNode** value)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayInsertAt(NavTreeNodeArray* a, int index, Zc3dDwfNavTreeNode** value)
     {
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
@@ -96,9 +96,9 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe bool psl(NativeObjectIdArray* a) => ZcArrayAllocate(a, 4);
+    internal static unsafe bool NativeObjectIdArrayAllocate(NativeObjectIdArray* a) => ZcArrayAllocate(a, 4);
 
-    internal static unsafe bool psm(NativeObjectIdArray* a, ZcDbObjectId* pBuf, uint nCount)
+    internal static unsafe bool NativeObjectIdArrayFreeBuffer(NativeObjectIdArray* a, ZcDbObjectId* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -107,7 +107,7 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe NativeIntArray* tcw(NativeIntArray* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
+    internal static unsafe NativeIntArray* IntArrayInitWithLengths(NativeIntArray* a, int initPhysicalLength, int initGrowLength) => IntArrayInit(a, initPhysicalLength, initGrowLength);
 
     // Arrays of 16-byte int arrays: every slot is a constructed array, and elements are assigned with IntArrayAssign.
     internal static unsafe bool SubIntArrayAllocate(NativeSubIntArray* a)
@@ -183,7 +183,7 @@ internal partial class Module1
             for (uint i = 0; i < nCount; i++)
             {
                 NativeObjectIdArray* ids = (NativeObjectIdArray*)((byte*)pBuf + i * 32);
-                psm(ids, (ZcDbObjectId*)*(int*)ids, (uint)(*(int*)((byte*)ids + 4)));
+                NativeObjectIdArrayFreeBuffer(ids, (ZcDbObjectId*)*(int*)ids, (uint)(*(int*)((byte*)ids + 4)));
             }
             DeleteArray((void*)pBuf);
         }
@@ -191,7 +191,7 @@ internal partial class Module1
     }
 
     // Arrays of 12-byte resource infos, each owning three strings.
-    internal static unsafe bool uvt(ResourceInfoArray* a)
+    internal static unsafe bool ResourceInfoArrayAllocate(ResourceInfoArray* a)
     {
         if (!ZcArrayAllocate(a, 12))
         {
@@ -205,7 +205,7 @@ internal partial class Module1
         return true;
     }
 
-    internal static unsafe bool uvu(ResourceInfoArray* a, ZcDMMResourceInfo* pBuf, uint nCount)
+    internal static unsafe bool ResourceInfoArrayFreeBuffer(ResourceInfoArray* a, ZcDMMResourceInfo* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -220,12 +220,12 @@ internal partial class Module1
 
     private static unsafe void AssignResourceInfo(ZcDMMResourceInfo* target, ZcDMMResourceInfo* source)
     {
-        ply(target, *(int*)source);
-        plz(target, *(int*)((byte*)source + 4));
-        pma(target, *(int*)((byte*)source + 8));
+        SetResourceInfoFirstString(target, *(int*)source);
+        SetResourceInfoSecondString(target, *(int*)((byte*)source + 4));
+        SetResourceInfoThirdString(target, *(int*)((byte*)source + 8));
     }
 
-    internal static unsafe ResourceInfoArray* uvs(ResourceInfoArray* a, int index, ZcDMMResourceInfo* value)
+    internal static unsafe ResourceInfoArray* ResourceInfoArrayInsertAt(ResourceInfoArray* a, int index, ZcDMMResourceInfo* value)
     {
         int* item = stackalloc int[3];
         ConstructResourceInfo((ZcDMMResourceInfo*)item);
@@ -246,9 +246,9 @@ internal partial class Module1
     }
 
     // Arrays of ePlot properties, copied as the bytes of the CAD's property record.
-    internal static unsafe bool psq(EPlotPropertyArray* a) => ZcArrayAllocate(a, (uint)sizeof(ZcDMMEPlotProperty));
+    internal static unsafe bool EPlotPropertyArrayAllocate(EPlotPropertyArray* a) => ZcArrayAllocate(a, (uint)sizeof(ZcDMMEPlotProperty));
 
-    internal static unsafe void pth(int pDest, uint nBufLen, int pSource, uint nCount, bool bMove, bool bSameBuffer)
+    internal static unsafe void CopyEPlotPropertyItems(int pDest, uint nBufLen, int pSource, uint nCount, bool bMove, bool bSameBuffer)
     {
         uint size = (uint)sizeof(ZcDMMEPlotProperty);
         if (nCount == 0u)
@@ -279,9 +279,9 @@ internal partial class Module1
         {
             *(int*)((byte*)a + 8) = newLength;
         }
-        if (newLength != 0 && psq(a))
+        if (newLength != 0 && EPlotPropertyArrayAllocate(a))
         {
-            pth(*(int*)a, (uint)newLength, (int)oldBuffer, (uint)(*(int*)((byte*)a + 8)), true, false);
+            CopyEPlotPropertyItems(*(int*)a, (uint)newLength, (int)oldBuffer, (uint)(*(int*)((byte*)a + 8)), true, false);
         }
         if (oldBuffer != null)
         {
@@ -289,7 +289,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe EPlotPropertyArray* pso(EPlotPropertyArray* a, int index, ZcDMMEPlotProperty* value)
+    internal static unsafe EPlotPropertyArray* EPlotPropertyArrayInsertAt(EPlotPropertyArray* a, int index, ZcDMMEPlotProperty* value)
     {
         int size = sizeof(ZcDMMEPlotProperty);
         byte* item = stackalloc byte[size];
@@ -334,19 +334,19 @@ internal partial class Module1
         *(int*)slot = (int)copy;
     }
 
-    internal static unsafe void pmx(ZcNameValuePair* pair, int name) => AssignWideString(pair, name);
+    internal static unsafe void SetNameValuePairName(ZcNameValuePair* pair, int name) => AssignWideString(pair, name);
 
-    internal static unsafe void pmy(ZcNameValuePair* pair, int value) => AssignWideString((byte*)pair + 4, value);
+    internal static unsafe void SetNameValuePairValue(ZcNameValuePair* pair, int value) => AssignWideString((byte*)pair + 4, value);
 
-    internal static unsafe void ply(ZcDMMResourceInfo* info, int value) => AssignWideString(info, value);
+    internal static unsafe void SetResourceInfoFirstString(ZcDMMResourceInfo* info, int value) => AssignWideString(info, value);
 
-    internal static unsafe void plz(ZcDMMResourceInfo* info, int value) => AssignWideString((byte*)info + 4, value);
+    internal static unsafe void SetResourceInfoSecondString(ZcDMMResourceInfo* info, int value) => AssignWideString((byte*)info + 4, value);
 
-    internal static unsafe void pma(ZcDMMResourceInfo* info, int value) => AssignWideString((byte*)info + 8, value);
+    internal static unsafe void SetResourceInfoThirdString(ZcDMMResourceInfo* info, int value) => AssignWideString((byte*)info + 8, value);
 
     // std::vector<ZcNameValuePair>: first at +0, last at +4, end of storage at +8, allocator at +12;
     // 8-byte elements.
-    internal static unsafe ZcNameValuePair* ury(uint count, ZcNameValuePair* unused)
+    internal static unsafe ZcNameValuePair* AllocateNameValueBuffer(uint count, ZcNameValuePair* unused)
     {
         if (count > uint.MaxValue / 8u)
         {
@@ -355,12 +355,12 @@ internal partial class Module1
         return (ZcNameValuePair*)@new(count * 8u);
     }
 
-    internal static unsafe ZcNameValuePair* use(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, std._Nonscalar_ptr_iterator_tag tag)
+    internal static unsafe ZcNameValuePair* UninitializedCopyNameValueIterators(std.NameValueConstIterator _First, std.NameValueConstIterator _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, std._Nonscalar_ptr_iterator_tag tag)
     {
-        return usg((ZcNameValuePair*)*(int*)&_First, (ZcNameValuePair*)*(int*)&_Last, _Dest, _Al, 0, tag);
+        return UninitializedCopyNameValuePointers((ZcNameValuePair*)*(int*)&_First, (ZcNameValuePair*)*(int*)&_Last, _Dest, _Al, 0, tag);
     }
 
-    internal static unsafe ZcNameValuePair* usg(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, int unused, std._Nonscalar_ptr_iterator_tag tag)
+    internal static unsafe ZcNameValuePair* UninitializedCopyNameValuePointers(ZcNameValuePair* _First, ZcNameValuePair* _Last, ZcNameValuePair* _Dest, std.NameValueAllocator* _Al, int unused, std._Nonscalar_ptr_iterator_tag tag)
     {
         ZcNameValuePair* next = _Dest;
         try
@@ -378,7 +378,7 @@ internal partial class Module1
         return next;
     }
 
-    internal static unsafe void uqy(std.NameValueVector* vector, uint count)
+    internal static unsafe void ReserveNameValueVector(std.NameValueVector* vector, uint count)
     {
         uint size = GetNameValueVectorSize(vector);
         if (GetNameValueVectorMaxSize(vector) - count < size)
@@ -578,7 +578,7 @@ internal partial class Module1
     }
 
     // std::map<ZcApDocument*, gcroot<SelectionTextInputEventHandler>>: pointer keys.
-    internal static unsafe void slt(std.SelectionHandlerTree* map)
+    internal static unsafe void DestroySelectionHandlerTree(std.SelectionHandlerTree* map)
     {
         TreeErase(map, (std.SelectionHandlerTreeNodes._Node*)RbLink((byte*)*(int*)((byte*)map + 4), 4));
         TreeFreeHead((std.SelectionHandlerTreeVal*)map);
@@ -586,17 +586,17 @@ internal partial class Module1
         *(int*)((byte*)map + 8) = 0;
     }
 
-    internal static unsafe int smq(std.SelectionHandlerTree* map, ZcApDocument** key) => (int)RbFind(map, *(int*)key, true);
+    internal static unsafe int SelectionHandlerTreeFindNode(std.SelectionHandlerTree* map, ZcApDocument** key) => (int)RbFind(map, *(int*)key, true);
 
-    internal static unsafe std.SelectionHandlerTreeNodes._Node* soc(uint count, int unused) => (std.SelectionHandlerTreeNodes._Node*)RbAllocateNodes(count);
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* AllocateSelectionHandlerNodes(uint count, int unused) => (std.SelectionHandlerTreeNodes._Node*)RbAllocateNodes(count);
 
-    internal static unsafe std.SelectionHandlerIteratorBase* sok(std.SelectionHandlerIteratorBase* iterator)
+    internal static unsafe std.SelectionHandlerIteratorBase* SelectionHandlerIteratorIncrement(std.SelectionHandlerIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 8, 0);
         return iterator;
     }
 
-    internal static unsafe std.SelectionHandlerIteratorBase* snt(std.SelectionHandlerIteratorBase* iterator)
+    internal static unsafe std.SelectionHandlerIteratorBase* SelectionHandlerIteratorDecrement(std.SelectionHandlerIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 0, 8);
         return iterator;
@@ -615,7 +615,7 @@ internal partial class Module1
         return (std.SelectionHandlerTreeNodes._Node*)node;
     }
 
-    internal static unsafe std.SelectionHandlerTreeNodes._Node* sop(std.SelectionHandlerTreeVal* tree, std.cos* value)
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* BuildSelectionHandlerNode(std.SelectionHandlerTreeVal* tree, std.cos* value)
     {
         std.SelectionHandlerTreeNodes._Node* node = DocumentHandlerNode(tree, out byte* target);
         try
@@ -630,7 +630,7 @@ internal partial class Module1
         return node;
     }
 
-    internal static unsafe std.SelectionHandlerTreeNodes._Node* sor(std.SelectionHandlerTreeVal* tree, std.SelectionHandlerPair* value)
+    internal static unsafe std.SelectionHandlerTreeNodes._Node* BuildSelectionHandlerNodeFromValue(std.SelectionHandlerTreeVal* tree, std.SelectionHandlerPair* value)
     {
         std.SelectionHandlerTreeNodes._Node* node = DocumentHandlerNode(tree, out byte* target);
         try
@@ -646,7 +646,7 @@ internal partial class Module1
     }
 
     /// <summary>Inserts a built node; a key already present keeps its node and the new one is destroyed.</summary>
-    internal static unsafe std.SelectionHandlerIterator* sod(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.SelectionHandlerTreeNodes._Node* node)
+    internal static unsafe std.SelectionHandlerIterator* InsertSelectionHandlerNode(std.SelectionHandlerTree* map, std.SelectionHandlerIterator* result, std.SelectionHandlerConstIterator where, std.SelectionHandlerTreeNodes._Node* node)
     {
         byte* at = RbInsert(map, (byte*)node, true, out bool inserted);
         if (!inserted)
@@ -659,23 +659,23 @@ internal partial class Module1
     }
 
     // std::map with int keys and 8-byte values (Module1.Publishing.cs).
-    internal static unsafe IntMapTreeNodes._Node* vty(IntMapTree* a, int* _Keyval) => (IntMapTreeNodes._Node*)RbFind(a, *_Keyval, false);
+    internal static unsafe IntMapTreeNodes._Node* IntMapTreeFindNode(IntMapTree* a, int* _Keyval) => (IntMapTreeNodes._Node*)RbFind(a, *_Keyval, false);
 
-    internal static unsafe IntMapTreeNodes._Node* vvh(uint count, int unused) => (IntMapTreeNodes._Node*)RbAllocateNodes(count);
+    internal static unsafe IntMapTreeNodes._Node* AllocateIntMapNodes(uint count, int unused) => (IntMapTreeNodes._Node*)RbAllocateNodes(count);
 
-    internal static unsafe IntMapIteratorBase* vvo(IntMapIteratorBase* iterator)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseIncrement(IntMapIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 8, 0);
         return iterator;
     }
 
-    internal static unsafe IntMapIteratorBase* vva(IntMapIteratorBase* iterator)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseDecrement(IntMapIteratorBase* iterator)
     {
         *(int*)iterator = (int)RbStep((byte*)*(int*)iterator, 0, 8);
         return iterator;
     }
 
-    internal static unsafe IntMapTreeNodes._Node* vvt(IntMapTreeVal* a, IntMapPair* _Val)
+    internal static unsafe IntMapTreeNodes._Node* BuildIntMapNode(IntMapTreeVal* a, IntMapPair* _Val)
     {
         byte* node = (byte*)vuo((IntMapNodeAllocator*)a, 1u);
         byte* head = (byte*)*(int*)((byte*)a + 4);
@@ -696,7 +696,7 @@ internal partial class Module1
         return (IntMapTreeNodes._Node*)node;
     }
 
-    internal static unsafe IntMapIterator* vvi(IntMapTree* a, IntMapIterator* result, IntMapConstIterator _Where, IntMapTreeNodes._Node* node)
+    internal static unsafe IntMapIterator* InsertIntMapNode(IntMapTree* a, IntMapIterator* result, IntMapConstIterator _Where, IntMapTreeNodes._Node* node)
     {
         byte* at = RbInsert(a, (byte*)node, false, out bool inserted);
         if (!inserted)
@@ -709,7 +709,7 @@ internal partial class Module1
     }
 
     // Jig entity destruction: the DrawJig handle at +8 goes first, then the entity base.
-    internal static unsafe void rkl(DrawJigRootHolder* a)
+    internal static unsafe void DestroyDrawJigRootHolder(DrawJigRootHolder* a)
     {
         DrawJigRootFree((DrawJigGcRoot*)((byte*)a + 8));
         DestroyEntity((ZcDbEntity*)a);
