@@ -621,7 +621,7 @@ internal partial class Module1
 		_atexit_m((delegate*<void>)(&tnt));
 	}
 
-	internal static unsafe void* tnu(uint size)
+	internal static unsafe void* AllocateRawMemory(uint size)
 	{
 		return Allocate(size);
 	}
@@ -629,7 +629,7 @@ internal partial class Module1
 	/// <summary>
 	/// Null is ignored, so callers may pass an unallocated pointer.
 	/// </summary>
-	internal static unsafe void tnv(void* p)
+	internal static unsafe void FreeRawMemory(void* p)
 	{
 		if (p != null)
 		{
@@ -1202,14 +1202,14 @@ internal partial class Module1
 	/// Copies only the field at offset 4. The rest of self is left as is.
 	/// </summary>
 	[System.Runtime.CompilerServices.SpecialName]
-	internal static unsafe ZcPlObject* twm(ZcPlObject* self, ZcPlObject* other)
+	internal static unsafe ZcPlObject* AssignPlotObject(ZcPlObject* self, ZcPlObject* other)
 	{
 		*(int*)((nint)self + 4) = *(int*)((nint)other + 4);
 		return self;
 	}
 
 	[System.Runtime.CompilerServices.SpecialName]
-	internal static unsafe ZcRxObject* twn(ZcRxObject* self, ZcRxObject* other)
+	internal static unsafe ZcRxObject* AssignRxObject(ZcRxObject* self, ZcRxObject* other)
 	{
 		return self;
 	}
@@ -1295,7 +1295,7 @@ internal partial class Module1
 	}
 
 	[System.Runtime.CompilerServices.SpecialName]
-	internal static unsafe ZcPlPlotEngine* uba(ZcPlPlotEngine* self, ZcPlPlotEngine* other)
+	internal static unsafe ZcPlPlotEngine* AssignPlotEngine(ZcPlPlotEngine* self, ZcPlPlotEngine* other)
 	{
 		return self;
 	}

@@ -927,12 +927,12 @@ internal partial class Module1
     internal static unsafe NavigationKeyArray* GetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node) => (NavigationKeyArray*)((byte*)node + 16);
 
     /// <summary>
-    /// Keys are assigned through uye, not by copying raw bytes, so the node's key array keeps its
+    /// Keys are assigned through NavigationKeyArrayAssign, not by copying raw bytes, so the node's key array keeps its
     /// own storage.
     /// </summary>
     internal static unsafe void SetNavigationNodeKeys(ZcMg3dDwfNavigationTreeNode* node, NavigationKeyArray* keys)
     {
-        uye((NavigationKeyArray*)((byte*)node + 16), keys);
+        NavigationKeyArrayAssign((NavigationKeyArray*)((byte*)node + 16), keys);
     }
 
     /// <summary>

@@ -12,7 +12,7 @@ using EvnoTec.ZaldeLix.Runtime;
 internal partial class Module1
 {
     [SpecialName]
-    internal static unsafe NavigationKeyArray* uyc(NavigationKeyArray* a, NavigationKeyArray* b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayInit(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -24,10 +24,10 @@ internal partial class Module1
         {
             *(int*)((nint)a + 4) = 0;
         }
-        // The elements are copied only if allocation succeeded. When uyr fails it has zeroed
+        // The elements are copied only if allocation succeeded. When NavigationKeyArrayAllocate fails it has zeroed
         // capacity and count, so the copy becomes an empty array instead of one pointing at
         // nothing.
-        if (*(int*)((nint)a + 4) > 0 && uyr(a))
+        if (*(int*)((nint)a + 4) > 0 && NavigationKeyArrayAllocate(a))
         {
             uint e = (uint)(*(int*)((nint)a + 8));
             int* h;
@@ -49,7 +49,7 @@ internal partial class Module1
     /// Layout used throughout: offset 0 buffer pointer, 4 physical capacity, 8 logical count, 12
     /// grow length. The count always starts at zero, whatever the initial capacity.
     /// </summary>
-    internal static unsafe NavigationKeyArray* uyc(NavigationKeyArray* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayInit(NavigationKeyArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -58,19 +58,19 @@ internal partial class Module1
         // With zero capacity no buffer is requested and the pointer stays null.
         if (initPhysicalLength > 0)
         {
-            uyr(a);
+            NavigationKeyArrayAllocate(a);
         }
         return a;
     }
 
-    internal static unsafe void uyd(NavigationKeyArray* a)
+    internal static unsafe void NavigationKeyArrayDestroy(NavigationKeyArray* a)
     {
-        // Frees the buffer; uys ignores a null pointer, so an array that never allocated is also
+        // Frees the buffer; NavigationKeyArrayFreeBuffer ignores a null pointer, so an array that never allocated is also
         // released without error.
-        uys(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+        NavigationKeyArrayFreeBuffer(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe NavigationKeyArray* uye(NavigationKeyArray* a, NavigationKeyArray* b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayAssign(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         // Assigning an array to itself is a no-op. Without this check the buffer would be freed
         // and then read as the copy source.
@@ -96,13 +96,13 @@ internal partial class Module1
                     l = (uint)(*(int*)a);
                     if (l != 0u)
                     {
-                        uys(a, (int*)l, (uint)n);
+                        NavigationKeyArrayFreeBuffer(a, (int*)l, (uint)n);
                         *(int*)a = 0;
                     }
                     *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
-                    // If allocation fails, uyr has already reset capacity and count to zero, so
+                    // If allocation fails, NavigationKeyArrayAllocate has already reset capacity and count to zero, so
                     // the target is left empty and valid.
-                    if (!uyr(a))
+                    if (!NavigationKeyArrayAllocate(a))
                     {
                         return a;
                     }
@@ -124,26 +124,26 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int* uyf(NavigationKeyArray* a, int b)
+    internal static unsafe int* NavigationKeyArrayAt(NavigationKeyArray* a, int b)
     {
         // No bounds check. The caller must keep b within 0..count-1, or the returned pointer lands
         // outside the elements.
         return (int*)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyg(NavigationKeyArray* a, int* value)
+    internal static unsafe int NavigationKeyArrayAppend(NavigationKeyArray* a, int* value)
     {
         NavigationKeyArrayInsertAt(a, *(int*)((nint)a + 8), value);
         // Returns the index of the element just stored. This assumes NavigationKeyArrayInsertAt raised the count by one.
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe int uyh(NavigationKeyArray* a)
+    internal static unsafe int NavigationKeyArrayLength(NavigationKeyArray* a)
     {
         return *(int*)((nint)a + 8);
     }
 
-    internal static unsafe NavTreeNodeArray* uyi(NavTreeNodeArray* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayInit(NavTreeNodeArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -151,33 +151,33 @@ internal partial class Module1
         *(int*)((nint)a + 12) = initGrowLength;
         if (initPhysicalLength > 0)
         {
-            uyv(a);
+            NavTreeNodeArrayAllocate(a);
         }
         return a;
     }
 
-    internal static unsafe void uyj(NavTreeNodeArray* a)
+    internal static unsafe void NavTreeNodeArrayDestroy(NavTreeNodeArray* a)
     {
-        uyw(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+        NavTreeNodeArrayFreeBuffer(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe Zc3dDwfNavTreeNode** uyk(NavTreeNodeArray* a, int b)
-    {
-        return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
-    }
-
-    internal static unsafe Zc3dDwfNavTreeNode** yok(NavTreeNodeArray* a, int b)
+    internal static unsafe Zc3dDwfNavTreeNode** NavTreeNodeArrayAt(NavTreeNodeArray* a, int b)
     {
         return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyl(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** value)
+    internal static unsafe Zc3dDwfNavTreeNode** NavTreeNodeArrayAtConst(NavTreeNodeArray* a, int b)
+    {
+        return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
+    }
+
+    internal static unsafe int NavTreeNodeArrayAppend(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** value)
     {
         NavTreeNodeArrayInsertAt(a, *(int*)((nint)a + 8), value);
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe NavTreeNodeArray* uym(NavTreeNodeArray* a, int index)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayRemoveAt(NavTreeNodeArray* a, int index)
     {
         int b = *(int*)((nint)a + 8);
         // Removing from an empty array, or at an index outside 0..count-1, leaves the array
@@ -222,12 +222,12 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int uyn(NavTreeNodeArray* a)
+    internal static unsafe int NavTreeNodeArrayLength(NavTreeNodeArray* a)
     {
         return *(int*)((nint)a + 8);
     }
 
-    internal static unsafe void uyo(int* pDest, uint nBufLen, int* pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    internal static unsafe void NavigationKeyArrayCopyElements(int* pDest, uint nBufLen, int* pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
     {
         if (nCount > 0u)
         {
@@ -244,7 +244,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe void uyp(Zc3dDwfNavTreeNode** pDest, uint nBufLen, Zc3dDwfNavTreeNode** pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    internal static unsafe void NavTreeNodeArrayCopyElements(Zc3dDwfNavTreeNode** pDest, uint nBufLen, Zc3dDwfNavTreeNode** pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
     {
         if (nCount > 0u)
         {
@@ -262,7 +262,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyr(NavigationKeyArray* a)
+    internal static unsafe bool NavigationKeyArrayAllocate(NavigationKeyArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
@@ -292,7 +292,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uys(NavigationKeyArray* a, int* pBuf, uint nCount)
+    internal static unsafe bool NavigationKeyArrayFreeBuffer(NavigationKeyArray* a, int* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -302,18 +302,18 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyu(NavTreeNodeArray* a)
+    internal static unsafe bool NavTreeNodeArrayIsEmpty(NavTreeNodeArray* a)
     {
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyv(NavTreeNodeArray* a)
+    internal static unsafe bool NavTreeNodeArrayAllocate(NavTreeNodeArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
         uint h;
-        // The same overflow clamp as uyr: a count whose size times 4 would exceed a uint requests
+        // The same overflow clamp as NavigationKeyArrayAllocate: a count whose size times 4 would exceed a uint requests
         // uint.MaxValue bytes.
         if (e <= 1073741823u)
         {
@@ -335,7 +335,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyw(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
+    internal static unsafe bool NavTreeNodeArrayFreeBuffer(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -345,7 +345,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyx(NavTreeNodeArray* a, int b)
+    internal static unsafe bool NavTreeNodeArrayIsValidIndex(NavTreeNodeArray* a, int b)
     {
         int e;
         // True only for 0 <= b < count.
@@ -360,7 +360,7 @@ internal partial class Module1
         return (byte)e != 0;
     }
 
-    internal static unsafe NavigationKeyArray* uyy(NavigationKeyArray* a, int b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArraySetPhysicalLength(NavigationKeyArray* a, int b)
     {
         uint e;
         int* h;
@@ -382,7 +382,7 @@ internal partial class Module1
             }
             // With a new size of zero, or if allocation fails, no elements are copied. The old
             // buffer is still freed below in either case, so any data in it is lost.
-            if (b != 0 && uyr(a))
+            if (b != 0 && NavigationKeyArrayAllocate(a))
             {
                 e = (uint)(*(int*)((nint)a + 8));
                 o = (uint)(*(int*)((nint)a + 4));
@@ -394,13 +394,13 @@ internal partial class Module1
             }
             // The old buffer is released only after its contents have been copied into the new
             // one.
-            uys(a, h, p);
+            NavigationKeyArrayFreeBuffer(a, h, p);
             return a;
         }
         return a;
     }
 
-    internal static unsafe NavTreeNodeArray* uyz(NavTreeNodeArray* a, int b)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArraySetPhysicalLength(NavTreeNodeArray* a, int b)
     {
         uint e;
         Zc3dDwfNavTreeNode** h;
@@ -417,9 +417,9 @@ internal partial class Module1
             {
                 *(int*)((nint)a + 8) = b;
             }
-            // Same as uyy: the elements are copied only into a successfully allocated non-empty
+            // Same as NavigationKeyArraySetPhysicalLength: the elements are copied only into a successfully allocated non-empty
             // buffer, and the old buffer is freed afterwards regardless.
-            if (b != 0 && uyv(a))
+            if (b != 0 && NavTreeNodeArrayAllocate(a))
             {
                 e = (uint)(*(int*)((nint)a + 8));
                 o = (uint)(*(int*)((nint)a + 4));
@@ -429,7 +429,7 @@ internal partial class Module1
                     memcpy_s((void*)n, o << 2, (void*)h, e << 2);
                 }
             }
-            uyw(a, h, p);
+            NavTreeNodeArrayFreeBuffer(a, h, p);
             return a;
         }
         return a;
@@ -462,7 +462,7 @@ internal partial class Module1
     }
 
     [SpecialName]
-    internal static unsafe NavTreeNodeArray* uyi(NavTreeNodeArray* a, NavTreeNodeArray* b)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayInit(NavTreeNodeArray* a, NavTreeNodeArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -472,7 +472,7 @@ internal partial class Module1
         {
             *(int*)((nint)a + 4) = 0;
         }
-        if (*(int*)((nint)a + 4) > 0 && uyv(a))
+        if (*(int*)((nint)a + 4) > 0 && NavTreeNodeArrayAllocate(a))
         {
             uint e = (uint)(*(int*)((nint)a + 8));
             Zc3dDwfNavTreeNode** h;
@@ -647,7 +647,7 @@ internal partial class Module1
     /// The stored length excludes the terminator. An empty or null string leaves the object
     /// untouched, so no buffer is allocated.
     /// </summary>
-    internal static unsafe void plr(ZcDMMWideString* a, char* pwsz)
+    internal static unsafe void DmmWideStringInit(ZcDMMWideString* a, char* pwsz)
     {
         if (pwsz != null)
         {
@@ -686,17 +686,17 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a)
+    internal static unsafe ZcDMMNode* DmmNodeInit(ZcDMMNode* a)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = 0;
         return a;
     }
 
-    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a, int number, char* name)
+    internal static unsafe ZcDMMNode* DmmNodeInit(ZcDMMNode* a, int number, char* name)
     {
         *(int*)a = number;
-        // A null name stores a null pointer, not an empty string, so callers of vkt must handle
+        // A null name stores a null pointer, not an empty string, so callers of DmmNodeName must handle
         // null.
         if (0 != (nint)name)
         {
@@ -732,7 +732,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vkr(ZcDMMNode* a)
+    internal static unsafe void DmmNodeDestroy(ZcDMMNode* a)
     {
         // Frees the name only when one was allocated. The pointer is not cleared, so the node must
         // not be freed twice.
@@ -743,17 +743,17 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe int vks(ZcDMMNode* a)
+    internal static unsafe int DmmNodeNumber(ZcDMMNode* a)
     {
         return *(int*)a;
     }
 
-    internal static unsafe char* vkt(ZcDMMNode* a)
+    internal static unsafe char* DmmNodeName(ZcDMMNode* a)
     {
         return (char*)*(int*)((nint)a + 4);
     }
 
-    internal static unsafe void vkv(ZcDMMEPlotProperties* a, ZcDMMEPlotProperty* property)
+    internal static unsafe void EPlotPropertiesAddProperty(ZcDMMEPlotProperties* a, ZcDMMEPlotProperty* property)
     {
         // Null properties are ignored and never appended.
         if (0 != (nint)property)
@@ -782,9 +782,9 @@ internal partial class Module1
         nds = ndv * 7.0;
     }
 
-    internal static unsafe NativeObjectIdArray* vla(NativeObjectIdArray* a, NativeObjectIdArray* b)
+    internal static unsafe NativeObjectIdArray* ObjectIdArrayAssign(NativeObjectIdArray* a, NativeObjectIdArray* b)
     {
-        // Self-assignment guard, the same as uye, so the source buffer is not freed before it is
+        // Self-assignment guard, the same as NavigationKeyArrayAssign, so the source buffer is not freed before it is
         // read.
         if ((nint)a != (nint)b)
         {
@@ -1119,147 +1119,147 @@ internal partial class Module1
         nkd = nkg * 7.0;
     }
 
-    internal static unsafe uint vtj(IntMapTree* a)
+    internal static unsafe uint IntMapSize(IntMapTree* a)
     {
         return (uint)(*(int*)((nint)a + 8));
     }
 
-    internal static unsafe IntMapIterator* vtl(IntMapTree* a, IntMapIterator* b)
+    internal static unsafe IntMapIterator* IntMapEnd(IntMapTree* a, IntMapIterator* b)
     {
         *(int*)b = *(int*)((nint)a + 4);
         return (IntMapIterator*)b;
     }
 
-    internal static unsafe IntMapIterator* vtm(IntMapTree* a, IntMapIterator* b, int* _Keyval)
+    internal static unsafe IntMapIterator* IntMapFind(IntMapTree* a, IntMapIterator* b, int* _Keyval)
     {
         *(int*)b = (int)IntMapTreeFindNode(a, _Keyval);
         return (IntMapIterator*)b;
     }
 
-    internal static unsafe void vto(IntMapTreeVal* a)
+    internal static unsafe void IntMapFreeHead(IntMapTreeVal* a)
     {
         delete((void*)*(int*)((nint)a + 4));
     }
 
-    internal static unsafe int* vtp(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe int* IntMapNodeKey(IntMapTreeNodes._Node* _Pnode)
     {
         return (int*)((nint)_Pnode + 12);
     }
 
-    internal static unsafe IntMapPairAllocator* vtq(IntMapPairAllocator* a)
+    internal static unsafe IntMapPairAllocator* IntMapAllocatorInit(IntMapPairAllocator* a)
     {
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtr(IntMapKeyLess* a, int* _Left, int* _Right)
+    internal static unsafe bool IntMapKeyLessCompare(IntMapKeyLess* a, int* _Left, int* _Right)
     {
         return (byte)(*_Left < *_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe IntMapPair* vts(IntMapIterator* a)
+    internal static unsafe IntMapPair* IntMapIteratorValue(IntMapIterator* a)
     {
         return (IntMapPair*)(*(int*)a + 12);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtt(IntMapConstIterator* a, IntMapConstIterator* _Right)
+    internal static unsafe bool IntMapConstIteratorEquals(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         return (byte)(*(int*)a == *(int*)_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe IntMapTreeNodes._Node* vtu(IntMapIteratorBase* a)
+    internal static unsafe IntMapTreeNodes._Node* IntMapIteratorBaseNode(IntMapIteratorBase* a)
     {
         return (IntMapTreeNodes._Node*)*(int*)a;
     }
 
-    internal static unsafe IntMapPair* vua(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe IntMapPair* IntMapNodeValue(IntMapTreeNodes._Node* _Pnode)
     {
         return (IntMapPair*)((nint)_Pnode + 12);
     }
 
     [SpecialName]
-    internal static unsafe IntMapPairAllocator* vtq(IntMapPairAllocator* a, IntMapPairAllocator* b)
+    internal static unsafe IntMapPairAllocator* IntMapAllocatorInit(IntMapPairAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vub(IntMapNodeAllocator* a, IntMapTreeNodes._Node* _Ptr, uint __unnamed001)
+    internal static unsafe void IntMapDeallocateNodes(IntMapNodeAllocator* a, IntMapTreeNodes._Node* _Ptr, uint __unnamed001)
     {
         delete(_Ptr);
     }
 
-    internal static unsafe IntMapIterator* vuc(IntMapIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
+    internal static unsafe IntMapIterator* IntMapIteratorInit(IntMapIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe IntMapPair* vud(IntMapConstIterator* a)
+    internal static unsafe IntMapPair* IntMapConstIteratorValue(IntMapConstIterator* a)
     {
         return (IntMapPair*)(*(int*)a + 12);
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vug(IntMapTree* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapLeftmost(IntMapTree* a)
     {
         return (IntMapTreeNodes._Node**)*(int*)((nint)a + 4);
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vuh(IntMapTree* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapRoot(IntMapTree* a)
     {
         return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 4);
     }
 
-    internal static unsafe sbyte* vui(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe sbyte* IntMapNodeColor(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 20);
     }
 
-    internal static unsafe sbyte* vuj(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe sbyte* IntMapNodeIsNil(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 21);
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vuk(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeLeft(IntMapTreeNodes._Node* _Pnode)
     {
         return (IntMapTreeNodes._Node**)_Pnode;
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vul(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeParent(IntMapTreeNodes._Node* _Pnode)
     {
         return (IntMapTreeNodes._Node**)((nint)_Pnode + 4);
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vum(IntMapTreeNodes._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeRight(IntMapTreeNodes._Node* _Pnode)
     {
         return (IntMapTreeNodes._Node**)((nint)_Pnode + 8);
     }
 
-    internal static unsafe IntMapTreeNodes* vun(IntMapTreeNodes* a, IntMapKeyLess* _Parg, IntMapPairAllocator* _Al)
+    internal static unsafe IntMapTreeNodes* IntMapTreeNodesInit(IntMapTreeNodes* a, IntMapKeyLess* _Parg, IntMapPairAllocator* _Al)
     {
         IntMapKeyLess b = *_Parg;
         return a;
     }
 
-    internal static unsafe IntMapTreeNodes._Node* vuo(IntMapNodeAllocator* a, uint _Count)
+    internal static unsafe IntMapTreeNodes._Node* IntMapAllocateNodes(IntMapNodeAllocator* a, uint _Count)
     {
         return AllocateIntMapNodes(_Count, 0);
     }
 
-    internal static unsafe IntMapConstIterator* vup(IntMapConstIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorInit(IntMapConstIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vur(IntMapConstIterator* a, IntMapConstIterator* _Right)
+    internal static unsafe bool IntMapConstIteratorNotEquals(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         // Logical inequality of the two stored node pointers.
         return (byte)((byte)(*(int*)a == *(int*)_Right ? 1 : 0) == 0 ? 1 : 0) != 0;
     }
 
-    internal static unsafe void vus(IntMapTree* a, IntMapTreeNodes._Node* _Rootnode)
+    internal static unsafe void IntMapEraseSubtree(IntMapTree* a, IntMapTreeNodes._Node* _Rootnode)
     {
         IntMapTreeNodes._Node* b = _Rootnode;
         // The byte at offset 21 marks a sentinel node. The loop stops there, so the sentinel
@@ -1270,7 +1270,7 @@ internal partial class Module1
             {
                 // The right subtree at offset 8 is freed recursively and the left chain at offset
                 // 0 is walked in the loop, so recursion depth follows only one side of each node.
-                vus(a, (IntMapTreeNodes._Node*)*(int*)((nint)b + 8));
+                IntMapEraseSubtree(a, (IntMapTreeNodes._Node*)*(int*)((nint)b + 8));
                 b = (IntMapTreeNodes._Node*)*(int*)b;
                 // The node is deleted only after both child pointers have been read from it;
                 // reading them after the delete would touch freed memory.
@@ -1281,7 +1281,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe IntMapTreeNodes._Node** vuu(IntMapTree* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapRightmost(IntMapTree* a)
     {
         return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 8);
     }
@@ -1291,25 +1291,25 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe IntMapConstIterator* vuq(IntMapConstIterator* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorDecrement(IntMapConstIterator* a)
     {
         IntMapIteratorBaseDecrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe IntMapIteratorBase* vuz(IntMapIteratorBase* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseInit(IntMapIteratorBase* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe IntMapIterator* vvb(IntMapTree* a, IntMapIterator* b, IntMapConstIterator _Where, IntMapPair* _Val)
+    internal static unsafe IntMapIterator* IntMapInsertWithHint(IntMapTree* a, IntMapIterator* b, IntMapConstIterator _Where, IntMapPair* _Val)
     {
         InsertIntMapNode(a, b, _Where, BuildIntMapNode((IntMapTreeVal*)a, _Val));
         return b;
     }
 
-    internal static unsafe int* vvc(IntMapPair* _Val)
+    internal static unsafe int* IntMapValueKey(IntMapPair* _Val)
     {
         return (int*)_Val;
     }
@@ -1323,46 +1323,46 @@ internal partial class Module1
     {
     }
 
-    internal static unsafe IntMapNodeAllocator* vvg(IntMapNodeAllocator* a, IntMapPairAllocator* b)
+    internal static unsafe IntMapNodeAllocator* IntMapNodeAllocatorInit(IntMapNodeAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vvj(IntMapPairAllocator* a, IntMapPair* _Ptr)
+    internal static unsafe void IntMapDestroyValue(IntMapPairAllocator* a, IntMapPair* _Ptr)
     {
     }
 
-    internal static unsafe IntMapConstIterator* vup(IntMapConstIterator* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorInit(IntMapConstIterator* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe IntMapConstIterator* vvl(IntMapConstIterator* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorIncrement(IntMapConstIterator* a)
     {
         IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe uint vvm(IntMapTree* a)
+    internal static unsafe uint IntMapMaxSize(IntMapTree* a)
     {
         // Fixed maximum element count for the map.
         return 536870911u;
     }
 
-    internal static unsafe IntMapIterator* vvn(IntMapIterator* a)
+    internal static unsafe IntMapIterator* IntMapIteratorIncrement(IntMapIterator* a)
     {
         IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe IntMapIteratorBase* vuz(IntMapIteratorBase* a)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseInit(IntMapIteratorBase* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe uint vvq(IntMapPairAllocator* a)
+    internal static unsafe uint IntMapAllocatorMaxSize(IntMapPairAllocator* a)
     {
         return 536870911u;
     }
@@ -1381,7 +1381,7 @@ internal partial class Module1
         return _Arg;
     }
 
-    internal static unsafe void vvy(IntMapPairAllocator* _Alval, IntMapPair* _Pdest, IntMapPair* _Src)
+    internal static unsafe void IntMapConstructValue(IntMapPairAllocator* _Alval, IntMapPair* _Pdest, IntMapPair* _Src)
     {
         IntMapPair* a = _Pdest;
         bool b = false;

@@ -79,7 +79,7 @@ internal partial class Module1
         int item = *value;
         if (ZcArrayIsFull(a))
         {
-            uyy(a, ZcArrayGrownLength(a));
+            NavigationKeyArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
@@ -90,7 +90,7 @@ internal partial class Module1
         int item = *(int*)value;
         if (ZcArrayIsFull(a))
         {
-            uyz(a, ZcArrayGrownLength(a));
+            NavTreeNodeArraySetPhysicalLength(a, ZcArrayGrownLength(a));
         }
         ZcArrayStoreAt(a, index, &item, 4);
         return a;
@@ -677,18 +677,18 @@ internal partial class Module1
 
     internal static unsafe IntMapTreeNodes._Node* BuildIntMapNode(IntMapTreeVal* a, IntMapPair* _Val)
     {
-        byte* node = (byte*)vuo((IntMapNodeAllocator*)a, 1u);
+        byte* node = (byte*)IntMapAllocateNodes((IntMapNodeAllocator*)a, 1u);
         byte* head = (byte*)*(int*)((byte*)a + 4);
         RbSetLink(node, 0, head);
         RbSetLink(node, 4, head);
         RbSetLink(node, 8, head);
         try
         {
-            vvy((IntMapPairAllocator*)a, (IntMapPair*)(node + 12), _Val);
+            IntMapConstructValue((IntMapPairAllocator*)a, (IntMapPair*)(node + 12), _Val);
         }
         catch
         {
-            vub((IntMapNodeAllocator*)a, (IntMapTreeNodes._Node*)node, 1u);
+            IntMapDeallocateNodes((IntMapNodeAllocator*)a, (IntMapTreeNodes._Node*)node, 1u);
             throw;
         }
         *(sbyte*)(node + 20) = 0;
@@ -701,8 +701,8 @@ internal partial class Module1
         byte* at = RbInsert(a, (byte*)node, false, out bool inserted);
         if (!inserted)
         {
-            vvj((IntMapPairAllocator*)a, (IntMapPair*)((byte*)node + 12));
-            vub((IntMapNodeAllocator*)a, node, 1u);
+            IntMapDestroyValue((IntMapPairAllocator*)a, (IntMapPair*)((byte*)node + 12));
+            IntMapDeallocateNodes((IntMapNodeAllocator*)a, node, 1u);
         }
         *(int*)result = (int)at;
         return result;
