@@ -242,9 +242,9 @@ internal partial class Module1
 	/// <summary>
 	/// Registers the matching teardown routine to run at module exit.
 	/// </summary>
-	internal static unsafe void tew()
+	internal static unsafe void RegisterStaticObjectCleanup01()
 	{
-		_atexit_m((delegate*<void>)(&tex));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup01));
 	}
 
 	/// <summary>
@@ -252,12 +252,12 @@ internal partial class Module1
 	/// unset static double is 0.0, and the product would then be 0.0 too. For example, a base of
 	/// 2.0 gives 6.0.
 	/// </summary>
-	internal static void tey()
+	internal static void InitializeLky()
 	{
 		lky = lle * 3.0;
 	}
 
-	internal static void tez()
+	internal static void InitializeLlg()
 	{
 		llg = llk * 3.0;
 	}
@@ -266,12 +266,12 @@ internal partial class Module1
 	/// The 5× and 7× versions use the same base as the 3× one next to them. For example, a base of
 	/// 2.0 gives 10.0 and 14.0.
 	/// </summary>
-	internal static void tfa()
+	internal static void InitializeLlb()
 	{
 		llb = llk * 5.0;
 	}
 
-	internal static void tfb()
+	internal static void InitializeLlh()
 	{
 		llh = llk * 7.0;
 	}
@@ -333,27 +333,27 @@ internal partial class Module1
 		return (EvnoTec.ZaldeLix.DatabaseServices.ResultBuffer)gCHandle.Target;
 	}
 
-	internal static unsafe void tgq()
+	internal static unsafe void RegisterStaticObjectCleanup02()
 	{
-		_atexit_m((delegate*<void>)(&tgr));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup02));
 	}
 
-	internal static void tgs()
+	internal static void InitializeLme()
 	{
 		lme = lmk * 3.0;
 	}
 
-	internal static void tgt()
+	internal static void InitializeLmm()
 	{
 		lmm = lmq * 3.0;
 	}
 
-	internal static void tgu()
+	internal static void InitializeLmh()
 	{
 		lmh = lmq * 5.0;
 	}
 
-	internal static void tgv()
+	internal static void InitializeLmn()
 	{
 		lmn = lmq * 7.0;
 	}
@@ -393,9 +393,9 @@ internal partial class Module1
 		return *(int*)((nint)self + 8);
 	}
 
-	internal static unsafe void tij()
+	internal static unsafe void RegisterStaticObjectCleanup03()
 	{
-		_atexit_m((delegate*<void>)(&tik));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup03));
 	}
 
 	/// <summary>
@@ -434,22 +434,22 @@ internal partial class Module1
 	{
 	}
 
-	internal static void tiw()
+	internal static void InitializeLnk()
 	{
 		lnk = lnq * 3.0;
 	}
 
-	internal static void tix()
+	internal static void InitializeLns()
 	{
 		lns = lnw * 3.0;
 	}
 
-	internal static void tiy()
+	internal static void InitializeLnn()
 	{
 		lnn = lnw * 5.0;
 	}
 
-	internal static void tiz()
+	internal static void InitializeLnt()
 	{
 		lnt = lnw * 7.0;
 	}
@@ -566,59 +566,59 @@ internal partial class Module1
 		return (EvnoTec.ZaldeLix.GraphicsSystem.Manager)gCHandle.Target;
 	}
 
-	internal static unsafe void tku()
+	internal static unsafe void RegisterStaticObjectCleanup04()
 	{
-		_atexit_m((delegate*<void>)(&tkv));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup04));
 	}
 
-	internal static void tkw()
+	internal static void InitializeLpc()
 	{
 		lpc = lpi * 3.0;
 	}
 
-	internal static void tkx()
+	internal static void InitializeLpk()
 	{
 		lpk = lpo * 3.0;
 	}
 
-	internal static void tky()
+	internal static void InitializeLpf()
 	{
 		lpf = lpo * 5.0;
 	}
 
-	internal static void tkz()
+	internal static void InitializeLpl()
 	{
 		lpl = lpo * 7.0;
 	}
 
-	internal static unsafe void tmg()
+	internal static unsafe void RegisterStaticObjectCleanup05()
 	{
-		_atexit_m((delegate*<void>)(&tmh));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup05));
 	}
 
-	internal static void tmi()
+	internal static void InitializeLqi()
 	{
 		lqi = lqo * 3.0;
 	}
 
-	internal static void tmj()
+	internal static void InitializeLqq()
 	{
 		lqq = lqu * 3.0;
 	}
 
-	internal static void tmk()
+	internal static void InitializeLql()
 	{
 		lql = lqu * 5.0;
 	}
 
-	internal static void tml()
+	internal static void InitializeLqr()
 	{
 		lqr = lqu * 7.0;
 	}
 
-	internal static unsafe void tns()
+	internal static unsafe void RegisterStaticObjectCleanup06()
 	{
-		_atexit_m((delegate*<void>)(&tnt));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup06));
 	}
 
 	internal static unsafe void* AllocateRawMemory(uint size)
@@ -642,22 +642,22 @@ internal partial class Module1
 		zcutDelBuffer((void**)pString);
 	}
 
-	internal static void tnw()
+	internal static void InitializeLro()
 	{
 		lro = lru * 3.0;
 	}
 
-	internal static void tnx()
+	internal static void InitializeLrw()
 	{
 		lrw = lsa * 3.0;
 	}
 
-	internal static void tny()
+	internal static void InitializeLrr()
 	{
 		lrr = lsa * 5.0;
 	}
 
-	internal static void tnz()
+	internal static void InitializeLrx()
 	{
 		lrx = lsa * 7.0;
 	}
@@ -831,52 +831,52 @@ internal partial class Module1
 		}
 	}
 
-	internal static unsafe void tpy()
+	internal static unsafe void RegisterStaticObjectCleanup07()
 	{
-		_atexit_m((delegate*<void>)(&tpz));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup07));
 	}
 
-	internal static void tqa()
+	internal static void InitializeLsu()
 	{
 		lsu = lta * 3.0;
 	}
 
-	internal static void tqb()
+	internal static void InitializeLtc()
 	{
 		ltc = ltg * 3.0;
 	}
 
-	internal static void tqc()
+	internal static void InitializeLsx()
 	{
 		lsx = ltg * 5.0;
 	}
 
-	internal static void tqd()
+	internal static void InitializeLtd()
 	{
 		ltd = ltg * 7.0;
 	}
 
-	internal static unsafe void trk()
+	internal static unsafe void RegisterStaticObjectCleanup08()
 	{
-		_atexit_m((delegate*<void>)(&trl));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup08));
 	}
 
-	internal static void trm()
+	internal static void InitializeLua()
 	{
 		lua = lug * 3.0;
 	}
 
-	internal static void trn()
+	internal static void InitializeLui()
 	{
 		lui = lum * 3.0;
 	}
 
-	internal static void tro()
+	internal static void InitializeLud()
 	{
 		lud = lum * 5.0;
 	}
 
-	internal static void trp()
+	internal static void InitializeLuj()
 	{
 		luj = lum * 7.0;
 	}
@@ -1123,77 +1123,77 @@ internal partial class Module1
 		return (byte)isValid != 0;
 	}
 
-	internal static unsafe void tti()
+	internal static unsafe void RegisterStaticObjectCleanup09()
 	{
-		_atexit_m((delegate*<void>)(&ttj));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup09));
 	}
 
-	internal static void ttk()
+	internal static void InitializeLvg()
 	{
 		lvg = lvm * 3.0;
 	}
 
-	internal static void ttl()
+	internal static void InitializeLvo()
 	{
 		lvo = lvs * 3.0;
 	}
 
-	internal static void ttm()
+	internal static void InitializeLvj()
 	{
 		lvj = lvs * 5.0;
 	}
 
-	internal static void ttn()
+	internal static void InitializeLvp()
 	{
 		lvp = lvs * 7.0;
 	}
 
-	internal static unsafe void tuu()
+	internal static unsafe void RegisterStaticObjectCleanup10()
 	{
-		_atexit_m((delegate*<void>)(&tuv));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup10));
 	}
 
-	internal static void tuw()
+	internal static void InitializeLwm()
 	{
 		lwm = lws * 3.0;
 	}
 
-	internal static void tux()
+	internal static void InitializeLwu()
 	{
 		lwu = lwy * 3.0;
 	}
 
-	internal static void tuy()
+	internal static void InitializeLwp()
 	{
 		lwp = lwy * 5.0;
 	}
 
-	internal static void tuz()
+	internal static void InitializeLwv()
 	{
 		lwv = lwy * 7.0;
 	}
 
-	internal static unsafe void twg()
+	internal static unsafe void RegisterStaticObjectCleanup11()
 	{
-		_atexit_m((delegate*<void>)(&twh));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup11));
 	}
 
-	internal static void twi()
+	internal static void InitializeLxs()
 	{
 		lxs = lxy * 3.0;
 	}
 
-	internal static void twj()
+	internal static void InitializeLya()
 	{
 		lya = lye * 3.0;
 	}
 
-	internal static void twk()
+	internal static void InitializeLxv()
 	{
 		lxv = lye * 5.0;
 	}
 
-	internal static void twl()
+	internal static void InitializeLyb()
 	{
 		lyb = lye * 7.0;
 	}
@@ -1214,34 +1214,34 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe void txu()
+	internal static unsafe void RegisterStaticObjectCleanup12()
 	{
-		_atexit_m((delegate*<void>)(&txv));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup12));
 	}
 
-	internal static void txw()
+	internal static void InitializeLyz()
 	{
 		lyz = lzf * 3.0;
 	}
 
-	internal static void txx()
+	internal static void InitializeLzh()
 	{
 		lzh = lzl * 3.0;
 	}
 
-	internal static void txy()
+	internal static void InitializeLzc()
 	{
 		lzc = lzl * 5.0;
 	}
 
-	internal static void txz()
+	internal static void InitializeLzi()
 	{
 		lzi = lzl * 7.0;
 	}
 
-	internal static unsafe void tzi()
+	internal static unsafe void RegisterStaticObjectCleanup13()
 	{
-		_atexit_m((delegate*<void>)(&tzj));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup13));
 	}
 
 	internal static unsafe string WcharToString(char* value)
@@ -1249,47 +1249,47 @@ internal partial class Module1
 		return new string(value);
 	}
 
-	internal static void tzk()
+	internal static void InitializeMao()
 	{
 		mao = mav * 3.0;
 	}
 
-	internal static void tzl()
+	internal static void InitializeMax()
 	{
 		max = mbb * 3.0;
 	}
 
-	internal static void tzm()
+	internal static void InitializeMar()
 	{
 		mar = mbb * 5.0;
 	}
 
-	internal static void tzn()
+	internal static void InitializeMay()
 	{
 		may = mbb * 7.0;
 	}
 
-	internal static unsafe void uau()
+	internal static unsafe void RegisterStaticObjectCleanup14()
 	{
-		_atexit_m((delegate*<void>)(&uav));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup14));
 	}
 
-	internal static void uaw()
+	internal static void InitializeMbv()
 	{
 		mbv = mcb * 3.0;
 	}
 
-	internal static void uax()
+	internal static void InitializeMcd()
 	{
 		mcd = mch * 3.0;
 	}
 
-	internal static void uay()
+	internal static void InitializeMby()
 	{
 		mby = mch * 5.0;
 	}
 
-	internal static void uaz()
+	internal static void InitializeMce()
 	{
 		mce = mch * 7.0;
 	}
@@ -1300,167 +1300,167 @@ internal partial class Module1
 		return self;
 	}
 
-	internal static unsafe void uch()
+	internal static unsafe void RegisterStaticObjectCleanup15()
 	{
-		_atexit_m((delegate*<void>)(&uci));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup15));
 	}
 
-	internal static void ucj()
+	internal static void InitializeMdb()
 	{
 		mdb = mdh * 3.0;
 	}
 
-	internal static void uck()
+	internal static void InitializeMdj()
 	{
 		mdj = mdn * 3.0;
 	}
 
-	internal static void ucl()
+	internal static void InitializeMde()
 	{
 		mde = mdn * 5.0;
 	}
 
-	internal static void ucm()
+	internal static void InitializeMdk()
 	{
 		mdk = mdn * 7.0;
 	}
 
-	internal static unsafe void udt()
+	internal static unsafe void RegisterStaticObjectCleanup16()
 	{
-		_atexit_m((delegate*<void>)(&udu));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup16));
 	}
 
-	internal static void udv()
+	internal static void InitializeMej()
 	{
 		mej = mep * 3.0;
 	}
 
-	internal static void udw()
+	internal static void InitializeMer()
 	{
 		mer = mev * 3.0;
 	}
 
-	internal static void udx()
+	internal static void InitializeMem()
 	{
 		mem = mev * 5.0;
 	}
 
-	internal static void udy()
+	internal static void InitializeMes()
 	{
 		mes = mev * 7.0;
 	}
 
-	internal static unsafe void ufh()
+	internal static unsafe void RegisterStaticObjectCleanup17()
 	{
-		_atexit_m((delegate*<void>)(&ufi));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup17));
 	}
 
-	internal static void ufj()
+	internal static void InitializeMft()
 	{
 		mft = mga * 3.0;
 	}
 
-	internal static void ufk()
+	internal static void InitializeMgc()
 	{
 		mgc = mgg * 3.0;
 	}
 
-	internal static void ufl()
+	internal static void InitializeMfx()
 	{
 		mfx = mgg * 5.0;
 	}
 
-	internal static void ufm()
+	internal static void InitializeMgd()
 	{
 		mgd = mgg * 7.0;
 	}
 
-	internal static unsafe void ugv()
+	internal static unsafe void RegisterStaticObjectCleanup18()
 	{
-		_atexit_m((delegate*<void>)(&ugw));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup18));
 	}
 
-	internal static void ugx()
+	internal static void InitializeMhg()
 	{
 		mhg = mhm * 3.0;
 	}
 
-	internal static void ugy()
+	internal static void InitializeMho()
 	{
 		mho = mhs * 3.0;
 	}
 
-	internal static void ugz()
+	internal static void InitializeMhj()
 	{
 		mhj = mhs * 5.0;
 	}
 
-	internal static void uha()
+	internal static void InitializeMhp()
 	{
 		mhp = mhs * 7.0;
 	}
 
-	internal static unsafe void uih()
+	internal static unsafe void RegisterStaticObjectCleanup19()
 	{
-		_atexit_m((delegate*<void>)(&uii));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup19));
 	}
 
-	internal static void uij()
+	internal static void InitializeMio()
 	{
 		mio = miu * 3.0;
 	}
 
-	internal static void uik()
+	internal static void InitializeMiw()
 	{
 		miw = mja * 3.0;
 	}
 
-	internal static void uil()
+	internal static void InitializeMir()
 	{
 		mir = mja * 5.0;
 	}
 
-	internal static void uim()
+	internal static void InitializeMix()
 	{
 		mix = mja * 7.0;
 	}
 
-	internal static unsafe void ujv()
+	internal static unsafe void RegisterStaticObjectCleanup20()
 	{
-		_atexit_m((delegate*<void>)(&ujw));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup20));
 	}
 
-	internal static void ujx()
+	internal static void InitializeMjy()
 	{
 		mjy = mke * 3.0;
 	}
 
-	internal static void ujy()
+	internal static void InitializeMkg()
 	{
 		mkg = mkk * 3.0;
 	}
 
-	internal static void ujz()
+	internal static void InitializeMkb()
 	{
 		mkb = mkk * 5.0;
 	}
 
-	internal static void uka()
+	internal static void InitializeMkh()
 	{
 		mkh = mkk * 7.0;
 	}
 
-	internal static unsafe void ulh()
+	internal static unsafe void RegisterStaticObjectCleanup21()
 	{
-		_atexit_m((delegate*<void>)(&uli));
+		_atexit_m((delegate*<void>)(&StaticObjectCleanup21));
 	}
 
-	internal static void ulj()
+	internal static void InitializeMle()
 	{
 		mle = mlk * 3.0;
 	}
 
-	internal static void ulk()
+	internal static void InitializeMlm()
 	{
 		mlm = mlq * 3.0;
 	}

@@ -13,9 +13,9 @@ internal partial class Module1
     internal static void InitializeMln() => mln = mlq * 7.0;
 
     /// <summary>
-    /// Queues umu to run when the module unloads.
+    /// Queues StaticObjectCleanup22 to run when the module unloads.
     /// </summary>
-    internal static unsafe void RegisterUmuAtExit() => _atexit_m(&umu);
+    internal static unsafe void RegisterStaticObjectCleanup22() => _atexit_m(&StaticObjectCleanup22);
 
     internal static void InitializeMmm() => mmm = mms * 3.0;
 
@@ -99,7 +99,7 @@ internal partial class Module1
         new PlotReactorManager().raise_PageCancelled(null, e);
     }
 
-    internal static unsafe void RegisterUotAtExit() => _atexit_m(&uot);
+    internal static unsafe void RegisterStaticObjectCleanup23() => _atexit_m(&StaticObjectCleanup23);
 
     internal static void InitializeMoc() => moc = moi * 3.0;
 
@@ -109,7 +109,7 @@ internal partial class Module1
 
     internal static void InitializeMol() => mol = moo * 7.0;
 
-    internal static unsafe void RegisterUqfAtExit() => _atexit_m(&uqf);
+    internal static unsafe void RegisterStaticObjectCleanup24() => _atexit_m(&StaticObjectCleanup24);
 
     /// <summary>
     /// Each slot is released only when non-zero, so a pair built from null strings destroys
@@ -714,7 +714,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe void RegisterUtwAtExit() => _atexit_m(&utw);
+    internal static unsafe void RegisterStaticObjectCleanup25() => _atexit_m(&StaticObjectCleanup25);
 
     internal static void InitializeMqo() => mqo = mqu * 3.0;
 
@@ -724,7 +724,7 @@ internal partial class Module1
 
     internal static void InitializeMqx() => mqx = mra * 7.0;
 
-    internal static unsafe void RegisterUviAtExit() => _atexit_m(&uvi);
+    internal static unsafe void RegisterStaticObjectCleanup26() => _atexit_m(&StaticObjectCleanup26);
 
     internal static unsafe ZcDMMResourceInfo* ConstructResourceInfo(ZcDMMResourceInfo* info)
     {
@@ -902,7 +902,7 @@ internal partial class Module1
         return array;
     }
 
-    internal static unsafe void RegisterUxeAtExit() => _atexit_m(&uxe);
+    internal static unsafe void RegisterStaticObjectCleanup27() => _atexit_m(&StaticObjectCleanup27);
 
     internal static unsafe char* GetStringPointer(ZcString* text) => ZcStringBuffer(text);
 

@@ -435,28 +435,28 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vag()
+    internal static unsafe void RegisterStaticObjectCleanup28()
     {
-        // Registers vah to run at process or domain exit.
-        _atexit_m((delegate*<void>)(&vah));
+        // Registers StaticObjectCleanup28 to run at process or domain exit.
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup28));
     }
 
-    internal static void vai()
+    internal static void InitializeMut()
     {
         mut = muz * 3.0;
     }
 
-    internal static void vaj()
+    internal static void InitializeMvb()
     {
         mvb = mvf * 3.0;
     }
 
-    internal static void vak()
+    internal static void InitializeMuw()
     {
         muw = mvf * 5.0;
     }
 
-    internal static void vam()
+    internal static void InitializeMvc()
     {
         mvc = mvf * 7.0;
     }
@@ -488,159 +488,159 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vbu()
+    internal static unsafe void RegisterStaticObjectCleanup29()
     {
-        _atexit_m((delegate*<void>)(&vbv));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup29));
     }
 
-    internal static void vbw()
+    internal static void InitializeMvz()
     {
         mvz = mwf * 3.0;
     }
 
-    internal static void vbx()
+    internal static void InitializeMwh()
     {
         mwh = mwl * 3.0;
     }
 
-    internal static void vby()
+    internal static void InitializeMwc()
     {
         mwc = mwl * 5.0;
     }
 
-    internal static void vbz()
+    internal static void InitializeMwi()
     {
         mwi = mwl * 7.0;
     }
 
-    internal static unsafe void vdg()
+    internal static unsafe void RegisterStaticObjectCleanup30()
     {
-        _atexit_m((delegate*<void>)(&vdh));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup30));
     }
 
-    internal static void vdi()
+    internal static void InitializeMxf()
     {
         mxf = mxl * 3.0;
     }
 
-    internal static void vdj()
+    internal static void InitializeMxn()
     {
         mxn = mxr * 3.0;
     }
 
-    internal static void vdk()
+    internal static void InitializeMxi()
     {
         mxi = mxr * 5.0;
     }
 
-    internal static void vdl()
+    internal static void InitializeMxo()
     {
         mxo = mxr * 7.0;
     }
 
-    internal static unsafe void vet()
+    internal static unsafe void RegisterStaticObjectCleanup31()
     {
-        _atexit_m((delegate*<void>)(&veu));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup31));
     }
 
-    internal static void vev()
+    internal static void InitializeMyl()
     {
         myl = myr * 3.0;
     }
 
-    internal static void vew()
+    internal static void InitializeMyt()
     {
         myt = myx * 3.0;
     }
 
-    internal static void vex()
+    internal static void InitializeMyo()
     {
         myo = myx * 5.0;
     }
 
-    internal static void vey()
+    internal static void InitializeMyu()
     {
         myu = myx * 7.0;
     }
 
-    internal static unsafe void vgf()
+    internal static unsafe void RegisterStaticObjectCleanup32()
     {
-        _atexit_m((delegate*<void>)(&vgg));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup32));
     }
 
-    internal static void vgh()
+    internal static void InitializeMzr()
     {
         mzr = mzx * 3.0;
     }
 
-    internal static void vgi()
+    internal static void InitializeMzz()
     {
         mzz = nad * 3.0;
     }
 
-    internal static void vgj()
+    internal static void InitializeMzu()
     {
         mzu = nad * 5.0;
     }
 
-    internal static void vgk()
+    internal static void InitializeNaa()
     {
         naa = nad * 7.0;
     }
 
-    internal static unsafe void vhr()
+    internal static unsafe void RegisterStaticObjectCleanup33()
     {
-        _atexit_m((delegate*<void>)(&vhs));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup33));
     }
 
-    internal static void vht()
+    internal static void InitializeNax()
     {
         nax = nbd * 3.0;
     }
 
-    internal static void vhu()
+    internal static void InitializeNbf()
     {
         nbf = nbj * 3.0;
     }
 
-    internal static void vhv()
+    internal static void InitializeNba()
     {
         nba = nbj * 5.0;
     }
 
-    internal static void vhw()
+    internal static void InitializeNbg()
     {
         nbg = nbj * 7.0;
     }
 
-    internal static unsafe void vjd()
+    internal static unsafe void RegisterStaticObjectCleanup34()
     {
-        _atexit_m((delegate*<void>)(&vje));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup34));
     }
 
-    internal static void vjf()
+    internal static void InitializeNcd()
     {
         ncd = ncj * 3.0;
     }
 
-    internal static void vjg()
+    internal static void InitializeNcl()
     {
         ncl = ncp * 3.0;
     }
 
-    internal static void vjh()
+    internal static void InitializeNcg()
     {
         ncg = ncp * 5.0;
     }
 
-    internal static void vji()
+    internal static void InitializeNcm()
     {
         ncm = ncp * 7.0;
     }
 
-    internal static unsafe void vkp()
+    internal static unsafe void RegisterStaticObjectCleanup35()
     {
-        _atexit_m((delegate*<void>)(&vkq));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup35));
     }
 
     /// <summary>
@@ -762,22 +762,22 @@ internal partial class Module1
         }
     }
 
-    internal static void vkw()
+    internal static void InitializeNdj()
     {
         ndj = ndp * 3.0;
     }
 
-    internal static void vkx()
+    internal static void InitializeNdr()
     {
         ndr = ndv * 3.0;
     }
 
-    internal static void vky()
+    internal static void InitializeNdm()
     {
         ndm = ndv * 5.0;
     }
 
-    internal static void vkz()
+    internal static void InitializeNds()
     {
         nds = ndv * 7.0;
     }
@@ -831,9 +831,9 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vmh()
+    internal static unsafe void RegisterStaticObjectCleanup36()
     {
-        _atexit_m((delegate*<void>)(&vmi));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup36));
     }
 
     /// <summary>
@@ -947,22 +947,22 @@ internal partial class Module1
     {
     }
 
-    internal static void vnj()
+    internal static void InitializeNer()
     {
         ner = nez * 3.0;
     }
 
-    internal static void vnk()
+    internal static void InitializeNfb()
     {
         nfb = nff * 3.0;
     }
 
-    internal static void vnl()
+    internal static void InitializeNev()
     {
         nev = nff * 5.0;
     }
 
-    internal static void vnm()
+    internal static void InitializeNfc()
     {
         nfc = nff * 7.0;
     }
@@ -1044,77 +1044,77 @@ internal partial class Module1
         return (Publisher)e.Target;
     }
 
-    internal static unsafe void vpz()
+    internal static unsafe void RegisterStaticObjectCleanup37()
     {
-        _atexit_m((delegate*<void>)(&vqa));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup37));
     }
 
-    internal static void vqb()
+    internal static void InitializeNhg()
     {
         nhg = nhm * 3.0;
     }
 
-    internal static void vqc()
+    internal static void InitializeNho()
     {
         nho = nhs * 3.0;
     }
 
-    internal static void vqd()
+    internal static void InitializeNhj()
     {
         nhj = nhs * 5.0;
     }
 
-    internal static void vqe()
+    internal static void InitializeNhp()
     {
         nhp = nhs * 7.0;
     }
 
-    internal static unsafe void vrl()
+    internal static unsafe void RegisterStaticObjectCleanup38()
     {
-        _atexit_m((delegate*<void>)(&vrm));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup38));
     }
 
-    internal static void vrn()
+    internal static void InitializeNim()
     {
         nim = nis * 3.0;
     }
 
-    internal static void vro()
+    internal static void InitializeNiu()
     {
         niu = niy * 3.0;
     }
 
-    internal static void vrp()
+    internal static void InitializeNip()
     {
         nip = niy * 5.0;
     }
 
-    internal static void vrq()
+    internal static void InitializeNiv()
     {
         niv = niy * 7.0;
     }
 
-    internal static unsafe void vsx()
+    internal static unsafe void RegisterStaticObjectCleanup39()
     {
-        _atexit_m((delegate*<void>)(&vsy));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup39));
     }
 
-    internal static void vta()
+    internal static void InitializeNju()
     {
         nju = nka * 3.0;
     }
 
-    internal static void vtb()
+    internal static void InitializeNkc()
     {
         nkc = nkg * 3.0;
     }
 
-    internal static void vtc()
+    internal static void InitializeNjx()
     {
         njx = nkg * 5.0;
     }
 
-    internal static void vtd()
+    internal static void InitializeNkd()
     {
         nkd = nkg * 7.0;
     }
