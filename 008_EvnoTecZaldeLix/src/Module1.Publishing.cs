@@ -12,7 +12,7 @@ using EvnoTec.ZaldeLix.Runtime;
 internal partial class Module1
 {
     [SpecialName]
-    internal static unsafe fep* uyc(fep* a, fep* b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayInit(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -24,10 +24,10 @@ internal partial class Module1
         {
             *(int*)((nint)a + 4) = 0;
         }
-        // The elements are copied only if allocation succeeded. When uyr fails it has zeroed
+        // The elements are copied only if allocation succeeded. When NavigationKeyArrayAllocate fails it has zeroed
         // capacity and count, so the copy becomes an empty array instead of one pointing at
         // nothing.
-        if (*(int*)((nint)a + 4) > 0 && uyr(a))
+        if (*(int*)((nint)a + 4) > 0 && NavigationKeyArrayAllocate(a))
         {
             uint e = (uint)(*(int*)((nint)a + 8));
             int* h;
@@ -49,7 +49,7 @@ internal partial class Module1
     /// Layout used throughout: offset 0 buffer pointer, 4 physical capacity, 8 logical count, 12
     /// grow length. The count always starts at zero, whatever the initial capacity.
     /// </summary>
-    internal static unsafe fep* uyc(fep* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayInit(NavigationKeyArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -58,19 +58,19 @@ internal partial class Module1
         // With zero capacity no buffer is requested and the pointer stays null.
         if (initPhysicalLength > 0)
         {
-            uyr(a);
+            NavigationKeyArrayAllocate(a);
         }
         return a;
     }
 
-    internal static unsafe void uyd(fep* a)
+    internal static unsafe void NavigationKeyArrayDestroy(NavigationKeyArray* a)
     {
-        // Frees the buffer; uys ignores a null pointer, so an array that never allocated is also
+        // Frees the buffer; NavigationKeyArrayFreeBuffer ignores a null pointer, so an array that never allocated is also
         // released without error.
-        uys(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+        NavigationKeyArrayFreeBuffer(a, (int*)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe fep* uye(fep* a, fep* b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArrayAssign(NavigationKeyArray* a, NavigationKeyArray* b)
     {
         // Assigning an array to itself is a no-op. Without this check the buffer would be freed
         // and then read as the copy source.
@@ -96,13 +96,13 @@ internal partial class Module1
                     l = (uint)(*(int*)a);
                     if (l != 0u)
                     {
-                        uys(a, (int*)l, (uint)n);
+                        NavigationKeyArrayFreeBuffer(a, (int*)l, (uint)n);
                         *(int*)a = 0;
                     }
                     *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
-                    // If allocation fails, uyr has already reset capacity and count to zero, so
+                    // If allocation fails, NavigationKeyArrayAllocate has already reset capacity and count to zero, so
                     // the target is left empty and valid.
-                    if (!uyr(a))
+                    if (!NavigationKeyArrayAllocate(a))
                     {
                         return a;
                     }
@@ -124,26 +124,26 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int* uyf(fep* a, int b)
+    internal static unsafe int* NavigationKeyArrayAt(NavigationKeyArray* a, int b)
     {
         // No bounds check. The caller must keep b within 0..count-1, or the returned pointer lands
         // outside the elements.
         return (int*)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyg(fep* a, int* value)
+    internal static unsafe int NavigationKeyArrayAppend(NavigationKeyArray* a, int* value)
     {
-        uyq(a, *(int*)((nint)a + 8), value);
-        // Returns the index of the element just stored. This assumes uyq raised the count by one.
+        NavigationKeyArrayInsertAt(a, *(int*)((nint)a + 8), value);
+        // Returns the index of the element just stored. This assumes NavigationKeyArrayInsertAt raised the count by one.
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe int uyh(fep* a)
+    internal static unsafe int NavigationKeyArrayLength(NavigationKeyArray* a)
     {
         return *(int*)((nint)a + 8);
     }
 
-    internal static unsafe feq* uyi(feq* a, int initPhysicalLength, int initGrowLength)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayInit(NavTreeNodeArray* a, int initPhysicalLength, int initGrowLength)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = initPhysicalLength;
@@ -151,33 +151,33 @@ internal partial class Module1
         *(int*)((nint)a + 12) = initGrowLength;
         if (initPhysicalLength > 0)
         {
-            uyv(a);
+            NavTreeNodeArrayAllocate(a);
         }
         return a;
     }
 
-    internal static unsafe void uyj(feq* a)
+    internal static unsafe void NavTreeNodeArrayDestroy(NavTreeNodeArray* a)
     {
-        uyw(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
+        NavTreeNodeArrayFreeBuffer(a, (Zc3dDwfNavTreeNode**)*(int*)a, (uint)(*(int*)((nint)a + 4)));
     }
 
-    internal static unsafe Zc3dDwfNavTreeNode** uyk(feq* a, int b)
+    internal static unsafe Zc3dDwfNavTreeNode** NavTreeNodeArrayAt(NavTreeNodeArray* a, int b)
     {
         return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe Zc3dDwfNavTreeNode** yok(feq* a, int b)
+    internal static unsafe Zc3dDwfNavTreeNode** NavTreeNodeArrayAtConst(NavTreeNodeArray* a, int b)
     {
         return (Zc3dDwfNavTreeNode**)(b * 4 + *(int*)a);
     }
 
-    internal static unsafe int uyl(feq* a, Zc3dDwfNavTreeNode** value)
+    internal static unsafe int NavTreeNodeArrayAppend(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** value)
     {
-        uyt(a, *(int*)((nint)a + 8), value);
+        NavTreeNodeArrayInsertAt(a, *(int*)((nint)a + 8), value);
         return *(int*)((nint)a + 8) - 1;
     }
 
-    internal static unsafe feq* uym(feq* a, int index)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayRemoveAt(NavTreeNodeArray* a, int index)
     {
         int b = *(int*)((nint)a + 8);
         // Removing from an empty array, or at an index outside 0..count-1, leaves the array
@@ -222,12 +222,12 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe int uyn(feq* a)
+    internal static unsafe int NavTreeNodeArrayLength(NavTreeNodeArray* a)
     {
         return *(int*)((nint)a + 8);
     }
 
-    internal static unsafe void uyo(int* pDest, uint nBufLen, int* pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    internal static unsafe void NavigationKeyArrayCopyElements(int* pDest, uint nBufLen, int* pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
     {
         if (nCount > 0u)
         {
@@ -244,7 +244,7 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe void uyp(Zc3dDwfNavTreeNode** pDest, uint nBufLen, Zc3dDwfNavTreeNode** pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
+    internal static unsafe void NavTreeNodeArrayCopyElements(Zc3dDwfNavTreeNode** pDest, uint nBufLen, Zc3dDwfNavTreeNode** pSource, uint nCount, [MarshalAs(UnmanagedType.U1)] bool bMove, [MarshalAs(UnmanagedType.U1)] bool bSameBuffer)
     {
         if (nCount > 0u)
         {
@@ -262,7 +262,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyr(fep* a)
+    internal static unsafe bool NavigationKeyArrayAllocate(NavigationKeyArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
@@ -292,7 +292,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uys(fep* a, int* pBuf, uint nCount)
+    internal static unsafe bool NavigationKeyArrayFreeBuffer(NavigationKeyArray* a, int* pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -302,18 +302,18 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyu(feq* a)
+    internal static unsafe bool NavTreeNodeArrayIsEmpty(NavTreeNodeArray* a)
     {
         return (byte)(*(int*)((nint)a + 8) == 0 ? 1 : 0) != 0;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyv(feq* a)
+    internal static unsafe bool NavTreeNodeArrayAllocate(NavTreeNodeArray* a)
     {
         void* b;
         uint e = (uint)(*(int*)((nint)a + 4));
         uint h;
-        // The same overflow clamp as uyr: a count whose size times 4 would exceed a uint requests
+        // The same overflow clamp as NavigationKeyArrayAllocate: a count whose size times 4 would exceed a uint requests
         // uint.MaxValue bytes.
         if (e <= 1073741823u)
         {
@@ -335,7 +335,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyw(feq* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
+    internal static unsafe bool NavTreeNodeArrayFreeBuffer(NavTreeNodeArray* a, Zc3dDwfNavTreeNode** pBuf, uint nCount)
     {
         if (pBuf != null)
         {
@@ -345,7 +345,7 @@ internal partial class Module1
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool uyx(feq* a, int b)
+    internal static unsafe bool NavTreeNodeArrayIsValidIndex(NavTreeNodeArray* a, int b)
     {
         int e;
         // True only for 0 <= b < count.
@@ -360,7 +360,7 @@ internal partial class Module1
         return (byte)e != 0;
     }
 
-    internal static unsafe fep* uyy(fep* a, int b)
+    internal static unsafe NavigationKeyArray* NavigationKeyArraySetPhysicalLength(NavigationKeyArray* a, int b)
     {
         uint e;
         int* h;
@@ -382,7 +382,7 @@ internal partial class Module1
             }
             // With a new size of zero, or if allocation fails, no elements are copied. The old
             // buffer is still freed below in either case, so any data in it is lost.
-            if (b != 0 && uyr(a))
+            if (b != 0 && NavigationKeyArrayAllocate(a))
             {
                 e = (uint)(*(int*)((nint)a + 8));
                 o = (uint)(*(int*)((nint)a + 4));
@@ -394,13 +394,13 @@ internal partial class Module1
             }
             // The old buffer is released only after its contents have been copied into the new
             // one.
-            uys(a, h, p);
+            NavigationKeyArrayFreeBuffer(a, h, p);
             return a;
         }
         return a;
     }
 
-    internal static unsafe feq* uyz(feq* a, int b)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArraySetPhysicalLength(NavTreeNodeArray* a, int b)
     {
         uint e;
         Zc3dDwfNavTreeNode** h;
@@ -417,9 +417,9 @@ internal partial class Module1
             {
                 *(int*)((nint)a + 8) = b;
             }
-            // Same as uyy: the elements are copied only into a successfully allocated non-empty
+            // Same as NavigationKeyArraySetPhysicalLength: the elements are copied only into a successfully allocated non-empty
             // buffer, and the old buffer is freed afterwards regardless.
-            if (b != 0 && uyv(a))
+            if (b != 0 && NavTreeNodeArrayAllocate(a))
             {
                 e = (uint)(*(int*)((nint)a + 8));
                 o = (uint)(*(int*)((nint)a + 4));
@@ -429,40 +429,40 @@ internal partial class Module1
                     memcpy_s((void*)n, o << 2, (void*)h, e << 2);
                 }
             }
-            uyw(a, h, p);
+            NavTreeNodeArrayFreeBuffer(a, h, p);
             return a;
         }
         return a;
     }
 
-    internal static unsafe void vag()
+    internal static unsafe void RegisterStaticObjectCleanup28()
     {
-        // Registers vah to run at process or domain exit.
-        _atexit_m((delegate*<void>)(&vah));
+        // Registers StaticObjectCleanup28 to run at process or domain exit.
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup28));
     }
 
-    internal static void vai()
+    internal static void InitializeMut()
     {
         mut = muz * 3.0;
     }
 
-    internal static void vaj()
+    internal static void InitializeMvb()
     {
         mvb = mvf * 3.0;
     }
 
-    internal static void vak()
+    internal static void InitializeMuw()
     {
         muw = mvf * 5.0;
     }
 
-    internal static void vam()
+    internal static void InitializeMvc()
     {
         mvc = mvf * 7.0;
     }
 
     [SpecialName]
-    internal static unsafe feq* uyi(feq* a, feq* b)
+    internal static unsafe NavTreeNodeArray* NavTreeNodeArrayInit(NavTreeNodeArray* a, NavTreeNodeArray* b)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = *(int*)((nint)b + 4);
@@ -472,7 +472,7 @@ internal partial class Module1
         {
             *(int*)((nint)a + 4) = 0;
         }
-        if (*(int*)((nint)a + 4) > 0 && uyv(a))
+        if (*(int*)((nint)a + 4) > 0 && NavTreeNodeArrayAllocate(a))
         {
             uint e = (uint)(*(int*)((nint)a + 8));
             Zc3dDwfNavTreeNode** h;
@@ -488,166 +488,166 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vbu()
+    internal static unsafe void RegisterStaticObjectCleanup29()
     {
-        _atexit_m((delegate*<void>)(&vbv));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup29));
     }
 
-    internal static void vbw()
+    internal static void InitializeMvz()
     {
         mvz = mwf * 3.0;
     }
 
-    internal static void vbx()
+    internal static void InitializeMwh()
     {
         mwh = mwl * 3.0;
     }
 
-    internal static void vby()
+    internal static void InitializeMwc()
     {
         mwc = mwl * 5.0;
     }
 
-    internal static void vbz()
+    internal static void InitializeMwi()
     {
         mwi = mwl * 7.0;
     }
 
-    internal static unsafe void vdg()
+    internal static unsafe void RegisterStaticObjectCleanup30()
     {
-        _atexit_m((delegate*<void>)(&vdh));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup30));
     }
 
-    internal static void vdi()
+    internal static void InitializeMxf()
     {
         mxf = mxl * 3.0;
     }
 
-    internal static void vdj()
+    internal static void InitializeMxn()
     {
         mxn = mxr * 3.0;
     }
 
-    internal static void vdk()
+    internal static void InitializeMxi()
     {
         mxi = mxr * 5.0;
     }
 
-    internal static void vdl()
+    internal static void InitializeMxo()
     {
         mxo = mxr * 7.0;
     }
 
-    internal static unsafe void vet()
+    internal static unsafe void RegisterStaticObjectCleanup31()
     {
-        _atexit_m((delegate*<void>)(&veu));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup31));
     }
 
-    internal static void vev()
+    internal static void InitializeMyl()
     {
         myl = myr * 3.0;
     }
 
-    internal static void vew()
+    internal static void InitializeMyt()
     {
         myt = myx * 3.0;
     }
 
-    internal static void vex()
+    internal static void InitializeMyo()
     {
         myo = myx * 5.0;
     }
 
-    internal static void vey()
+    internal static void InitializeMyu()
     {
         myu = myx * 7.0;
     }
 
-    internal static unsafe void vgf()
+    internal static unsafe void RegisterStaticObjectCleanup32()
     {
-        _atexit_m((delegate*<void>)(&vgg));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup32));
     }
 
-    internal static void vgh()
+    internal static void InitializeMzr()
     {
         mzr = mzx * 3.0;
     }
 
-    internal static void vgi()
+    internal static void InitializeMzz()
     {
         mzz = nad * 3.0;
     }
 
-    internal static void vgj()
+    internal static void InitializeMzu()
     {
         mzu = nad * 5.0;
     }
 
-    internal static void vgk()
+    internal static void InitializeNaa()
     {
         naa = nad * 7.0;
     }
 
-    internal static unsafe void vhr()
+    internal static unsafe void RegisterStaticObjectCleanup33()
     {
-        _atexit_m((delegate*<void>)(&vhs));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup33));
     }
 
-    internal static void vht()
+    internal static void InitializeNax()
     {
         nax = nbd * 3.0;
     }
 
-    internal static void vhu()
+    internal static void InitializeNbf()
     {
         nbf = nbj * 3.0;
     }
 
-    internal static void vhv()
+    internal static void InitializeNba()
     {
         nba = nbj * 5.0;
     }
 
-    internal static void vhw()
+    internal static void InitializeNbg()
     {
         nbg = nbj * 7.0;
     }
 
-    internal static unsafe void vjd()
+    internal static unsafe void RegisterStaticObjectCleanup34()
     {
-        _atexit_m((delegate*<void>)(&vje));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup34));
     }
 
-    internal static void vjf()
+    internal static void InitializeNcd()
     {
         ncd = ncj * 3.0;
     }
 
-    internal static void vjg()
+    internal static void InitializeNcl()
     {
         ncl = ncp * 3.0;
     }
 
-    internal static void vjh()
+    internal static void InitializeNcg()
     {
         ncg = ncp * 5.0;
     }
 
-    internal static void vji()
+    internal static void InitializeNcm()
     {
         ncm = ncp * 7.0;
     }
 
-    internal static unsafe void vkp()
+    internal static unsafe void RegisterStaticObjectCleanup35()
     {
-        _atexit_m((delegate*<void>)(&vkq));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup35));
     }
 
     /// <summary>
     /// The stored length excludes the terminator. An empty or null string leaves the object
     /// untouched, so no buffer is allocated.
     /// </summary>
-    internal static unsafe void plr(ZcDMMWideString* a, char* pwsz)
+    internal static unsafe void DmmWideStringInit(ZcDMMWideString* a, char* pwsz)
     {
         if (pwsz != null)
         {
@@ -686,17 +686,17 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a)
+    internal static unsafe ZcDMMNode* DmmNodeInit(ZcDMMNode* a)
     {
         *(int*)a = 0;
         *(int*)((nint)a + 4) = 0;
         return a;
     }
 
-    internal static unsafe ZcDMMNode* plt(ZcDMMNode* a, int number, char* name)
+    internal static unsafe ZcDMMNode* DmmNodeInit(ZcDMMNode* a, int number, char* name)
     {
         *(int*)a = number;
-        // A null name stores a null pointer, not an empty string, so callers of vkt must handle
+        // A null name stores a null pointer, not an empty string, so callers of DmmNodeName must handle
         // null.
         if (0 != (nint)name)
         {
@@ -732,7 +732,7 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vkr(ZcDMMNode* a)
+    internal static unsafe void DmmNodeDestroy(ZcDMMNode* a)
     {
         // Frees the name only when one was allocated. The pointer is not cleared, so the node must
         // not be freed twice.
@@ -743,48 +743,48 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe int vks(ZcDMMNode* a)
+    internal static unsafe int DmmNodeNumber(ZcDMMNode* a)
     {
         return *(int*)a;
     }
 
-    internal static unsafe char* vkt(ZcDMMNode* a)
+    internal static unsafe char* DmmNodeName(ZcDMMNode* a)
     {
         return (char*)*(int*)((nint)a + 4);
     }
 
-    internal static unsafe void vkv(ZcDMMEPlotProperties* a, ZcDMMEPlotProperty* property)
+    internal static unsafe void EPlotPropertiesAddProperty(ZcDMMEPlotProperties* a, ZcDMMEPlotProperty* property)
     {
         // Null properties are ignored and never appended.
         if (0 != (nint)property)
         {
-            pso((ke*)a, *(int*)((nint)a + 8), property);
+            EPlotPropertyArrayInsertAt((EPlotPropertyArray*)a, *(int*)((nint)a + 8), property);
         }
     }
 
-    internal static void vkw()
+    internal static void InitializeNdj()
     {
         ndj = ndp * 3.0;
     }
 
-    internal static void vkx()
+    internal static void InitializeNdr()
     {
         ndr = ndv * 3.0;
     }
 
-    internal static void vky()
+    internal static void InitializeNdm()
     {
         ndm = ndv * 5.0;
     }
 
-    internal static void vkz()
+    internal static void InitializeNds()
     {
         nds = ndv * 7.0;
     }
 
-    internal static unsafe NativeObjectIdArray* vla(NativeObjectIdArray* a, NativeObjectIdArray* b)
+    internal static unsafe NativeObjectIdArray* ObjectIdArrayAssign(NativeObjectIdArray* a, NativeObjectIdArray* b)
     {
-        // Self-assignment guard, the same as uye, so the source buffer is not freed before it is
+        // Self-assignment guard, the same as NavigationKeyArrayAssign, so the source buffer is not freed before it is
         // read.
         if ((nint)a != (nint)b)
         {
@@ -805,11 +805,11 @@ internal partial class Module1
                     l = (uint)(*(int*)a);
                     if (l != 0u)
                     {
-                        psm(a, (ZcDbObjectId*)l, (uint)n);
+                        NativeObjectIdArrayFreeBuffer(a, (ZcDbObjectId*)l, (uint)n);
                         *(int*)a = 0;
                     }
                     *(int*)((nint)a + 4) = *(int*)((nint)b + 8);
-                    if (!psl(a))
+                    if (!NativeObjectIdArrayAllocate(a))
                     {
                         return a;
                     }
@@ -831,9 +831,9 @@ internal partial class Module1
         return a;
     }
 
-    internal static unsafe void vmh()
+    internal static unsafe void RegisterStaticObjectCleanup36()
     {
-        _atexit_m((delegate*<void>)(&vmi));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup36));
     }
 
     /// <summary>
@@ -947,22 +947,22 @@ internal partial class Module1
     {
     }
 
-    internal static void vnj()
+    internal static void InitializeNer()
     {
         ner = nez * 3.0;
     }
 
-    internal static void vnk()
+    internal static void InitializeNfb()
     {
         nfb = nff * 3.0;
     }
 
-    internal static void vnl()
+    internal static void InitializeNev()
     {
         nev = nff * 5.0;
     }
 
-    internal static void vnm()
+    internal static void InitializeNfc()
     {
         nfc = nff * 7.0;
     }
@@ -1044,224 +1044,224 @@ internal partial class Module1
         return (Publisher)e.Target;
     }
 
-    internal static unsafe void vpz()
+    internal static unsafe void RegisterStaticObjectCleanup37()
     {
-        _atexit_m((delegate*<void>)(&vqa));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup37));
     }
 
-    internal static void vqb()
+    internal static void InitializeNhg()
     {
         nhg = nhm * 3.0;
     }
 
-    internal static void vqc()
+    internal static void InitializeNho()
     {
         nho = nhs * 3.0;
     }
 
-    internal static void vqd()
+    internal static void InitializeNhj()
     {
         nhj = nhs * 5.0;
     }
 
-    internal static void vqe()
+    internal static void InitializeNhp()
     {
         nhp = nhs * 7.0;
     }
 
-    internal static unsafe void vrl()
+    internal static unsafe void RegisterStaticObjectCleanup38()
     {
-        _atexit_m((delegate*<void>)(&vrm));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup38));
     }
 
-    internal static void vrn()
+    internal static void InitializeNim()
     {
         nim = nis * 3.0;
     }
 
-    internal static void vro()
+    internal static void InitializeNiu()
     {
         niu = niy * 3.0;
     }
 
-    internal static void vrp()
+    internal static void InitializeNip()
     {
         nip = niy * 5.0;
     }
 
-    internal static void vrq()
+    internal static void InitializeNiv()
     {
         niv = niy * 7.0;
     }
 
-    internal static unsafe void vsx()
+    internal static unsafe void RegisterStaticObjectCleanup39()
     {
-        _atexit_m((delegate*<void>)(&vsy));
+        _atexit_m((delegate*<void>)(&StaticObjectCleanup39));
     }
 
-    internal static void vta()
+    internal static void InitializeNju()
     {
         nju = nka * 3.0;
     }
 
-    internal static void vtb()
+    internal static void InitializeNkc()
     {
         nkc = nkg * 3.0;
     }
 
-    internal static void vtc()
+    internal static void InitializeNjx()
     {
         njx = nkg * 5.0;
     }
 
-    internal static void vtd()
+    internal static void InitializeNkd()
     {
         nkd = nkg * 7.0;
     }
 
-    internal static unsafe uint vtj(gbd* a)
+    internal static unsafe uint IntMapSize(IntMapTree* a)
     {
         return (uint)(*(int*)((nint)a + 8));
     }
 
-    internal static unsafe gbh* vtl(gbd* a, gbh* b)
+    internal static unsafe IntMapIterator* IntMapEnd(IntMapTree* a, IntMapIterator* b)
     {
         *(int*)b = *(int*)((nint)a + 4);
-        return (gbh*)b;
+        return (IntMapIterator*)b;
     }
 
-    internal static unsafe gbh* vtm(gbd* a, gbh* b, int* _Keyval)
+    internal static unsafe IntMapIterator* IntMapFind(IntMapTree* a, IntMapIterator* b, int* _Keyval)
     {
-        *(int*)b = (int)vty(a, _Keyval);
-        return (gbh*)b;
+        *(int*)b = (int)IntMapTreeFindNode(a, _Keyval);
+        return (IntMapIterator*)b;
     }
 
-    internal static unsafe void vto(gbi* a)
+    internal static unsafe void IntMapFreeHead(IntMapTreeVal* a)
     {
         delete((void*)*(int*)((nint)a + 4));
     }
 
-    internal static unsafe int* vtp(gbj._Node* _Pnode)
+    internal static unsafe int* IntMapNodeKey(IntMapTreeNodes._Node* _Pnode)
     {
         return (int*)((nint)_Pnode + 12);
     }
 
-    internal static unsafe gbe* vtq(gbe* a)
+    internal static unsafe IntMapPairAllocator* IntMapAllocatorInit(IntMapPairAllocator* a)
     {
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtr(gae* a, int* _Left, int* _Right)
+    internal static unsafe bool IntMapKeyLessCompare(IntMapKeyLess* a, int* _Left, int* _Right)
     {
         return (byte)(*_Left < *_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe gbk* vts(gbh* a)
+    internal static unsafe IntMapPair* IntMapIteratorValue(IntMapIterator* a)
     {
-        return (gbk*)(*(int*)a + 12);
+        return (IntMapPair*)(*(int*)a + 12);
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vtt(gad* a, gad* _Right)
+    internal static unsafe bool IntMapConstIteratorEquals(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         return (byte)(*(int*)a == *(int*)_Right ? 1 : 0) != 0;
     }
 
-    internal static unsafe gbj._Node* vtu(gbl* a)
+    internal static unsafe IntMapTreeNodes._Node* IntMapIteratorBaseNode(IntMapIteratorBase* a)
     {
-        return (gbj._Node*)*(int*)a;
+        return (IntMapTreeNodes._Node*)*(int*)a;
     }
 
-    internal static unsafe gbk* vua(gbj._Node* _Pnode)
+    internal static unsafe IntMapPair* IntMapNodeValue(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbk*)((nint)_Pnode + 12);
+        return (IntMapPair*)((nint)_Pnode + 12);
     }
 
     [SpecialName]
-    internal static unsafe gbe* vtq(gbe* a, gbe* b)
+    internal static unsafe IntMapPairAllocator* IntMapAllocatorInit(IntMapPairAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vub(gbm* a, gbj._Node* _Ptr, uint __unnamed001)
+    internal static unsafe void IntMapDeallocateNodes(IntMapNodeAllocator* a, IntMapTreeNodes._Node* _Ptr, uint __unnamed001)
     {
         delete(_Ptr);
     }
 
-    internal static unsafe gbh* vuc(gbh* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapIterator* IntMapIteratorInit(IntMapIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe gbk* vud(gad* a)
+    internal static unsafe IntMapPair* IntMapConstIteratorValue(IntMapConstIterator* a)
     {
-        return (gbk*)(*(int*)a + 12);
+        return (IntMapPair*)(*(int*)a + 12);
     }
 
-    internal static unsafe gbj._Node** vug(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapLeftmost(IntMapTree* a)
     {
-        return (gbj._Node**)*(int*)((nint)a + 4);
+        return (IntMapTreeNodes._Node**)*(int*)((nint)a + 4);
     }
 
-    internal static unsafe gbj._Node** vuh(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapRoot(IntMapTree* a)
     {
-        return (gbj._Node**)(*(int*)((nint)a + 4) + 4);
+        return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 4);
     }
 
-    internal static unsafe sbyte* vui(gbj._Node* _Pnode)
+    internal static unsafe sbyte* IntMapNodeColor(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 20);
     }
 
-    internal static unsafe sbyte* vuj(gbj._Node* _Pnode)
+    internal static unsafe sbyte* IntMapNodeIsNil(IntMapTreeNodes._Node* _Pnode)
     {
         return (sbyte*)((nint)_Pnode + 21);
     }
 
-    internal static unsafe gbj._Node** vuk(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeLeft(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)_Pnode;
+        return (IntMapTreeNodes._Node**)_Pnode;
     }
 
-    internal static unsafe gbj._Node** vul(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeParent(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)((nint)_Pnode + 4);
+        return (IntMapTreeNodes._Node**)((nint)_Pnode + 4);
     }
 
-    internal static unsafe gbj._Node** vum(gbj._Node* _Pnode)
+    internal static unsafe IntMapTreeNodes._Node** IntMapNodeRight(IntMapTreeNodes._Node* _Pnode)
     {
-        return (gbj._Node**)((nint)_Pnode + 8);
+        return (IntMapTreeNodes._Node**)((nint)_Pnode + 8);
     }
 
-    internal static unsafe gbj* vun(gbj* a, gae* _Parg, gbe* _Al)
+    internal static unsafe IntMapTreeNodes* IntMapTreeNodesInit(IntMapTreeNodes* a, IntMapKeyLess* _Parg, IntMapPairAllocator* _Al)
     {
-        gae b = *_Parg;
+        IntMapKeyLess b = *_Parg;
         return a;
     }
 
-    internal static unsafe gbj._Node* vuo(gbm* a, uint _Count)
+    internal static unsafe IntMapTreeNodes._Node* IntMapAllocateNodes(IntMapNodeAllocator* a, uint _Count)
     {
-        return vvh(_Count, 0);
+        return AllocateIntMapNodes(_Count, 0);
     }
 
-    internal static unsafe gad* vup(gad* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorInit(IntMapConstIterator* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
     [return: MarshalAs(UnmanagedType.U1)]
-    internal static unsafe bool vur(gad* a, gad* _Right)
+    internal static unsafe bool IntMapConstIteratorNotEquals(IntMapConstIterator* a, IntMapConstIterator* _Right)
     {
         // Logical inequality of the two stored node pointers.
         return (byte)((byte)(*(int*)a == *(int*)_Right ? 1 : 0) == 0 ? 1 : 0) != 0;
     }
 
-    internal static unsafe void vus(gbd* a, gbj._Node* _Rootnode)
+    internal static unsafe void IntMapEraseSubtree(IntMapTree* a, IntMapTreeNodes._Node* _Rootnode)
     {
-        gbj._Node* b = _Rootnode;
+        IntMapTreeNodes._Node* b = _Rootnode;
         // The byte at offset 21 marks a sentinel node. The loop stops there, so the sentinel
         // itself is never deleted.
         if (*(sbyte*)((nint)_Rootnode + 21) == 0)
@@ -1270,8 +1270,8 @@ internal partial class Module1
             {
                 // The right subtree at offset 8 is freed recursively and the left chain at offset
                 // 0 is walked in the loop, so recursion depth follows only one side of each node.
-                vus(a, (gbj._Node*)*(int*)((nint)b + 8));
-                b = (gbj._Node*)*(int*)b;
+                IntMapEraseSubtree(a, (IntMapTreeNodes._Node*)*(int*)((nint)b + 8));
+                b = (IntMapTreeNodes._Node*)*(int*)b;
                 // The node is deleted only after both child pointers have been read from it;
                 // reading them after the delete would touch freed memory.
                 delete(_Rootnode);
@@ -1281,109 +1281,109 @@ internal partial class Module1
         }
     }
 
-    internal static unsafe gbj._Node** vuu(gbd* a)
+    internal static unsafe IntMapTreeNodes._Node** IntMapRightmost(IntMapTree* a)
     {
-        return (gbj._Node**)(*(int*)((nint)a + 4) + 8);
+        return (IntMapTreeNodes._Node**)(*(int*)((nint)a + 4) + 8);
     }
 
-    internal static unsafe gbo* vuy(gbo* a, gae _Parg)
+    internal static unsafe IntMapTraits* vuy(IntMapTraits* a, IntMapKeyLess _Parg)
     {
         return a;
     }
 
-    internal static unsafe gad* vuq(gad* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorDecrement(IntMapConstIterator* a)
     {
-        vva((gbl*)a);
+        IntMapIteratorBaseDecrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe gbl* vuz(gbl* a, gbj._Node* _Pnode, gbi* _Plist)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseInit(IntMapIteratorBase* a, IntMapTreeNodes._Node* _Pnode, IntMapTreeVal* _Plist)
     {
         *(int*)a = (int)_Pnode;
         return a;
     }
 
-    internal static unsafe gbh* vvb(gbd* a, gbh* b, gad _Where, gbk* _Val)
+    internal static unsafe IntMapIterator* IntMapInsertWithHint(IntMapTree* a, IntMapIterator* b, IntMapConstIterator _Where, IntMapPair* _Val)
     {
-        vvi(a, b, _Where, vvt((gbi*)a, _Val));
+        InsertIntMapNode(a, b, _Where, BuildIntMapNode((IntMapTreeVal*)a, _Val));
         return b;
     }
 
-    internal static unsafe int* vvc(gbk* _Val)
+    internal static unsafe int* IntMapValueKey(IntMapPair* _Val)
     {
         return (int*)_Val;
     }
 
-    internal static unsafe gbk* vve(gbk* _Val)
+    internal static unsafe IntMapPair* vve(IntMapPair* _Val)
     {
         return _Val;
     }
 
-    internal static unsafe void vvf(gbe* _Alval, gbk* _Pdest)
+    internal static unsafe void vvf(IntMapPairAllocator* _Alval, IntMapPair* _Pdest)
     {
     }
 
-    internal static unsafe gbm* vvg(gbm* a, gbe* b)
+    internal static unsafe IntMapNodeAllocator* IntMapNodeAllocatorInit(IntMapNodeAllocator* a, IntMapPairAllocator* b)
     {
         return a;
     }
 
-    internal static unsafe void vvj(gbe* a, gbk* _Ptr)
+    internal static unsafe void IntMapDestroyValue(IntMapPairAllocator* a, IntMapPair* _Ptr)
     {
     }
 
-    internal static unsafe gad* vup(gad* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorInit(IntMapConstIterator* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe gad* vvl(gad* a)
+    internal static unsafe IntMapConstIterator* IntMapConstIteratorIncrement(IntMapConstIterator* a)
     {
-        vvo((gbl*)a);
+        IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe uint vvm(gbd* a)
+    internal static unsafe uint IntMapMaxSize(IntMapTree* a)
     {
         // Fixed maximum element count for the map.
         return 536870911u;
     }
 
-    internal static unsafe gbh* vvn(gbh* a)
+    internal static unsafe IntMapIterator* IntMapIteratorIncrement(IntMapIterator* a)
     {
-        vvo((gbl*)a);
+        IntMapIteratorBaseIncrement((IntMapIteratorBase*)a);
         return a;
     }
 
-    internal static unsafe gbl* vuz(gbl* a)
+    internal static unsafe IntMapIteratorBase* IntMapIteratorBaseInit(IntMapIteratorBase* a)
     {
         *(int*)a = 0;
         return a;
     }
 
-    internal static unsafe uint vvq(gbe* a)
+    internal static unsafe uint IntMapAllocatorMaxSize(IntMapPairAllocator* a)
     {
         return 536870911u;
     }
 
-    internal static unsafe gbk* vvs(gbk* _Arg)
+    internal static unsafe IntMapPair* vvs(IntMapPair* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe void vvu(gbk* _Ptr)
+    internal static unsafe void vvu(IntMapPair* _Ptr)
     {
     }
 
-    internal static unsafe gbh* vvw(gbh* _Arg)
+    internal static unsafe IntMapIterator* vvw(IntMapIterator* _Arg)
     {
         return _Arg;
     }
 
-    internal static unsafe void vvy(gbe* _Alval, gbk* _Pdest, gbk* _Src)
+    internal static unsafe void IntMapConstructValue(IntMapPairAllocator* _Alval, IntMapPair* _Pdest, IntMapPair* _Src)
     {
-        gbk* a = _Pdest;
+        IntMapPair* a = _Pdest;
         bool b = false;
         // If copying into _Pdest throws, the finally block releases the destination so a partly
         // built element is not left in place.
