@@ -128,7 +128,7 @@ internal partial class Module1
 	[SuppressUnmanagedCodeSecurity]
 	[return: MarshalAs(UnmanagedType.U1)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern bool Point3dIsEqualTo(AcGePoint3d* p0, AcGePoint3d* p1);
+	internal unsafe static extern bool Point3dIsEqualTo(AcGePoint3d* p0, AcGePoint3d* p1, AcGeTol* p2);
 
 	[DllImport("acge19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?operator__@AcGePoint3d@@QBE_NABV1@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -159,7 +159,7 @@ internal partial class Module1
 	[DllImport("acge19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?transformBy@AcGeLine3d@@QAEAAV1@ABVAcGeMatrix3d@@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern void Line3dTransformBy(AcGeLine3d* p0);
+	internal unsafe static extern AcGeLine3d* Line3dTransformBy(AcGeLine3d* p0, AcGeMatrix3d* p1);
 
 	[DllImport("AcArDbObject19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??1nXtSun@@UAE@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -220,7 +220,7 @@ internal partial class Module1
 	[DllImport("AcDbCore19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?newIterator@AcDbDictionary@@QAE?AVAcDbDictionaryIterator@@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcDbDictionaryIterator* DictionaryNewIterator(AcDbDictionary* p0);
+	internal unsafe static extern AcDbDictionaryIterator* DictionaryNewIterator(AcDbDictionary* p0, AcDbDictionaryIterator* p1);
 
 	/// <summary>
 	/// The second argument is the destination capacity in characters, not bytes.
@@ -320,8 +320,9 @@ internal partial class Module1
 
 	[DllImport("acge19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?isParallelTo@AcGeVector3d@@QBE_NABV1@ABVAcGeTol@@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
+	[return: MarshalAs(UnmanagedType.U1)]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcGeVector3d* Vector3dIsParallelTo(AcGeVector3d* p0, AcGeTol* p1);
+	internal unsafe static extern bool Vector3dIsParallelTo(AcGeVector3d* p0, AcGeVector3d* p1, AcGeTol* p2);
 
 	[DllImport("acge19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?crossProduct@AcGeVector3d@@QBE?AV1@ABV1@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -390,10 +391,10 @@ internal partial class Module1
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
 	internal unsafe static extern Acad.ErrorStatus PolylineGetPointAt(AcDbPolyline* p0, uint p1, double* p2, double* p3);
 
-	[DllImport("AcArTracer19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?traceDocument@CArDoc@@SAXHPAVCArLight@@@Z", ExactSpelling = false, SetLastError = true)]
+	[DllImport("AcArTracer19.dll", CallingConvention = CallingConvention.Cdecl, EntryPoint = "?traceDocument@CArDoc@@SAXHPAVCArLight@@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern int TraceDocument(CArDoc* p0, int p1, CArLight* p2);
+	internal unsafe static extern void TraceDocument(int p0, CArLight* p1);
 
 	[DllImport("AcDbCore19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?done@AcDbSymbolTableIterator@@QAE_NXZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -461,7 +462,7 @@ internal partial class Module1
 	[DllImport("AcArRxC19.dll", CallingConvention = CallingConvention.Cdecl, EntryPoint = "?rotateBy@@YA?AVAcGeVector3d@@ABV1@NABV1@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcGeVector3d* RotateBy(AcGeVector3d* p0, double p1, AcGeVector3d* p2);
+	internal unsafe static extern AcGeVector3d* RotateBy(AcGeVector3d* p0, AcGeVector3d* p1, double p2, AcGeVector3d* p3);
 
 	[DllImport("AcArTracer19.dll", CallingConvention = CallingConvention.Cdecl, EntryPoint = "?c5ObjIdIsEqualTo@CArAcSubEntityTraits@@SA_NPAUAcDbStub@@0@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -526,7 +527,7 @@ internal partial class Module1
 	[DllImport("AcArTracer19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??4AcGeMatrix3d@@QAEAAV0@ABV0@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcGeMatrix3d* AssignMatrix3d(AcGeMatrix3d* p0, AcGeMatrix3d* p1, AcGeMatrix3d* p2);
+	internal unsafe static extern AcGeMatrix3d* AssignMatrix3d(AcGeMatrix3d* p0, AcGeMatrix3d* p1);
 
 	[DllImport("AcArDbObject19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??0nXtMaterial@@QAE@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -728,7 +729,7 @@ internal partial class Module1
 	[DllImport("AcArArxCol19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??0AcGiMapper@@QAE@ABV0@@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcGiMapper* CopyMapper(AcGiMapper* p0);
+	internal unsafe static extern AcGiMapper* CopyMapper(AcGiMapper* p0, AcGiMapper* p1);
 
 	[DllImport("AcArArxCol19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??1AcGiMapper@@UAE@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -781,7 +782,7 @@ internal partial class Module1
 	[DllImport("AcDbCore19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?getAciLayerByColor@AcDbDatabase@@QBE?AVAcDbObjectId@@G@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern AcDbObjectId* DatabaseGetAciLayerByColor(AcDbDatabase* p0, AcDbObjectId* p1);
+	internal unsafe static extern AcDbObjectId* DatabaseGetAciLayerByColor(AcDbDatabase* p0, AcDbObjectId* p1, ushort p2);
 
 	[DllImport("AcDbCore19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?getGroupDictionary@AcDbDatabase@@QBE?AVAcDbObjectId@@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
@@ -855,7 +856,7 @@ internal partial class Module1
 	[DllImport("AcDbCore19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "?recordGraphicsModified@AcDbObject@@AAE?AW4ErrorStatus@Acad@@_N@Z", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]
 	[MethodImpl(MethodImplOptions.PreserveSig | MethodImplOptions.Unmanaged)]
-	internal unsafe static extern Acad.ErrorStatus RecordGraphicsModified(AcDbObject* p0);
+	internal unsafe static extern Acad.ErrorStatus RecordGraphicsModified(AcDbObject* p0, [MarshalAs(UnmanagedType.U1)] bool p1);
 
 	[DllImport("AcArDbObject19.dll", CallingConvention = CallingConvention.ThisCall, EntryPoint = "??1nXtPlantDef@@UAE@XZ", ExactSpelling = false, SetLastError = true)]
 	[SuppressUnmanagedCodeSecurity]

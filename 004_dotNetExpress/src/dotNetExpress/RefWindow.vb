@@ -970,6 +970,8 @@ Partial Public Class RefWindow
 
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
             MsgBox(DrawingName & FromZRX.LoadRes(274, " is failed to open!") + vbNewLine + FromZRX.LoadRes(275, " It might be using."), , FromZRX.LoadRes(306, "Reference Manager"))
+        Finally
+            dest.Dispose()
         End Try
     End Sub
 
@@ -1405,7 +1407,7 @@ Partial Public Class RefWindow
                 If selectedPnode.ID = 0 Then
                     BlankListView.ItemsSource = SortList(AllList)      'ObservableCollection(Of ObjectDatas)
                 ElseIf selectedPnode.ID = 1 Then
-                    findList(selectedText, tempBlankList)
+                    findList(e.NewValue.FullPathStr, tempBlankList)
                     BlankListView.ItemsSource = SortList(tempBlankList)
                 Else
                     'other nodes, condidate display
@@ -1808,6 +1810,8 @@ SecondDoubleCycleNext:
                 Me.Cursor = System.Windows.Input.Cursors.Arrow
                 MsgBox(HostDrawing & FromZRX.LoadRes(282, " is failed to save!"), , FromZRX.LoadRes(306, "Reference Manager"))
                 Me.Cursor = System.Windows.Input.Cursors.Wait
+            Finally
+                dwg.Dispose()
             End Try
         Next
         Me.Cursor = System.Windows.Input.Cursors.Arrow
@@ -1835,7 +1839,8 @@ SecondDoubleCycleNext:
 
     ''' <summary>
     ''' Resolved when the found folder equals the saved folder, ignoring case. An empty found path
-    ''' compares equal to Nothing in VB, so it goes to the search branch.
+    ''' compares equal to Nothing in VB, so it goes to the search branch: Resolved when the file is
+    ''' at the saved path, Found in different location when found elsewhere, else Not Found.
     ''' </summary>
     Private Function getStatus(Sitem As ObjectDatas) As String
         Dim ret As String = ""
@@ -1851,10 +1856,10 @@ SecondDoubleCycleNext:
                 fileName = getFullPath(Sitem.SavedPath, Sitem.FileName) '"FileName"
                 If fileName.ToUpper() = HostApp.FindFile(fileName, dwg, FindFileHint.Default).ToUpper() Then
 
-                    ret = FromZRX.LoadRes(278, "Found in different location")
+                    ret = FromZRX.LoadRes(277, "Resolved")
 
                 Else
-                    ret = FromZRX.LoadRes(276, "Not Found")
+                    ret = FromZRX.LoadRes(278, "Found in different location")
                 End If
 
             Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
@@ -2030,12 +2035,13 @@ SecondDoubleCycleNext:
     End Sub
 
     ''' <summary>
-    ''' The drawing is removed by the display text of the selected node. With the full-path option
-    ''' on, this equals the host name used in AllList.
+    ''' The tree nodes are removed by the display text of the selected node, its rows and its
+    ''' AddedFiles entry by its full path, the host name used in AllList.
     ''' </summary>
     Private Sub RemoveDrawing_Click(sender As Object, e As RoutedEventArgs)
         Dim tDisplayname As String = tvProperties.SelectedItem.displayname
-        RemoveItemsFromAllList(tDisplayname)
+        Dim tFullPath As String = tvProperties.SelectedItem.FullPathStr
+        RemoveItemsFromAllList(tFullPath)
 
         Dim tempDelList As New List(Of PropertyNodeItem)
         'remove treeviewitms
@@ -2059,7 +2065,7 @@ SecondDoubleCycleNext:
         Next
 
         For Each astr In AddedFiles
-            If astr.ToUpper() = IO.Path.GetFileName(tDisplayname).ToUpper() Or astr.ToUpper() = tDisplayname.ToUpper() Then
+            If astr.ToUpper() = IO.Path.GetFileName(tDisplayname).ToUpper() Or astr.ToUpper() = tFullPath.ToUpper() Then
                 ' Exit For right after Remove, since continuing the loop over the changed
                 ' collection would throw.
                 AddedFiles.Remove(astr)

@@ -282,16 +282,16 @@ namespace EvnoTec.ZaldeLix.ApplicationServices
                {
                   window.Top = SystemParameters.VirtualScreenTop;
                }
-               // The right and bottom checks compare against the virtual screen's width and height
-               // alone, not left plus width. Example: width 400 on a 1920-wide screen whose right
-               // edge is overflowed sets Left to 1920 - 401 = 1519.
-               if ((window.Width + window.Left) > SystemParameters.VirtualScreenWidth)
+               // The right and bottom edges are the virtual screen's origin plus its size. Example:
+               // width 400 on a 1920-wide screen starting at 0 whose right edge is overflowed sets
+               // Left to 1920 - 401 = 1519.
+               if ((window.Width + window.Left) > SystemParameters.VirtualScreenLeft + SystemParameters.VirtualScreenWidth)
                {
-                  window.Left = SystemParameters.VirtualScreenWidth - (window.Width + 1);
+                  window.Left = SystemParameters.VirtualScreenLeft + SystemParameters.VirtualScreenWidth - (window.Width + 1);
                }
-               if ((window.Height + window.Top) > SystemParameters.VirtualScreenHeight)
+               if ((window.Height + window.Top) > SystemParameters.VirtualScreenTop + SystemParameters.VirtualScreenHeight)
                {
-                  window.Top = SystemParameters.VirtualScreenHeight - (window.Height + 1);
+                  window.Top = SystemParameters.VirtualScreenTop + SystemParameters.VirtualScreenHeight - (window.Height + 1);
                }
             }
             finally
