@@ -55,6 +55,8 @@ Module ChangeUCS_Module
             Return Matrix3d.Displacement(New Vector3d(vDwgInsertPoint.X, vDwgInsertPoint.Y, vDwgInsertPoint.Z))
         Catch ex As EvnoTec.ZaldeLix.Runtime.Exception
             Return Matrix3d.Identity
+        Finally
+            db.Dispose()
         End Try
     End Function
 

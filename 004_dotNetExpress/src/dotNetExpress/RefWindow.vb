@@ -1746,7 +1746,7 @@ Partial Public Class RefWindow
                                 Next
 
                             Case FromZRX.LoadRes(273, "Xrefs") 'Xrefs
-                                Sitem.IsLoaded = AddedFiles.Contains((Sitem.FoundPath).ToUpper())
+                                Sitem.IsLoaded = AddedFiles.Contains((getFullPath(Sitem.FoundPath, Sitem.FileName)).ToUpper())
                                 Dim tbl As BlockTable = act.GetObject(dwg.BlockTableId, OpenMode.ForWrite)
                                 For Each id As ObjectId In tbl
                                     Dim btr As BlockTableRecord = act.GetObject(id, OpenMode.ForWrite)
